@@ -1,0 +1,3 @@
+Public Class clsCheckEquipment
+
+End Class

@@ -1,0 +1,44 @@
+using System;
+using System.Configuration;
+using System.Web;
+
+namespace TalveNor.ICDAS_3_0.Administrator
+{
+    public class DownloadFile : System.Web.IHttpHandler
+    {
+        public void ProcessRequest(System.Web.HttpContext context)
+        {
+            GeneralFunction objGeneralFunction = new GeneralFunction();
+            CALVIVIO_DataLayer objCALVIVIO_DataLayer = new CALVIVIO_DataLayer();
+
+            try
+            {                
+                string path = context.Request.QueryString["FilePath"];
+
+                string strFileName = clsCryptography.Decrypt(ConfigurationManager.AppSettings["DBDatabaseName"].ToString()) + ".bak";
+                System.Web.HttpResponse response = System.Web.HttpContext.Current.Response;
+
+                response.ClearContent();
+                response.Clear();
+                response.ContentType = "application/octet-stream";
+                response.AddHeader("Content-Disposition", "attachment; filename=" + strFileName + ";");
+                response.TransmitFile(path);
+                context.Response.Write("<script type='text/javascript'>alert('Backup File Successfully Downloaded!!!');</script>");
+                response.Flush();
+                response.End();
+            }
+            catch (Exception ex)
+            {
+                context.Response.Write("<script type='text/javascript'>alert('" + ex.Message + "');</script>");
+            }
+        }
+
+        public bool IsReusable
+        {
+            get
+            {
+                return false;
+            }
+        }
+    }
+}

@@ -1,0 +1,7 @@
+namespace TalveNor
+{
+    public partial class PageNotFound
+    {
+        protected global::System.Web.UI.HtmlControls.HtmlForm form1;
+    }
+}
