@@ -83,7 +83,7 @@ Public Class clsBackup_RTC
 
                 If DateDiff(DateInterval.Day, Convert.ToDateTime(TranslateDateTime(strLastBackupDateTime)), Convert.ToDateTime(TranslateDateTime(Now))) >= 1 Then
                     Try
-                        Dim startInfo As New System.Diagnostics.ProcessStartInfo(System.Windows.Forms.Application.StartupPath & "/DBBackup.exe")
+                        Dim startInfo As New System.Diagnostics.ProcessStartInfo(strStartupPath & "/DBBackup.exe")
                         startInfo.CreateNoWindow = True
                         startInfo.WindowStyle = ProcessWindowStyle.Hidden
                         startInfo.UseShellExecute = False

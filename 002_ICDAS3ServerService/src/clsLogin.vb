@@ -13,8 +13,8 @@ Public Class clsLogin
         While 1
             Try
                 MyDataSet = New DataSet
-                If IO.File.Exists(Application.StartupPath & "\XMLData\UserValidation.xml") = True Then
-                    MyDataSet.ReadXml(Application.StartupPath & "\XMLData\UserValidation.xml")
+                If IO.File.Exists(strStartupPath & "\XMLData\UserValidation.xml") = True Then
+                    MyDataSet.ReadXml(strStartupPath & "\XMLData\UserValidation.xml")
                 End If
                 If Not MyDataSet Is Nothing AndAlso MyDataSet.Tables.Count > 0 AndAlso MyDataSet.Tables(0).Rows.Count > 0 Then
 
@@ -74,8 +74,8 @@ Public Class clsLogin
             Try
                 Try
                     MyDataSet = New DataSet
-                    If IO.File.Exists(Application.StartupPath & "\XMLData\UserValidation.xml") = True Then
-                        MyDataSet.ReadXml(Application.StartupPath & "\XMLData\UserValidation.xml")
+                    If IO.File.Exists(strStartupPath & "\XMLData\UserValidation.xml") = True Then
+                        MyDataSet.ReadXml(strStartupPath & "\XMLData\UserValidation.xml")
                     End If
                 Catch ex As Exception
                     WriteErrorLogFile("File Reading Error-" + ex.ToString, "Login")

@@ -97,8 +97,8 @@ Public Class clsMSMQ
                 Exit Sub
             End If
             DBBackup = New DataSet()
-            If System.IO.File.Exists(Application.StartupPath + "\XMLDATA\DBBackup.xml") Then
-                DBBackup.ReadXml(Application.StartupPath + "\XMLDATA\DBBackup.xml")
+            If System.IO.File.Exists(strStartupPath + "\XMLDATA\DBBackup.xml") Then
+                DBBackup.ReadXml(strStartupPath + "\XMLDATA\DBBackup.xml")
             End If
             WriteLogFile(" DBBackup Started: ", 1, "DBBackup")
             If Not IsNothing(DBBackup) Then
@@ -106,8 +106,8 @@ Public Class clsMSMQ
                     WriteLogFile(" DBBackup Started: " & DBBackup.Tables(0).Rows(0).Item("Status"), 1, "DBBackup")
 
                     If (DBBackup.Tables(0).Rows(0).Item("Status") = "PENDING") Then
-                        Dim startInfo As ProcessStartInfo = New ProcessStartInfo(Application.StartupPath + "\DBBackup.exe")
-                        WriteLogFile(" DBBackup Started: " & Application.StartupPath + "\DBBackup.exe", 1, "DBBackup")
+                        Dim startInfo As ProcessStartInfo = New ProcessStartInfo(strStartupPath + "\DBBackup.exe")
+                        WriteLogFile(" DBBackup Started: " & strStartupPath + "\DBBackup.exe", 1, "DBBackup")
                         startInfo.CreateNoWindow = True
                         startInfo.WindowStyle = ProcessWindowStyle.Hidden
                         startInfo.UseShellExecute = False

@@ -167,7 +167,7 @@ L1:             Threading.Thread.Sleep(New TimeSpan(0, 1, 0))
             Conn.Open()
             ' These Restore.sql batches run on the master connection for every restore type,
             ' before the type-specific branch below.
-            Dim SR As New StreamReader(Application.StartupPath & "\Restore.sql")
+            Dim SR As New StreamReader(strStartupPath & "\Restore.sql")
             Dim content As String = SR.ReadToEnd()
             ' GO is a client-side batch separator that SQL Server does not accept, so the script
             ' is split on lines holding only GO, in any case. For example "CREATE PROC A ... / GO

@@ -339,8 +339,8 @@ Module modDeclaration
     ''' Both paths are built from the executable's folder; the folder path ends with a backslash so
     ''' file names can be appended directly.
     ''' </summary>
-    Public strSystemDignosisFolderPath As String = Application.StartupPath & "\SYSTEM_DIAGNOSIS\"
-    Public strSystemDignosisFilePath As String = Application.StartupPath & "\SYSTEM_DIAGNOSIS\" & "SystemDiagnosis_Server.xml"
+    Public strSystemDignosisFolderPath As String = AppDomain.CurrentDomain.BaseDirectory & "\XMLDATA\SERVER_SERVICE_STATUS\"
+    Public strSystemDignosisFilePath As String = AppDomain.CurrentDomain.BaseDirectory & "\XMLDATA\SERVER_SERVICE_STATUS\" & "SystemDiagnosis_Server.xml"
     'Step Details
     Public strStepParameter1 As String = "SERVER SERVICE STATUS"
     Public strStepParameter2 As String = "LDAP STATUS"
@@ -383,7 +383,7 @@ Module modDeclaration
     Public strStepParameter39 As String = "POLLEQUIPMENTWRITE SERVICE RESTART"
     Public strStepParameter40 As String = "BIOMETRIC SYNC RTC"
     Public strWebServiceName As String = "ICDAS_3_0/WebService/EquipmentWebService.asmx"
-    Public strStartupPath = Application.StartupPath
+    Public strStartupPath As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
 
     ''' <summary>
     ''' Both strings are built once, when the module is first used, so edits to the encrypted
