@@ -1,8 +1,12 @@
 #!/bin/bash
-# Builds every project, then runs every test assembly under Mono.
+# Builds every project, starts a fresh database behind the SQL Server stand-in (stubs/db.sh),
+# runs every test assembly under Mono, and stops the database again.
 set -euo pipefail
 cd "$(dirname "$0")"
 dotnet build ICDAS.slnx
+export ICDAS_DB_RUN=${ICDAS_DB_RUN:-$(mktemp -d /tmp/icdas-test-db.XXXXXX)}
+trap 'bash stubs/db.sh stop' EXIT
+bash stubs/db.sh start
 export MONO_IOMAP=all
 mono "${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe" \
     */tests/bin/Debug/*.Tests.dll -noshadow

@@ -1,0 +1,5 @@
+-- The databases the code names. MariaDB stands in for SQL Server here (stubs/sqlserver_standin.py).
+CREATE DATABASE IF NOT EXISTS ICDAS_3_0 CHARACTER SET utf8mb4;
+CREATE DATABASE IF NOT EXISTS ICDAS_3_0_Archive CHARACTER SET utf8mb4;
+CREATE DATABASE IF NOT EXISTS ICDAS_3_0_History CHARACTER SET utf8mb4;
+CREATE DATABASE IF NOT EXISTS master CHARACTER SET utf8mb4;
