@@ -168,6 +168,19 @@ CREATE TABLE IF NOT EXISTS SMSLog (
   LoginName VARCHAR(100) NOT NULL DEFAULT ''
 );
 
+-- The site's routes (CALVIVIO_DataLayer.RegisterRoutes): RouteDefaults is "Key=Value;Key=Value".
+CREATE TABLE IF NOT EXISTS App_ProjectRoute (
+  ProjectRouteId BIGINT AUTO_INCREMENT PRIMARY KEY,
+  ProjectId INT NOT NULL DEFAULT 1,
+  RouteName VARCHAR(100) NOT NULL UNIQUE,
+  RouteUrl VARCHAR(200) NOT NULL,
+  PhysicalFile VARCHAR(200) NOT NULL,
+  RouteDefaults VARCHAR(500) NOT NULL DEFAULT ''
+);
+
+INSERT IGNORE INTO App_ProjectRoute (RouteName, RouteUrl, PhysicalFile) VALUES
+  ('Login', 'Login', '~/Login.aspx');
+
 INSERT INTO App_Company (BranchId, CompanyLevel, CompanyCode, CompanyName)
   SELECT 1, 1, '1', 'ICDAS' FROM DUAL WHERE NOT EXISTS (SELECT 1 FROM App_Company);
 INSERT INTO App_ApplicationSetup (CompanyId)
@@ -400,5 +413,10 @@ BEGIN
                 WHERE e.EquipmentMasterId = a.EquipmentMasterId AND e.AlarmType = 'S' AND l.AlarmCode = a.AlarmCode);
   UPDATE EquipmentMasterAlarmAuditTrail SET SMSStatus = 1 WHERE SMSStatus = 0;
 END$$
+
+DROP PROCEDURE IF EXISTS App_ProjectRoute_List$$
+CREATE PROCEDURE App_ProjectRoute_List(ProjectId INT)
+  SELECT r.RouteName, r.RouteUrl, r.PhysicalFile, r.RouteDefaults FROM App_ProjectRoute r
+  WHERE r.ProjectId = ProjectId ORDER BY r.ProjectRouteId$$
 
 DELIMITER ;

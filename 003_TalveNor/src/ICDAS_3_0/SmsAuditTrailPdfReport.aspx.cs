@@ -10,6 +10,7 @@ using System.Web.UI.WebControls;
 using System.Data;
 using System.Data.SqlClient;
 using iTextSharp.text;
+using Image = iTextSharp.text.Image;
 using iTextSharp.text.pdf;
 
 namespace TalveNor.ICDAS_3_0

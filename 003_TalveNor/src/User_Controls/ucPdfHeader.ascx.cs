@@ -1,7 +1,6 @@
 namespace TalveNor.User_Controls
 {
     #region NameSpaces
-    using CALVIVIO_BusinessLayer;
     using System;
     using System.Data.SqlClient;
     using System.Web;

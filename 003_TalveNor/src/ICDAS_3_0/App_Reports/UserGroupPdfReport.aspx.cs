@@ -10,6 +10,7 @@ using System.Web.UI.HtmlControls;
 using System.Configuration;
 using System.Data.SqlClient;
 using iTextSharp.text;
+using Image = iTextSharp.text.Image;
 using iTextSharp.text.pdf;
 
 

@@ -5,7 +5,6 @@ using System.Web;
 using System.Web.UI;
 using System.Web.UI.WebControls;
 using System.Web.UI.HtmlControls;
-using UNLV.IAP.Library;
 using System.Data.SqlClient;
 using System.Data;
 

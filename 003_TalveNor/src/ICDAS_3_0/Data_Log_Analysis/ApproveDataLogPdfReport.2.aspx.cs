@@ -9,7 +9,6 @@ using System.Web.UI.HtmlControls;
 using System.Drawing;
 using System.Data.OleDb;
 using System.Web.Configuration;
-using UNLV.IAP.WebControls; // For HtmlColorDropDown
 using iTextSharp.text;
 using iTextSharp.text.pdf;
 using System.Net.Mail;

@@ -1,4 +1,3 @@
-using ICDAS;
 using System;
 using System.Collections.Generic;
 using System.Data;

@@ -1,4 +1,3 @@
-using ICDAS_3_0;
 using iTextSharp.text;
 using iTextSharp.text.pdf;
 using System;

@@ -9,6 +9,9 @@ using System.Web.UI.HtmlControls;
 using System.Drawing;
 using System.Data.SqlClient;
 using iTextSharp.text;
+using Font = iTextSharp.text.Font;
+using Rectangle = iTextSharp.text.Rectangle;
+using Color = iTextSharp.text.Color;
 using iTextSharp.text.pdf;
 
 namespace TalveNor.ICDAS_3_0.Data_Log_Analysis

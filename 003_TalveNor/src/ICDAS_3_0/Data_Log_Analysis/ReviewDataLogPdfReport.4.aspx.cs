@@ -1,4 +1,3 @@
-using TalveNor.ICDAS_3_0.MasterPage;
 using System;
 using System.Data;
 using System.Data.SqlClient;
@@ -6,11 +5,6 @@ using System.Web.UI;
 using System.Web.UI.WebControls;
 using iTextSharp.text;
 using iTextSharp.text.pdf;
-using TalveNor.ICDAS_3_0_Web_AL.ICDAS_DAS_AL;
-using TalveNor.BusinessAccessLayer;
-using TalveNor.BusinessAccessLayer.CommonServices;
-using TalveNor.BusinessAccessLayer.LoginServices;
-using TalveNor.BusinessAccessLayer.DataLogAnalysisServices;
 
 namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 {

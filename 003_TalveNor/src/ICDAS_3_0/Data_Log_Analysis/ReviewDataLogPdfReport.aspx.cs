@@ -148,6 +148,16 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
             }
         }
 
+        /// <summary>
+        /// The log rows, laid out as the View Data Log report lays them out, for this report's
+        /// parameter type.
+        /// </summary>
+        private void ReportContent(Document pdfDoc, DataSet myDataset)
+        {
+            Session["VDLParameterType"] = Session["RVDLParameterType"];
+            new ViewDataLogPdfReport { intCO2HidePanel = intCO2HidePanel }.ReportContent(pdfDoc, myDataset);
+        }
+
         private void CreateSummaryPage(Document pdfDoc, DataSet myDataset)
         {
             // Despite its name, fontBold is underlined, not bold.

@@ -9,7 +9,6 @@ using System.Web.UI.WebControls.WebParts;
 using System.Data.SqlClient;
 using iTextSharp.text;
 using iTextSharp.text.pdf;
-using JqueryDataTable;
 
 namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 {

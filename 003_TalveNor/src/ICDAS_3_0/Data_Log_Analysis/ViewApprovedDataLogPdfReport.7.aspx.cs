@@ -3,7 +3,6 @@ using System.Web;
 using System.Web.UI;
 using System.Web.UI.WebControls;
 using System.Data;
-using UNLV.IAP.WebControls;
 using iTextSharp.text;
 using iTextSharp.text.pdf;
 using System.Data.SqlClient;

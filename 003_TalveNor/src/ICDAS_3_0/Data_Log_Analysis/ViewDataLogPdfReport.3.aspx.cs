@@ -17,8 +17,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 {
     public partial class ViewDataLogPdfReport : System.Web.UI.Page
     {
-        private iTextSharp.text.pdf.BaseFont bfFonts;
-        private iTextSharp.text.pdf.BaseFont bfFonts1;
 
         private void CreateSummaryPage(Document pdfDoc, DataSet myDataset)
         {

@@ -6,7 +6,6 @@ using System.Web;
 using System.Web.UI;
 using System.Web.UI.WebControls;
 using System.Web.UI.HtmlControls;
-using CE;
 using System.Resources;
 using System.Drawing;
 using iTextSharp.text;
@@ -26,7 +25,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
         /// exactly one 15pt row per data row, or the side-by-side columns drift out of line with
         /// the date/time column.
         /// </summary>
-        private void ReportContent(iTextSharp.text.Document pdfDoc, DataSet myDataset)
+        internal void ReportContent(iTextSharp.text.Document pdfDoc, DataSet myDataset)
         {
             // font8 is used for values within limits. font8R is the bold variant at the same size
             // and marks out-of-limit values. Both use pdfTableFont so the marked and unmarked

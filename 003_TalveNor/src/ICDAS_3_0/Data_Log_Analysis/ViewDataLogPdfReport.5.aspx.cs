@@ -6,6 +6,8 @@ using System.Web.UI;
 using System.Web.UI.WebControls;
 using System.Data.SqlClient;
 using iTextSharp.text;
+using Font = iTextSharp.text.Font;
+using Rectangle = iTextSharp.text.Rectangle;
 using iTextSharp.text.pdf;
 
 namespace TalveNor.ICDAS_3_0.Data_Log_Analysis

@@ -9,7 +9,6 @@ using System.Web.UI.HtmlControls;
 using iTextSharp.text;
 using iTextSharp.text.pdf;
 using iTextSharp.text.html.simpleparser;
-using UNLV.IAP.WebControls;
 
 namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 {

@@ -9,7 +9,6 @@ using iTextSharp;
 using iTextSharp.text;
 using iTextSharp.text.pdf;
 using System.Web.Configuration;
-using UNLV.IAP.WebControls;
 
 namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 {

@@ -1,0 +1,70 @@
+using System;
+using System.Diagnostics;
+using System.IO;
+using System.Net;
+using System.Net.Sockets;
+using System.Threading;
+
+namespace TalveNor.Tests
+{
+    /// <summary>
+    /// Starts the site on 127.0.0.1:8080 with the xsp4 stand-in, as the README's start command does, and stops
+    /// it after the tests. The database must be running (the test command starts it).
+    /// </summary>
+    public sealed class SiteFixture : IDisposable
+    {
+        public const string BaseUrl = "http://127.0.0.1:8080/";
+        private readonly Process xsp;
+
+        public SiteFixture()
+        {
+            string root = AppDomain.CurrentDomain.BaseDirectory;
+            while (!Directory.Exists(Path.Combine(root, "003_TalveNor", "src"))) root = Path.GetDirectoryName(root);
+            string site = Path.Combine(root, "003_TalveNor", "src");
+            xsp = Process.Start(new ProcessStartInfo("mono", Path.Combine(site, "bin", "Xsp4Host.exe") + " --address 127.0.0.1 --port 8080 --nonstop --root " + site)
+            {
+                UseShellExecute = false,
+                RedirectStandardOutput = true,
+                RedirectStandardError = true,
+            });
+            xsp.OutputDataReceived += (s, e) => { };
+            xsp.ErrorDataReceived += (s, e) => { };
+            xsp.BeginOutputReadLine();
+            xsp.BeginErrorReadLine();
+            for (int i = 0; i < 100; i++)
+            {
+                try
+                {
+                    using (new TcpClient("127.0.0.1", 8080)) return;
+                }
+                catch (SocketException)
+                {
+                    Thread.Sleep(200);
+                }
+            }
+            throw new InvalidOperationException("the site did not start");
+        }
+
+        /// <summary>GET without following redirects.</summary>
+        public HttpWebResponse Get(string path)
+        {
+            HttpWebRequest request = (HttpWebRequest)WebRequest.Create(BaseUrl + path);
+            request.AllowAutoRedirect = false;
+            request.Timeout = 120000;
+            try
+            {
+                return (HttpWebResponse)request.GetResponse();
+            }
+            catch (WebException ex) when (ex.Response != null)
+            {
+                return (HttpWebResponse)ex.Response;
+            }
+        }
+
+        public void Dispose()
+        {
+            if (!xsp.HasExited) xsp.Kill();
+            xsp.WaitForExit(5000);
+        }
+    }
+}

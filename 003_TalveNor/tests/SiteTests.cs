@@ -1,0 +1,36 @@
+using System.Data;
+using System.Net;
+using Xunit;
+
+namespace TalveNor.Tests
+{
+    public class SiteTests : IClassFixture<SiteFixture>
+    {
+        private readonly SiteFixture site;
+
+        public SiteTests(SiteFixture site)
+        {
+            this.site = site;
+        }
+
+        [Fact]
+        public void RootPage_RedirectsToLogin()
+        {
+            using (HttpWebResponse response = site.Get(""))
+            {
+                Assert.Equal(HttpStatusCode.Found, response.StatusCode);
+                Assert.EndsWith("/Login", response.Headers["Location"]);
+            }
+        }
+
+        [Fact]
+        public void DataLayer_ReturnsAStoredProcedureResult()
+        {
+            GeneralFunction objGeneralFunction = new GeneralFunction();
+            DataSet ds = new CALVIVIO_DataLayer().GetDataSet("App_Company_ListData", new[] {
+                objGeneralFunction.GetSqlParameter("@CompanyId", 1, SqlDbType.BigInt, 0, ParameterDirection.Input),
+                objGeneralFunction.GetSqlParameter("@CompanyLevel", 0, SqlDbType.TinyInt, 0, ParameterDirection.Input) }, "");
+            Assert.Equal("ICDAS", ds.Tables[0].Rows[0]["CompanyName"]);
+        }
+    }
+}
