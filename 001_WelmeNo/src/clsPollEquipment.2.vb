@@ -7,9 +7,6 @@ Imports System.Runtime.InteropServices.Marshal
 Imports System.Data
 Imports System.Threading
 Imports System.Data.SqlClient
-Imports WelmeNo.XmlHelper
-Imports WelmeNo.Constants
-Imports WelmeNo.IcdasCmd
 Imports WelmeNo.ModbusTCP
 Imports System.Xml
 Imports System

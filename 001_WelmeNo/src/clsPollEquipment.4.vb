@@ -1,10 +1,7 @@
-Imports Modbus_ICDAS
 Imports System.Data
 Imports System.Data.SqlClient
 Imports System.IO.Ports
 Imports System.Xml
-Imports CrystalDecisions.Shared
-Imports CrystalDecisions.CrystalReports.Engine
 Imports System.Math
 Partial Public Class clsPollEquipment
 

@@ -773,7 +773,7 @@ Module modProjectRelatedFunction
     Public Function EquipmentWriteXMLETUpdate(ByVal strPLCCode As String, ByVal Id As String, ByVal strStatus As String) As String
         Try
             SiteService = New WelmeNo.EquipmentWebService.EquipmentWebService
-            Return SiteService.EquipmentXMLETUpdate(strPLCCode, Id, strStatus)
+            Return SiteService.EquipmentXMLETUpdate(strPLCCode, Id, strStatus, strCompanyId)
         Catch ex As Exception
             WriteErrorLogFile(ex.ToString, "EquipmentWriteXMLETUpdate")
         Finally

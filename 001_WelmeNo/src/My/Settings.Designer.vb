@@ -47,10 +47,10 @@ Namespace My
         <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.SpecialSettingAttribute(Global.System.Configuration.SpecialSetting.WebServiceUrl),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("http://localhost/WELRANO3.0/WELRANO_3_0/WebService/EquipmentWebService.asmx")>  _
-        Public ReadOnly Property WELRANO_3_0_Local_Service_EquipmentWebService_EquipmentWebService() As String
+         Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:8080/Web_Service/EquipmentWebService.asmx")>  _
+        Public ReadOnly Property ICDAS3_0_Server_Service_EquipmentWebService_EquipmentWebService() As String
             Get
-                Return CType(Me("WELRANO_3_0_Local_Service_EquipmentWebService_EquipmentWebService"),String)
+                Return CType(Me("ICDAS3_0_Server_Service_EquipmentWebService_EquipmentWebService"),String)
             End Get
         End Property
     End Class

@@ -635,8 +635,8 @@ Namespace EquipmentWebService
         End Sub
         
         <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://tempuri.org/EquipmentXMLETUpdate", RequestNamespace:="http://tempuri.org/", ResponseNamespace:="http://tempuri.org/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
-        Public Function EquipmentXMLETUpdate(ByVal PLCCode As String, ByVal EquipmentMasterId As String, ByVal Status As String) As String
-            Dim results() As Object = Me.Invoke("EquipmentXMLETUpdate", New Object() {PLCCode, EquipmentMasterId, Status})
+        Public Function EquipmentXMLETUpdate(ByVal PLCCode As String, ByVal EquipmentMasterId As String, ByVal Status As String, ByVal strCompanyCode As String) As String
+            Dim results() As Object = Me.Invoke("EquipmentXMLETUpdate", New Object() {PLCCode, EquipmentMasterId, Status, strCompanyCode})
             Return CType(results(0),String)
         End Function
         
@@ -705,6 +705,12 @@ Namespace EquipmentWebService
                 RaiseEvent GetServerXMLFileCompleted(Me, New GetServerXMLFileCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState))
             End If
         End Sub
+        
+        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://tempuri.org/GetCommFailiure", RequestNamespace:="http://tempuri.org/", ResponseNamespace:="http://tempuri.org/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+        Public Function GetCommFailiure() As System.Data.DataSet
+            Dim results() As Object = Me.Invoke("GetCommFailiure", New Object(-1) {})
+            Return CType(results(0),System.Data.DataSet)
+        End Function
         
         <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://tempuri.org/GetServerDiagnosisFile", RequestNamespace:="http://tempuri.org/", ResponseNamespace:="http://tempuri.org/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
         Public Function GetServerDiagnosisFile(ByVal CompanyId As String) As String
