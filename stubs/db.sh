@@ -18,7 +18,7 @@ start)
             --user="$(whoami)" >"$RUN/install.log" 2>&1
     fi
     mariadbd --no-defaults --datadir="$RUN/data" --socket="$SOCK" --pid-file="$RUN/mariadb.pid" \
-        --bind-address=127.0.0.1 --port=13306 --lower_case_table_names=1 \
+        --skip-networking --lower_case_table_names=1 \
         --character-set-server=utf8mb4 --collation-server=utf8mb4_general_ci \
         --sql-mode=NO_BACKSLASH_ESCAPES,NO_ENGINE_SUBSTITUTION --skip-log-bin --user="$(whoami)" \
         >"$RUN/mariadb.log" 2>&1 &

@@ -58,6 +58,12 @@ Public Class Service1
             writeEquipmentThread.Name = "PollEquipmentWrite"
             writeEquipmentThread.Start()
 
+            Dim clsMQ As New clsMSMQ
+            Dim pollMSMQThread As New System.Threading.Thread(AddressOf clsMQ.PollMSMQ)
+            pollMSMQThread.IsBackground = True
+            pollMSMQThread.Name = "PollMSMQ"
+            pollMSMQThread.Start()
+
             '++++++++++++++++++++++++++++++++++++++ AUTO BACKUP +++++++++++++++++++++++++++++++++++++++++++++++++++++++++
 
             Dim clsBU As New clsBackup_RTC

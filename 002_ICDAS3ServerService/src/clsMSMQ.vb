@@ -224,6 +224,7 @@ Public Class clsMSMQ
                             Else
                                 UpdateSystemDiagnosisXml(strStepParameter30, "MSMQ RUNNINGHOURS DUMPING UNSUCCESSFUL")
                                 WriteLogFile(" DUMPING UNSUCCESSFULL :" & MSMQMessage.Label.ToString(), 1, strQueueName)
+                                Continue For
                             End If
                         End If
                         strStep = "9"
@@ -347,6 +348,7 @@ Public Class clsMSMQ
 
                                     WriteLogFile(" DUMPING UNSUCCESSFULL :" & MSMQMessage.Label.ToString(), 1, strQueueName)
                                     UpdateSystemDiagnosisXml(strStepParameter14, " MSMQ DATALOG DUMPING ISSUE ")
+                                    Continue For
                                 End If
 
                             ElseIf strQueueName = "ALARMLOG" Then
@@ -360,6 +362,7 @@ Public Class clsMSMQ
 
                                     WriteLogFile(" DUMPING UNSUCCESSFULL :" & MSMQMessage.Label.ToString(), 1, strQueueName)
                                     UpdateSystemDiagnosisXml(strStepParameter18, " MSMQ ALARMLOG DUMPING ISSUE ")
+                                    Continue For
                                 End If
 
                             End If

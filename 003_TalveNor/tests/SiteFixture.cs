@@ -8,12 +8,14 @@ using System.Threading;
 namespace TalveNor.Tests
 {
     /// <summary>
-    /// Starts the site on 127.0.0.1:8080 with the xsp4 stand-in, as the README's start command does, and stops
-    /// it after the tests. The database must be running (the test command starts it).
+    /// Starts the site on 127.0.0.1:8080 (or the port in ICDAS_SITE_PORT) with the xsp4 stand-in, as
+    /// the README's start command does, and stops it after the tests. The database must be running
+    /// (the test command starts it).
     /// </summary>
     public sealed class SiteFixture : IDisposable
     {
-        public const string BaseUrl = "http://127.0.0.1:8080/";
+        public static readonly string Port = Environment.GetEnvironmentVariable("ICDAS_SITE_PORT") ?? "8080";
+        public static readonly string BaseUrl = "http://127.0.0.1:" + Port + "/";
         private readonly Process xsp;
 
         public SiteFixture()
@@ -21,7 +23,7 @@ namespace TalveNor.Tests
             string root = AppDomain.CurrentDomain.BaseDirectory;
             while (!Directory.Exists(Path.Combine(root, "003_TalveNor", "src"))) root = Path.GetDirectoryName(root);
             string site = Path.Combine(root, "003_TalveNor", "src");
-            xsp = Process.Start(new ProcessStartInfo("mono", Path.Combine(site, "bin", "Xsp4Host.exe") + " --address 127.0.0.1 --port 8080 --nonstop --root " + site)
+            xsp = Process.Start(new ProcessStartInfo("mono", Path.Combine(site, "bin", "Xsp4Host.exe") + " --address 127.0.0.1 --port " + Port + " --nonstop --root " + site)
             {
                 UseShellExecute = false,
                 RedirectStandardOutput = true,
@@ -35,7 +37,7 @@ namespace TalveNor.Tests
             {
                 try
                 {
-                    using (new TcpClient("127.0.0.1", 8080)) return;
+                    using (new TcpClient("127.0.0.1", int.Parse(Port))) return;
                 }
                 catch (SocketException)
                 {
