@@ -102,13 +102,18 @@ namespace AjaxControlToolkit
             if (popup == null || style == null) return;
             bool show = _show && Enabled;
             if (show) popup.Visible = true;
-            style["display"] = show ? "block" : "none";
-            style["position"] = "fixed";
-            style["left"] = "50%";
-            style["top"] = "50%";
-            style["transform"] = "translate(-50%, -50%)";
-            style["z-index"] = "10001";
-            if (DropShadow) style["box-shadow"] = "5px 5px 8px #666";
+            // The style is rebuilt whole: Mono joins new entries to a markup style with no final ';'.
+            var entries = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
+            foreach (string key in style.Keys) entries[key] = style[key];
+            entries["display"] = show ? "block" : "none";
+            entries["position"] = "fixed";
+            entries["left"] = "50%";
+            entries["top"] = "50%";
+            entries["transform"] = "translate(-50%, -50%)";
+            entries["z-index"] = "10001";
+            if (DropShadow) entries["box-shadow"] = "5px 5px 8px #666";
+            style.Clear();
+            foreach (var kv in entries) style[kv.Key] = kv.Value;
             if (!Enabled) return;
 
             string p = "document.getElementById('" + popup.ClientID + "').style.display";

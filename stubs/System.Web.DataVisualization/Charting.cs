@@ -375,18 +375,24 @@ namespace System.Web.UI.DataVisualization.Charting
 
             // X range from the points; columns and text categories get half a slot (or one index) of margin.
             double spacing = indexed ? 1 : MinSpacing(series);
-            var x = MakeScale(a.AxisX, series.SelectMany(s => s.Points).Select(p => p.XValue), false,
-                a.AxisX.IsMarginVisible && (indexed || series.Any(s => s.ChartType == SeriesChartType.Column && s.Points.Count > 0)) ? (indexed ? 1 : spacing / 2) : 0,
-                date, indexed, Math.Max(2, (int)(area.Width / (a.AxisX.LabelStyle.Angle == 0 ? 90 : 45))));
+            var labels = new Dictionary<int, string>();
+            foreach (Series s in series) foreach (DataPoint p in s.Points)
+                if (p.AxisLabel != null && !labels.ContainsKey((int)Math.Round(p.XValue))) labels[(int)Math.Round(p.XValue)] = p.AxisLabel;
+            // X interval: as many ticks as the labels leave room for (measured on a first, rough scale).
+            double xMargin = a.AxisX.IsMarginVisible && (indexed || series.Any(s => s.ChartType == SeriesChartType.Column && s.Points.Count > 0)) ? (indexed ? 1 : spacing / 2) : 0;
+            var xValues = series.SelectMany(s => s.Points).Select(p => p.XValue).ToList();
+            var x = MakeScale(a.AxisX, xValues, false, xMargin, date, indexed, Math.Max(2, (int)(area.Width / 100)));
+            SizeF biggest = Ticks(x).Select(v => Label(a.AxisX, x, v, labels)).Where(t => t != null)
+                .Select(t => _g.MeasureString(t, a.AxisX.LabelStyle.Font)).OrderByDescending(sz => sz.Width).FirstOrDefault();
+            double angle = Math.Abs(a.AxisX.LabelStyle.Angle) * Math.PI / 180;
+            double room = angle == 0 ? biggest.Width + 15 : Math.Min(biggest.Width + 15, biggest.Height / Math.Sin(angle) + 4);
+            x = MakeScale(a.AxisX, xValues, false, xMargin, date, indexed, Math.Max(2, (int)(area.Width * 0.85 / Math.Max(20, room))));
             int yTicks = Math.Max(2, (int)(area.Height / 40));
             var y = MakeScale(a.AxisY, primary.SelectMany(s => s.Points).Select(p => p.YValue), true, 0, false, false, yTicks);
             var y2 = secondary.Any(s => s.Points.Any(p => !double.IsNaN(p.YValue))) || !double.IsNaN(a.AxisY2.Minimum) || !double.IsNaN(a.AxisY2.Maximum)
                 ? MakeScale(a.AxisY2, secondary.SelectMany(s => s.Points).Select(p => p.YValue), true, 0, false, false, yTicks, y)
                 : new Scale { Min = y.Min, Max = y.Max, Interval = y.Interval };
 
-            var labels = new Dictionary<int, string>();
-            foreach (Series s in series) foreach (DataPoint p in s.Points)
-                if (p.AxisLabel != null && !labels.ContainsKey((int)Math.Round(p.XValue))) labels[(int)Math.Round(p.XValue)] = p.AxisLabel;
             var xTicks = Ticks(x).Select(v => new KeyValuePair<double, string>(v, Label(a.AxisX, x, v, labels))).Where(t => t.Value != null).ToList();
             var yTicksL = Ticks(y).Select(v => new KeyValuePair<double, string>(v, Label(a.AxisY, y, v, null))).ToList();
             var y2TicksL = Ticks(y2).Select(v => new KeyValuePair<double, string>(v, Label(a.AxisY2, y2, v, null))).ToList();
@@ -518,7 +524,7 @@ namespace System.Web.UI.DataVisualization.Charting
             SizeF sz = _g.MeasureString(text, ls.Font);
             if (ls.Angle == 0)
             {
-                _g.DrawString(text, ls.Font, Brushes.Black, px - sz.Width / 2, py);
+                _g.DrawString(text, ls.Font, Brushes.Black, Math.Max(0, Math.Min(_w - sz.Width, px - sz.Width / 2)), py);
                 return py + sz.Height;
             }
             GraphicsState st = _g.Save();
