@@ -38,7 +38,7 @@ Namespace ModbusTCP
 
         Public Sub ReadHoldingRegister(ByVal id As Long, ByVal unit As Byte, ByVal startAddress As Integer, ByVal numInputs As Integer, ByRef values As Byte())
             Dim reply As Byte() = Request(id, unit, 3, Word(startAddress).Concat(Word(numInputs)).ToArray())
-            values = If(reply Is Nothing OrElse reply.Length < 2, Nothing, reply.Skip(2).Take(reply(1)).ToArray())
+            values = If(reply Is Nothing OrElse reply.Length < 1, Nothing, reply.Skip(1).Take(reply(0)).ToArray())
         End Sub
 
         Public Sub WriteSingleRegister(ByVal id As Long, ByVal unit As Byte, ByVal startAddress As Integer, ByVal values As Byte(), ByRef result As Byte())
