@@ -2,7 +2,10 @@
 # Stand-in for Microsoft SQL Server: a small TDS 7.4 server over TCP (no TLS,
 # SQL logins only) that hands every request on to MariaDB.  Batches and
 # sp_executesql text are translated from T-SQL as far as the programs need
-# (see translate()); stored procedure RPCs become CALLs.
+# (see translate()); stored procedure RPCs become CALLs.  BACKUP DATABASE and
+# RESTORE DATABASE ... TO/FROM DISK are done here with MariaDB's dump and client
+# tools (mariadb-dump, mariadb), and a T-SQL procedure around them (Restore.sql)
+# is kept and run here, statement by statement.
 #
 # Run with Debian's python (it has python3-pymysql):
 #     /usr/bin/python3 stubs/sqlserver_standin.py
@@ -12,7 +15,7 @@
 #     login_user, login_password        the only SQL login accepted
 #     mariadb_unix_socket, mariadb_user, mariadb_password   MariaDB to use
 #     log_sql                           1 = log every statement sent to MariaDB
-import configparser, datetime, decimal, itertools, logging, os, re, socketserver, struct
+import configparser, datetime, decimal, itertools, logging, os, re, socketserver, struct, subprocess
 import pymysql
 from pymysql.constants import CLIENT, FIELD_TYPE as FT
 
@@ -451,11 +454,40 @@ def translate_exec(toks, proc_params):
     target = '.'.join(quote_ident(name_of(p)) for p in parts[-2:])
     return f"CALL {target}({', '.join(values)})"
 
+# Procedures MariaDB can't hold (T-SQL around BACKUP/RESTORE DATABASE), kept and run here:
+# lower-case name -> (parameter names, body text).
+KEPT = {}
+CREATE_PROC_RE = re.compile(r"^\s*CREATE\s+PROC(?:EDURE)?\s+(?:\[?dbo\]?\.)?\[?(\w+)\]?(.*?)\bAS\b(.*)$", re.I | re.S)
+DROP_IF_RE = re.compile(r"^\s*IF\s+OBJECT_ID\s*\(\s*N?'[^']*'\s*\)\s+IS\s+NOT\s+NULL\s+DROP\s+PROC(?:EDURE)?\s+(?:\[?dbo\]?\.)?\[?(\w+)\]?\s*$", re.I)
+
+def literal_value(toks):
+    """The value of a literal argument: 'text', a number or NULL."""
+    s = [t for t in toks if t[0] not in SKIP]
+    if len(s) == 1 and s[0][0] == 'str':
+        return s[0][1][1:-1].replace("''", "'")
+    if len(s) == 1 and s[0][0] == 'word' and s[0][1].upper() == 'NULL':
+        return None
+    return render(s)
+
+def device_statement(sig):
+    """BACKUP DATABASE db TO DISK = path / RESTORE DATABASE db FROM DISK = path [WITH ...]
+    -> ('DEVICE', verb, database token, path token); names and paths may be @variables."""
+    words = [t[1].upper() for t in sig]
+    at = words.index('DISK')
+    return ('DEVICE', words[0], sig[2], sig[at + 2])
+
 def translate(sql, proc_params):
-    """T-SQL batch text -> list of MariaDB statements.
+    """T-SQL batch text -> list of MariaDB statements (tuples for what is run here).
 
     proc_params(db or None, name) gives [(parameter name, mode)] of a procedure.
     """
+    m = CREATE_PROC_RE.match(sql)
+    if m and re.search(r"\b(BACKUP|RESTORE)\s+DATABASE\b", m.group(3), re.I):
+        return [('KEEP', m.group(1).lower(), re.findall(r"@(\w+)", m.group(2)), m.group(3))]
+    m = DROP_IF_RE.match(sql)
+    if m:
+        KEPT.pop(m.group(1).lower(), None)
+        return ['DROP PROCEDURE IF EXISTS ' + quote_ident(m.group(1))]
     statements, cur = [], []
     for tok in tokenize(sql) + [('op', ';')]:
         if tok != ('op', ';'):
@@ -465,19 +497,21 @@ def translate(sql, proc_params):
         words = [t[1].upper() for t in sig]
         if not sig:
             pass
+        elif words[0] in ('EXEC', 'EXECUTE') and len(sig) > 1 and is_name(sig[1]) \
+                and name_of(read_chain(sig, 1)[0][-1]).lower() in KEPT:
+            rest = sig[read_chain(sig, 1)[1]:]
+            args = [literal_value(a) for a in split_args(rest)] if rest else []
+            statements.append(('RUN', name_of(read_chain(sig, 1)[0][-1]).lower(), args))
         elif words[0] in ('EXEC', 'EXECUTE') and len(sig) > 1 and is_name(sig[1]):
             statements.append(translate_exec(cur, proc_params))
+        elif words[0] in ('BACKUP', 'RESTORE') and words[1:2] == ['DATABASE'] and 'DISK' in words:
+            statements.append(device_statement(sig))
         elif words[0] == 'SET' and len(sig) > 2 and words[-1] in ('ON', 'OFF') and '=' not in words:
             pass                                # T-SQL session option (SET NOCOUNT ON ...): nothing to do
         else:
             statements.append(rewrite(cur))
         cur = []
     return statements
-
-def statement_hook(session, sql):
-    """Sees every translated statement before it runs.  Return the SQL to run, or
-    None when the statement was dealt with here (place for BACKUP/RESTORE later)."""
-    return sql
 
 # ---------------------------------------------------------------- sessions
 SPIDS = itertools.count(51)
@@ -574,9 +608,8 @@ class Session(socketserver.BaseRequestHandler):
 
     def run_sql(self, sql, token):
         """Run one MariaDB statement; every result set and count goes into the reply."""
-        sql = statement_hook(self, sql)
-        if sql is None:
-            return
+        if isinstance(sql, tuple):
+            return self.run_here(sql, token)
         if self.log_sql:
             log.info('[%d] %s', self.spid, sql)
         verb = sql.split(None, 1)[0].upper() if sql.strip() else ''
@@ -596,6 +629,57 @@ class Session(socketserver.BaseRequestHandler):
                     self.done(token)
                 if not cur.nextset():
                     break
+
+    # --- what MariaDB can't do: BACKUP / RESTORE DATABASE and procedures around them
+    def run_here(self, statement, token):
+        if statement[0] == 'KEEP':
+            KEPT[statement[1]] = statement[2:]
+        elif statement[0] == 'DEVICE':
+            verb, db, path = statement[1], self.device_value(statement[2]), self.device_value(statement[3])
+            path = re.sub(r'/+', '/', path.replace('\\', '/'))
+            self.backup(db, path) if verb == 'BACKUP' else self.restore(db, path)
+        else:                                       # RUN a kept procedure, statement by statement
+            params, body = KEPT[statement[1]]
+            values = dict(zip((p.lower() for p in params), statement[2]))
+            for line in body.splitlines():
+                if not line.strip() or line.strip().upper() in ('BEGIN', 'END') or line.strip().startswith('--'):
+                    continue
+                toks = [('raw', sql_literal(values[t[1][1:].lower()])) if t[0] == 'word' and t[1][1:].lower() in values
+                        else t for t in tokenize(line)]
+                for sql in translate(render(toks), self.proc_params):
+                    self.run_sql(sql, DONEINPROC)
+        self.done(token)
+
+    def device_value(self, tok):
+        if tok[0] == 'word' and tok[1].startswith('@'):
+            return str(self.db_exec('SELECT ' + tok[1], fetch=True)[0][0])
+        return tok[1][1:-1].replace("''", "'") if tok[0] == 'str' else name_of(tok)
+
+    def mariadb_command(self, program):
+        s = self.settings
+        return [program, '--socket=' + s['mariadb_unix_socket'], '--user=' + s['mariadb_user']] + \
+            (['--password=' + s['mariadb_password']] if s['mariadb_password'] else [])
+
+    def backup(self, db, path):
+        """The database as MariaDB's dump (its tables, rows and procedures) in the backup file."""
+        os.makedirs(os.path.dirname(path) or '.', exist_ok=True)
+        with open(path, 'wb') as f:
+            done = subprocess.run(self.mariadb_command('mariadb-dump') + ['--routines', '--single-transaction', db],
+                                  stdout=f, stderr=subprocess.PIPE)
+        if done.returncode:
+            raise ValueError(f"BACKUP DATABASE is terminating abnormally. {done.stderr.decode().strip()}")
+
+    def restore(self, db, path):
+        """The database replaced by the backup file's content (from backup() above)."""
+        if not os.path.isfile(path):
+            raise ValueError(f"Cannot open backup device '{path}'. Operating system error 2(The system cannot find "
+                             "the file specified.). RESTORE DATABASE is terminating abnormally.")
+        self.db_exec('DROP DATABASE IF EXISTS ' + quote_ident(db))
+        self.db_exec('CREATE DATABASE ' + quote_ident(db) + ' CHARACTER SET utf8mb4')
+        with open(path, 'rb') as f:
+            done = subprocess.run(self.mariadb_command('mariadb') + [db], stdin=f, stderr=subprocess.PIPE)
+        if done.returncode:
+            raise ValueError(f"RESTORE DATABASE is terminating abnormally. {done.stderr.decode().strip()}")
 
     def result_set(self, cur, token):
         cols = [column_type(f) for f in cur._result.fields]     # pymysql's field descriptors

@@ -109,7 +109,7 @@ Partial Public Class clsPollEquipment
                 ' pass the data to RunningHours.
                 If Not System.IO.File.Exists(strStartupPath + "\RUNNINGHOURS\" + myDataSet.Tables(0).Rows(0).Item("EquipmentMasterId").ToString + "_RUNNINGHOURS" + ".xml") Then
                     Dim StrStatus As String = String.Empty
-                    StrStatus = CreateIOStatusXml(myDataSet, IOStatusDataSet)
+                    StrStatus = CreateRunningHoursXml(myDataSet)
                     If Not StrStatus = String.Empty Then
                         UpdateSystemDiagnosis("RealTime", "RUNNING HOURS FILE CREATION ERROR " & DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss").ToString & "", myLocalDataRow("EquipmentMasterId").ToString)
                     End If

@@ -97,13 +97,13 @@ Partial Public Class clsPollEquipment
             ' ends the loop, and the folders after it keep their files.
             For i As Integer = 1 To 4
                 If i = 1 Then
-                    directoryName = Application.StartupPath & "\REALTIME\"
+                    directoryName = strStartupPath & "\REALTIME\"
                 ElseIf i = 2 Then
-                    directoryName = Application.StartupPath & "\IOSTATUS\"
+                    directoryName = strStartupPath & "\IOSTATUS\"
                 ElseIf i = 3 Then
-                    directoryName = Application.StartupPath & "\RUNNINGHOURS\"
+                    directoryName = strStartupPath & "\RUNNINGHOURS\"
                 ElseIf i = 4 Then
-                    directoryName = Application.StartupPath & "\SYSTEM_DIAGNOSIS\"
+                    directoryName = strStartupPath & "\SYSTEM_DIAGNOSIS\"
                 End If
 
                 ' Only files directly in each folder are removed. Subfolders and their contents

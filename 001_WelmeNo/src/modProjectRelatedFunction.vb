@@ -44,7 +44,7 @@ Module modProjectRelatedFunction
 
             ' CreateNoWindow takes effect only with UseShellExecute set to False. Failures,
             ' including a missing Restart.bat, are ignored, and the batch file is not waited for.
-            Dim info As ProcessStartInfo = New ProcessStartInfo(Application.StartupPath + "/Restart.bat")
+            Dim info As ProcessStartInfo = New ProcessStartInfo(strStartupPath + "/Restart.bat")
             info.CreateNoWindow = True
             info.WindowStyle = ProcessWindowStyle.Hidden
             info.UseShellExecute = False
@@ -543,16 +543,16 @@ Module modProjectRelatedFunction
             If intLogData = 0 Then
                 ' "MMM" month names follow the current culture, so file names differ between
                 ' machines with different culture settings.
-                If File.Exists(Application.StartupPath & "\LogFiles\LogFile-" & Now.ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini") Then
-                    objWriter = File.AppendText(Application.StartupPath & "\LogFiles\LogFile-" & Now.ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini")
+                If File.Exists(strStartupPath & "\LogFiles\LogFile-" & Now.ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini") Then
+                    objWriter = File.AppendText(strStartupPath & "\LogFiles\LogFile-" & Now.ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini")
                     objWriter.WriteLine("System Date Time : " & Now.ToString("yyyy-MM-dd HH:mm:ss") & vbTab & strMsg.ToUpper())
                 Else
-                    objWriter = File.CreateText(Application.StartupPath & "\LogFiles\LogFile-" & Now.ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini")
+                    objWriter = File.CreateText(strStartupPath & "\LogFiles\LogFile-" & Now.ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini")
                     objWriter.WriteLine("System Date Time : " & Now.ToString("yyyy-MM-dd HH:mm:ss") & vbTab & strMsg.ToUpper())
                 End If
 
-                If File.Exists(Application.StartupPath & "\LogFiles\LogFiles-" & Now.AddMonths(-1).ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini") Then
-                    File.Delete(Application.StartupPath & "\LogFiles\LogFiles-" & Now.AddMonths(-1).ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini")
+                If File.Exists(strStartupPath & "\LogFiles\LogFiles-" & Now.AddMonths(-1).ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini") Then
+                    File.Delete(strStartupPath & "\LogFiles\LogFiles-" & Now.AddMonths(-1).ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini")
                 End If
             End If
 
@@ -560,49 +560,49 @@ Module modProjectRelatedFunction
             ' files upper-case the message.
             If intLogData = 1 Then
                 If Not Directory.Exists(strStartupPath & "\LogFiles") Then Directory.CreateDirectory(strStartupPath & "\LogFiles")
-                If File.Exists(Application.StartupPath & "\LogFiles\LogFile-" & Now.ToString("dd-MM-yyyy") & "-" & strLogEquipmentId & ".ini") Then
-                    objWriter = File.AppendText(Application.StartupPath & "\LogFiles\LogFile-" & Now.ToString("dd-MM-yyyy") & "-" & strLogEquipmentId & ".ini")
+                If File.Exists(strStartupPath & "\LogFiles\LogFile-" & Now.ToString("dd-MM-yyyy") & "-" & strLogEquipmentId & ".ini") Then
+                    objWriter = File.AppendText(strStartupPath & "\LogFiles\LogFile-" & Now.ToString("dd-MM-yyyy") & "-" & strLogEquipmentId & ".ini")
                     objWriter.WriteLine(Now.ToString("yyyy-MM-dd HH:mm:ss") & vbTab & "|" & strMsg)
                 Else
-                    objWriter = File.CreateText(Application.StartupPath & "\LogFiles\LogFile-" & Now.ToString("dd-MM-yyyy") & "-" & strLogEquipmentId & ".ini")
+                    objWriter = File.CreateText(strStartupPath & "\LogFiles\LogFile-" & Now.ToString("dd-MM-yyyy") & "-" & strLogEquipmentId & ".ini")
                     objWriter.WriteLine(Now.ToString("yyyy-MM-dd HH:mm:ss") & vbTab & "|" & strMsg)
                     ' Only the file dated exactly seven days back is removed, and only when
                     ' today's file is first created. Files from days with no run seven days later
                     ' stay in place.
-                    If File.Exists(Application.StartupPath & "\LogFiles\LogFile-" & Now.AddDays(-7).ToString("dd-MM-yyyy") & "-" & strLogEquipmentId & ".ini") Then
-                        File.Delete(Application.StartupPath & "\LogFiles\LogFile-" & Now.AddDays(-7).ToString("dd-MM-yyyy") & "-" & strLogEquipmentId & ".ini")
+                    If File.Exists(strStartupPath & "\LogFiles\LogFile-" & Now.AddDays(-7).ToString("dd-MM-yyyy") & "-" & strLogEquipmentId & ".ini") Then
+                        File.Delete(strStartupPath & "\LogFiles\LogFile-" & Now.AddDays(-7).ToString("dd-MM-yyyy") & "-" & strLogEquipmentId & ".ini")
                     End If
                 End If
             End If
 
             If intLogData = 2 Then
-                If File.Exists(Application.StartupPath & "\Diagnosis-" & Now.ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini") Then
-                    objWriter = File.AppendText(Application.StartupPath & "\Diagnosis-" & Now.ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini")
+                If File.Exists(strStartupPath & "\Diagnosis-" & Now.ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini") Then
+                    objWriter = File.AppendText(strStartupPath & "\Diagnosis-" & Now.ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini")
                     objWriter.WriteLine("System Date Time : " & Now.ToString("yyyy-MM-dd HH:mm:ss") & vbTab & strMsg.ToUpper())
                 Else
-                    objWriter = File.CreateText(Application.StartupPath & "\Diagnosis-" & Now.ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini")
+                    objWriter = File.CreateText(strStartupPath & "\Diagnosis-" & Now.ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini")
                     objWriter.WriteLine("System Date Time : " & Now.ToString("yyyy-MM-dd HH:mm:ss") & vbTab & strMsg.ToUpper())
                 End If
 
                 ' Deleting the previous month's file on every write keeps at most the current
                 ' month's Diagnosis file.
-                If File.Exists(Application.StartupPath & "\Diagnosis-" & Now.AddMonths(-1).ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini") Then
-                    File.Delete(Application.StartupPath & "\Diagnosis-" & Now.AddMonths(-1).ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini")
+                If File.Exists(strStartupPath & "\Diagnosis-" & Now.AddMonths(-1).ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini") Then
+                    File.Delete(strStartupPath & "\Diagnosis-" & Now.AddMonths(-1).ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini")
                 End If
             End If
 
             If intLogData = 3 Then
-                If File.Exists(Application.StartupPath & "\CommFailure-" & Now.ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini") Then
-                    objWriter = File.AppendText(Application.StartupPath & "\CommFailure-" & Now.ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini")
+                If File.Exists(strStartupPath & "\CommFailure-" & Now.ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini") Then
+                    objWriter = File.AppendText(strStartupPath & "\CommFailure-" & Now.ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini")
                     objWriter.WriteLine("System Date Time : " & Now.ToString("yyyy-MM-dd HH:mm:ss") & vbTab & strMsg.ToUpper())
                 Else
-                    objWriter = File.CreateText(Application.StartupPath & "\CommFailure-" & Now.ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini")
+                    objWriter = File.CreateText(strStartupPath & "\CommFailure-" & Now.ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini")
                     objWriter.WriteLine("System Date Time : " & Now.ToString("yyyy-MM-dd HH:mm:ss") & vbTab & strMsg.ToUpper())
                 End If
 
                 ' Same rule: only the current month's CommFailure file is kept.
-                If File.Exists(Application.StartupPath & "\CommFailure-" & Now.AddMonths(-1).ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini") Then
-                    File.Delete(Application.StartupPath & "\CommFailure-" & Now.AddMonths(-1).ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini")
+                If File.Exists(strStartupPath & "\CommFailure-" & Now.AddMonths(-1).ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini") Then
+                    File.Delete(strStartupPath & "\CommFailure-" & Now.AddMonths(-1).ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini")
                 End If
             End If
 
@@ -657,7 +657,7 @@ Module modProjectRelatedFunction
             ElseIf intResolution = 4 Then
                 dblChValue = dblChValue / 10000
             End If
-            Return FormatNumber((dblChValue * intResolution).ToString, 1, TriState.True, TriState.False, TriState.False)
+            Return FormatNumber(dblChValue.ToString, 1, TriState.True, TriState.False, TriState.False)
         Catch ex As Exception
             WriteErrorLogFile(ex.ToString, "DisplayChannelValue")
         End Try
@@ -816,8 +816,8 @@ Module modProjectRelatedFunction
     Public Sub WriteErrorLogFile(ByVal strMsg As String, ByVal strSection As String)
         Dim objWriter As Xml.XmlWriter
         Try
-            If Not Directory.Exists(Application.StartupPath & "\ERRORLOG\") Then
-                Directory.CreateDirectory(Application.StartupPath & "\ERRORLOG\")
+            If Not Directory.Exists(strStartupPath & "\ERRORLOG\") Then
+                Directory.CreateDirectory(strStartupPath & "\ERRORLOG\")
             End If
 
             Dim docLogfile As XDocument
@@ -866,8 +866,8 @@ Module modProjectRelatedFunction
     Public Sub WriteLogFileStatus(ByVal strMsg As String, ByVal strSection As String)
         Dim objWriter As Xml.XmlWriter
         Try
-            If Not Directory.Exists(Application.StartupPath & "\LogFileStatus\") Then
-                Directory.CreateDirectory(Application.StartupPath & "\LogFileStatus\")
+            If Not Directory.Exists(strStartupPath & "\LogFileStatus\") Then
+                Directory.CreateDirectory(strStartupPath & "\LogFileStatus\")
             End If
 
             Dim docLogfile As XDocument
@@ -917,18 +917,18 @@ Module modProjectRelatedFunction
         Dim strErr As String = String.Empty
         Dim objWriter As Xml.XmlWriter
         Try
-            If Directory.Exists(Application.StartupPath & "\REALTIME\") Then
-                If File.Exists(Application.StartupPath & "\REALTIME\" & myDataSet.Tables(0).Rows(0).Item("EquipmentMasterId").ToString & "_RealTime.xml") = True Then
-                    File.Delete(Application.StartupPath & "\REALTIME\" & myDataSet.Tables(0).Rows(0).Item("EquipmentMasterId").ToString & "_RealTime.xml")
+            If Directory.Exists(strStartupPath & "\REALTIME\") Then
+                If File.Exists(strStartupPath & "\REALTIME\" & myDataSet.Tables(0).Rows(0).Item("EquipmentMasterId").ToString & "_RealTime.xml") = True Then
+                    File.Delete(strStartupPath & "\REALTIME\" & myDataSet.Tables(0).Rows(0).Item("EquipmentMasterId").ToString & "_RealTime.xml")
                 End If
             Else
-                Directory.CreateDirectory(Application.StartupPath & "\REALTIME\")
+                Directory.CreateDirectory(strStartupPath & "\REALTIME\")
             End If
             Dim settings As New XmlWriterSettings()
             settings.Indent = True
             ' The file path goes to the error log on every rebuild, not only on failure.
-            WriteErrorLogFile(Application.StartupPath & "\REALTIME\" & myDataSet.Tables(0).Rows(0).Item("EquipmentMasterId").ToString & "_RealTime.xml", "Real Time XML")
-            objWriter = Xml.XmlWriter.Create(Application.StartupPath & "\REALTIME\" & myDataSet.Tables(0).Rows(0).Item("EquipmentMasterId").ToString & "_RealTime.xml")
+            WriteErrorLogFile(strStartupPath & "\REALTIME\" & myDataSet.Tables(0).Rows(0).Item("EquipmentMasterId").ToString & "_RealTime.xml", "Real Time XML")
+            objWriter = Xml.XmlWriter.Create(strStartupPath & "\REALTIME\" & myDataSet.Tables(0).Rows(0).Item("EquipmentMasterId").ToString & "_RealTime.xml")
             With objWriter
                 .WriteStartDocument(True)
                 .WriteStartElement("RealTime")
@@ -1001,8 +1001,8 @@ Module modProjectRelatedFunction
     Public Function CreateDataLogXml(ByVal myDataSet As DataSet)
         Dim settings As New Xml.XmlWriterSettings()
         Try
-            If Not Directory.Exists(Application.StartupPath & "\DATALOG\") Then
-                Directory.CreateDirectory(Application.StartupPath & "\DATALOG\")
+            If Not Directory.Exists(strStartupPath & "\DATALOG\") Then
+                Directory.CreateDirectory(strStartupPath & "\DATALOG\")
             End If
 
         Catch ex As Exception
@@ -1013,8 +1013,8 @@ Module modProjectRelatedFunction
 
     Public Function CreateAlarmLogXml(ByVal myDataSet As DataSet)
         Try
-            If Not Directory.Exists(Application.StartupPath & "\ALARMLOG\") Then
-                Directory.CreateDirectory(Application.StartupPath & "\ALARMLOG\")
+            If Not Directory.Exists(strStartupPath & "\ALARMLOG\") Then
+                Directory.CreateDirectory(strStartupPath & "\ALARMLOG\")
             End If
 
         Catch ex As Exception
@@ -1031,17 +1031,17 @@ Module modProjectRelatedFunction
         Dim strErr As String = String.Empty
         Dim objWriter As Xml.XmlWriter
         Try
-            If Directory.Exists(Application.StartupPath & "\IOSTATUS\") Then
-                If File.Exists(Application.StartupPath & "\IOSTATUS\" & myDataSet.Tables(0).Rows(0).Item("EquipmentMasterId").ToString & "_IOStatus.xml") = True Then
-                    File.Delete(Application.StartupPath & "\IOSTATUS\" & myDataSet.Tables(0).Rows(0).Item("EquipmentMasterId").ToString & "_IOStatus.xml")
+            If Directory.Exists(strStartupPath & "\IOSTATUS\") Then
+                If File.Exists(strStartupPath & "\IOSTATUS\" & myDataSet.Tables(0).Rows(0).Item("EquipmentMasterId").ToString & "_IOStatus.xml") = True Then
+                    File.Delete(strStartupPath & "\IOSTATUS\" & myDataSet.Tables(0).Rows(0).Item("EquipmentMasterId").ToString & "_IOStatus.xml")
                 End If
             Else
-                Directory.CreateDirectory(Application.StartupPath & "\IOSTATUS\")
+                Directory.CreateDirectory(strStartupPath & "\IOSTATUS\")
             End If
 
             Dim settings As New Xml.XmlWriterSettings()
             settings.Indent = True
-            objWriter = Xml.XmlWriter.Create(Application.StartupPath & "\IOSTATUS\" & myDataSet.Tables(0).Rows(0).Item("EquipmentMasterId").ToString & "_IOStatus.xml")
+            objWriter = Xml.XmlWriter.Create(strStartupPath & "\IOSTATUS\" & myDataSet.Tables(0).Rows(0).Item("EquipmentMasterId").ToString & "_IOStatus.xml")
             With objWriter
                 .WriteStartDocument(True)
                 .WriteStartElement("IOStatus")
@@ -1077,18 +1077,18 @@ Module modProjectRelatedFunction
         Dim objWriter As Xml.XmlWriter
         Dim i As Integer = Nothing
         Try
-            If Directory.Exists(Application.StartupPath & "\RUNNINGHOURS\") Then
-                If File.Exists(Application.StartupPath & "\RUNNINGHOURS\" & myDataSet.Tables(0).Rows(0).Item("EquipmentMasterId").ToString & "_RUNNINGHOURS.xml") = True Then
-                    File.Delete(Application.StartupPath & "\RUNNINGHOURS\" & myDataSet.Tables(0).Rows(0).Item("EquipmentMasterId").ToString & "_RUNNINGHOURS.xml")
+            If Directory.Exists(strStartupPath & "\RUNNINGHOURS\") Then
+                If File.Exists(strStartupPath & "\RUNNINGHOURS\" & myDataSet.Tables(0).Rows(0).Item("EquipmentMasterId").ToString & "_RUNNINGHOURS.xml") = True Then
+                    File.Delete(strStartupPath & "\RUNNINGHOURS\" & myDataSet.Tables(0).Rows(0).Item("EquipmentMasterId").ToString & "_RUNNINGHOURS.xml")
                 End If
             Else
-                Directory.CreateDirectory(Application.StartupPath & "\RUNNINGHOURS\")
+                Directory.CreateDirectory(strStartupPath & "\RUNNINGHOURS\")
             End If
 
 
             Dim settings As New Xml.XmlWriterSettings()
             settings.Indent = True
-            objWriter = Xml.XmlWriter.Create(Application.StartupPath & "\RUNNINGHOURS\" & myDataSet.Tables(0).Rows(0).Item("EquipmentMasterId").ToString & "_RUNNINGHOURS.xml")
+            objWriter = Xml.XmlWriter.Create(strStartupPath & "\RUNNINGHOURS\" & myDataSet.Tables(0).Rows(0).Item("EquipmentMasterId").ToString & "_RUNNINGHOURS.xml")
             With objWriter
                 .WriteStartDocument(True)
                 .WriteStartElement("RunningHours")
@@ -1179,10 +1179,10 @@ Module modProjectRelatedFunction
         Try
             ' A new file gets empty SoftKey and ActivationKey elements so that ReadXml below
             ' infers both columns.
-            If Not File.Exists(Application.StartupPath & "\Activation.xml") Then
+            If Not File.Exists(strStartupPath & "\Activation.xml") Then
                 Dim settings As New Xml.XmlWriterSettings()
                 settings.Indent = True
-                objWriter = Xml.XmlWriter.Create(Application.StartupPath & "\Activation.xml")
+                objWriter = Xml.XmlWriter.Create(strStartupPath & "\Activation.xml")
                 With objWriter
                     .WriteStartDocument(True)
                     .WriteStartElement("Activation")
@@ -1199,7 +1199,7 @@ Module modProjectRelatedFunction
             End If
 
             ActivationXmlDataSet = New DataSet
-            ActivationXmlDataSet.ReadXml(Application.StartupPath & "\Activation.xml")
+            ActivationXmlDataSet.ReadXml(strStartupPath & "\Activation.xml")
 
             ' ReadXml treats the root Activation element as the table because its children are
             ' simple elements, so Tables(0).Rows(0) is the single record. After WriteXml adds a
@@ -1210,7 +1210,7 @@ Module modProjectRelatedFunction
                 ' next call onward.
                 strSoftKey = Security.FingerPrint.Value.ToString
                 ActivationXmlDataSet.Tables(0).Rows(0).Item("SoftKey") = clsCryptography.Encrypt(strSoftKey)
-                ActivationXmlDataSet.WriteXml(Application.StartupPath + "\Activation.xml")
+                ActivationXmlDataSet.WriteXml(strStartupPath + "\Activation.xml")
             Else
 
 
@@ -1232,7 +1232,7 @@ Module modProjectRelatedFunction
                         ActivationStatusDataSet = GetActivationKeyDeatils(strCompanyId, "1")
                         If Not ActivationStatusDataSet Is Nothing Then
                             If GetActivationKeyDeatils(strCompanyId, "1").Tables(0).Rows(0).Item("ActivationKey") = "1" Then
-                                ActivationXmlDataSet.WriteXml(Application.StartupPath & "\Activation.xml")
+                                ActivationXmlDataSet.WriteXml(strStartupPath & "\Activation.xml")
                             End If
                         End If
                     Else
@@ -1292,21 +1292,21 @@ Module modProjectRelatedFunction
         Dim xmlDocSystemDiagnosis As XmlDocument
         Dim myDataSet As DataSet = Nothing
         Try
-            If File.Exists(Application.StartupPath & "\SYSTEM_DIAGNOSIS\" & "SystemDiagnosis_" & strCompanyId & ".xml") = True Then
+            If File.Exists(strStartupPath & "\SYSTEM_DIAGNOSIS\" & "SystemDiagnosis_" & strCompanyId & ".xml") = True Then
                 myDataSet = New DataSet
-                myDataSet.ReadXml(Application.StartupPath & "\SYSTEM_DIAGNOSIS\" & "SystemDiagnosis_" & strCompanyId & ".xml")
+                myDataSet.ReadXml(strStartupPath & "\SYSTEM_DIAGNOSIS\" & "SystemDiagnosis_" & strCompanyId & ".xml")
                 For i = 0 To myDataSet.Tables(0).Rows.Count - 1
                     Try
                         If myDataSet.Tables(0).Rows(i).Item("EquipmentMasterId") = strEquipmentMasterId Then
 
                             For j = 0 To myDataSet.Tables(0).Columns.Count - 1
                                 Try
-                                    If myDataSet.Tables(0).Columns(j).ColumnName = TagName Then
+                                    If String.Equals(myDataSet.Tables(0).Columns(j).ColumnName, TagName, StringComparison.OrdinalIgnoreCase) Then
 
                                         myDataSet.Tables(0).Rows(i).Item(TagName) = Value
                                         ' The whole file is rewritten inside the loop, once for
                                         ' each matching row.
-                                        myDataSet.WriteXml(Application.StartupPath & "\SYSTEM_DIAGNOSIS\" & "SystemDiagnosis_" & strCompanyId & ".xml")
+                                        myDataSet.WriteXml(strStartupPath & "\SYSTEM_DIAGNOSIS\" & "SystemDiagnosis_" & strCompanyId & ".xml")
 
                                     End If
                                 Catch ex As Exception
@@ -1337,9 +1337,9 @@ Module modProjectRelatedFunction
         Dim xmlDocSystemDiagnosis As XmlDocument
         Dim myDataSet As DataSet = Nothing
         Try
-            If File.Exists(Application.StartupPath & "\EquipmentWrite\" & "EquipmentWrite.xml") = True Then
+            If File.Exists(strStartupPath & "\EquipmentWrite\" & "EquipmentWrite.xml") = True Then
                 myDataSet = New DataSet
-                myDataSet.ReadXml(Application.StartupPath & "\EquipmentWrite\" & "EquipmentWrite.xml")
+                myDataSet.ReadXml(strStartupPath & "\EquipmentWrite\" & "EquipmentWrite.xml")
                 For i = 0 To myDataSet.Tables(0).Rows.Count - 1
                     Try
                         If myDataSet.Tables(0).Rows(i).Item("EquipmentMasterId") = strEquipmentMasterId Then
@@ -1350,7 +1350,7 @@ Module modProjectRelatedFunction
 
                                         myDataSet.Tables(0).Rows(i).Item(TagName) = Value
 
-                                        myDataSet.WriteXml(Application.StartupPath & "\EquipmentWrite\" & "EquipmentWrite.xml")
+                                        myDataSet.WriteXml(strStartupPath & "\EquipmentWrite\" & "EquipmentWrite.xml")
                                     End If
                                 Catch ex As Exception
 
@@ -1385,13 +1385,13 @@ Module modProjectRelatedFunction
         Dim settings As New Xml.XmlWriterSettings
         Dim objWriter As Xml.XmlWriter
         Try
-            If Not Directory.Exists(Application.StartupPath & "\ParameterValue\") Then
-                Directory.CreateDirectory(Application.StartupPath & "\ParameterValue\")
+            If Not Directory.Exists(strStartupPath & "\ParameterValue\") Then
+                Directory.CreateDirectory(strStartupPath & "\ParameterValue\")
             End If
 
-            If Not File.Exists(Application.StartupPath & "\ParameterValue\" & "ParameterValue.xml") Then
+            If Not File.Exists(strStartupPath & "\ParameterValue\" & "ParameterValue.xml") Then
                 settings.Indent = True
-                objWriter = Xml.XmlWriter.Create(Application.StartupPath & "\ParameterValue\" & "ParameterValue.xml")
+                objWriter = Xml.XmlWriter.Create(strStartupPath & "\ParameterValue\" & "ParameterValue.xml")
                 With objWriter
                     .WriteStartDocument(True)
                     .WriteStartElement("ParameterValue")
@@ -1406,7 +1406,7 @@ Module modProjectRelatedFunction
                 End With
             Else
                 xmlDoc = New XmlDocument
-                xmlDoc.Load(Application.StartupPath & "\ParameterValue\" & "ParameterValue.xml")
+                xmlDoc.Load(strStartupPath & "\ParameterValue\" & "ParameterValue.xml")
 
                 Xmlnode = xmlDoc.CreateNode(XmlNodeType.Element, "ParameterValue", Nothing)
 
@@ -1423,7 +1423,7 @@ Module modProjectRelatedFunction
                 Xmlnode.AppendChild(Xmlnode3)
 
                 xmlDoc.DocumentElement.AppendChild(Xmlnode)
-                xmlDoc.Save(Application.StartupPath & "\ParameterValue\" & "ParameterValue.xml")
+                xmlDoc.Save(strStartupPath & "\ParameterValue\" & "ParameterValue.xml")
             End If
         Catch ex As Exception
         End Try
@@ -1450,15 +1450,15 @@ Module modProjectRelatedFunction
         Dim settings As New Xml.XmlWriterSettings
         Dim objWriter As Xml.XmlWriter
         Try
-            If Not Directory.Exists(Application.StartupPath & "\SYSTEM_DIAGNOSIS\") Then
-                Directory.CreateDirectory(Application.StartupPath & "\SYSTEM_DIAGNOSIS\")
+            If Not Directory.Exists(strStartupPath & "\SYSTEM_DIAGNOSIS\") Then
+                Directory.CreateDirectory(strStartupPath & "\SYSTEM_DIAGNOSIS\")
             End If
 
             ' A new file is seeded with this equipment's record, so the select below finds it and
             ' nothing is appended.
-            If Not File.Exists(Application.StartupPath & "\SYSTEM_DIAGNOSIS\" & "SystemDiagnosis_" & strCompanyId & ".xml") Then
+            If Not File.Exists(strStartupPath & "\SYSTEM_DIAGNOSIS\" & "SystemDiagnosis_" & strCompanyId & ".xml") Then
                 settings.Indent = True
-                objWriter = Xml.XmlWriter.Create(Application.StartupPath & "\SYSTEM_DIAGNOSIS\" & "SystemDiagnosis_" & strCompanyId & ".xml")
+                objWriter = Xml.XmlWriter.Create(strStartupPath & "\SYSTEM_DIAGNOSIS\" & "SystemDiagnosis_" & strCompanyId & ".xml")
                 With objWriter
                     .WriteStartDocument(True)
                     .WriteStartElement("EquipmentStatus")
@@ -1494,7 +1494,7 @@ Module modProjectRelatedFunction
             End If
 
             Dim myDataSet As New DataSet
-            myDataSet.ReadXml(Application.StartupPath & "\SYSTEM_DIAGNOSIS\" & "SystemDiagnosis_" & strCompanyId & ".xml")
+            myDataSet.ReadXml(strStartupPath & "\SYSTEM_DIAGNOSIS\" & "SystemDiagnosis_" & strCompanyId & ".xml")
             ' The id goes into the filter unquoted, so it must be numeric for the expression to
             ' parse.
             Dim myDataRows As DataRow() = myDataSet.Tables(0).Select("EquipmentMasterId=" & myLocalDataRow.Item("EquipmentMasterId"))
@@ -1503,7 +1503,7 @@ Module modProjectRelatedFunction
             ' the file.
             If myDataRows.Length = 0 Then
                 xmlDoc = New XmlDocument
-                xmlDoc.Load(Application.StartupPath & "\SYSTEM_DIAGNOSIS\" & "SystemDiagnosis_" & strCompanyId & ".xml")
+                xmlDoc.Load(strStartupPath & "\SYSTEM_DIAGNOSIS\" & "SystemDiagnosis_" & strCompanyId & ".xml")
                 Xmlnode = xmlDoc.CreateNode(XmlNodeType.Element, "EquipmentStatus", Nothing)
                 Xmlnode1 = xmlDoc.CreateElement("EquipmentMasterId")
                 Xmlnode1.InnerText = myLocalDataRow.Item("EquipmentMasterId")
@@ -1534,7 +1534,7 @@ Module modProjectRelatedFunction
                 Xmlnode.AppendChild(Xmlnode11)
 
                 xmlDoc.DocumentElement.AppendChild(Xmlnode)
-                xmlDoc.Save(Application.StartupPath & "\SYSTEM_DIAGNOSIS\" & "SystemDiagnosis_" & strCompanyId & ".xml")
+                xmlDoc.Save(strStartupPath & "\SYSTEM_DIAGNOSIS\" & "SystemDiagnosis_" & strCompanyId & ".xml")
             End If
 
         Catch ex As Exception

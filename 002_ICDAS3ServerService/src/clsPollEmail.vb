@@ -18,6 +18,8 @@ Public Class clsPollEmail
     Dim mainhtml As String = String.Empty
     Dim strCompanyId As String = String.Empty
     Dim strEquipmentId As String = String.Empty
+    ' The day the archive reminders were last queued: they go out once a day.
+    Dim dtArchiveReminderDay As Date
 #End Region
 
 #Region " Functions/Subroutines "
@@ -393,6 +395,7 @@ Public Class clsPollEmail
     Public Sub AutoArchiveEmailGenerate()
         Dim dr As SqlDataReader = Nothing
         Dim cn As SqlConnection = Nothing
+        If dtArchiveReminderDay = Date.Today Then Exit Sub
 
 
 
@@ -443,6 +446,7 @@ Public Class clsPollEmail
 
             End While
             dr.Close()
+            dtArchiveReminderDay = Date.Today
         Catch ex As Exception
             WriteErrorLogFile(ex.Message, "AutoArchiveEmailGenerate")
         Finally

@@ -61,7 +61,6 @@ Public Class clsPollEquipmentWrite
                                         .Verb = "runas"
                                     End With
                                     procExecuting = Process.Start(procStartInfo)
-                                    procExecuting = Process.Start(procStartInfo)
                                 End If
                             Catch ex As Exception
                                 WriteErrorLogFile(ex.Message, "MyDataSet")
@@ -132,7 +131,6 @@ Public Class clsPollEquipmentWrite
                                     .Verb = "runas"
                                 End With
                                 procExecuting = Process.Start(procStartInfo)
-                                procExecuting = Process.Start(procStartInfo)
                             Next
                         End If
                     End If
@@ -197,7 +195,7 @@ L1:             Threading.Thread.Sleep(New TimeSpan(0, 1, 0))
                 ' Each restore step below records its own status for the same row. An exception in
                 ' one step is caught there and does not stop the next step.
                 Try
-                    CloseAllOpenConnection(strDBName & "_History")
+                    CloseAllOpenConnection(strDBName)
                     bolResult = UpdateTableQuery("Execute [dbo].[Restore] '" & strDBName & "','" & strStartupPath + "\DB\BlankDB\" & strDBName & ".bak',0,''", strType)
                     If bolResult Then
                         UpdateEquipmentXML(dr("EquipmentMasterId"), strType, "DONE", "ICDAS_3_0 RESTORE DATABASE SUCCESSFULL")

@@ -110,9 +110,9 @@ Module modDeclaration
         Try
             ' SQL Query to insert/update the record.
             Select Case strServiceStep
-                ' Steps DRDB and DRHD run against the master database; every other step code uses
+                ' Steps DRBD and DRHD run against the master database; every other step code uses
                 ' the main database.
-                Case "DRDB", "DRHD"
+                Case "DRBD", "DRHD"
                     sqlConnection = New SqlClient.SqlConnection(strMasterConnectionString)
                 Case Else
                     sqlConnection = New SqlClient.SqlConnection(strConnectionString)
