@@ -7,6 +7,7 @@ dotnet build ICDAS.slnx
 export ICDAS_DB_RUN=${ICDAS_DB_RUN:-$(mktemp -d /tmp/icdas-test-db.XXXXXX)}
 trap 'bash stubs/db.sh stop' EXIT
 bash stubs/db.sh start
+make -s -C stubs/ptymodem
 export MONO_IOMAP=all
-mono "${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe" \
+LD_PRELOAD=$PWD/stubs/ptymodem/ptymodem.so mono "${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe" \
     */tests/bin/Debug/*.Tests.dll -noshadow

@@ -1,0 +1,110 @@
+Imports System.Data.SqlClient
+Imports System.Reflection
+Imports System.Threading
+Imports ICDAS3ServerService
+
+''' <summary>
+''' The server service's jobs against the database and the stand-ins the test starts: an SMTP
+''' server (Debian's aiosmtpd), the GSM modem (stubs/gsm_modem.py; SerialPort reaches its
+''' pseudo-terminal through stubs/ptymodem, which the test command preloads).
+''' </summary>
+Public Class ServerJobTests
+    Private Shared ReadOnly strRoot As String = FindRoot()
+
+    Private Shared Function FindRoot() As String
+        Dim strFolder As String = AppDomain.CurrentDomain.BaseDirectory
+        Do Until Directory.Exists(Path.Combine(strFolder, "stubs"))
+            strFolder = Path.GetDirectoryName(strFolder.TrimEnd("/"c))
+        Loop
+        Return strFolder
+    End Function
+
+    ''' <summary>Starts a program and waits until the file it makes appears.</summary>
+    Private Shared Function Start(ByVal strArguments As String, ByVal strReadyFile As String) As Process
+        Dim objProcess As Process = Process.Start(New ProcessStartInfo("/usr/bin/python3", strArguments) With {.UseShellExecute = False})
+        Dim deadline As Date = Now.AddSeconds(20)
+        Do Until File.Exists(strReadyFile) OrElse Directory.Exists(strReadyFile) OrElse Now > deadline
+            Thread.Sleep(100)
+        Loop
+        Return objProcess
+    End Function
+
+    Private Shared Sub Execute(ByVal strSql As String, ByVal ParamArray parameters() As SqlParameter)
+        Using conn As New SqlConnection(strConnectionString)
+            conn.Open()
+            Dim cmd As New SqlCommand(strSql, conn)
+            cmd.Parameters.AddRange(parameters)
+            cmd.ExecuteNonQuery()
+        End Using
+    End Sub
+
+    Private Shared Function EmailRow(ByVal strSubject As String) As DataRow
+        Return GetDATATable("Select * From EmailLog").Select("EmailSubject='" & strSubject & "'").Single()
+    End Function
+
+    Private Shared Sub SendQueuedEmail(ByVal intPort As Integer, ByVal strSubject As String)
+        Execute("UPDATE App_ApplicationSetup SET SMTPAddress = @Address, SMTPEmailPort = @Port, SMTPAuthentication = 1, SMTPEmailSSL = 1",
+                New SqlParameter("@Address", "127.0.0.1"), New SqlParameter("@Port", intPort))
+        Call New Service1().CheckApplicationSetup()
+        UpdateTableQuery("Execute EmailLog_ManageTestMail 0,'" & TranslateDateTime(Now) & "','icdas@example.org','operator@example.org','<b>reading</b>',0,'" & strSubject & "'", "TEST")
+        GetType(clsPollEmail).GetMethod("SendEmail", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(New clsPollEmail, Nothing)
+    End Sub
+
+    <Fact>
+    Public Sub SendEmail_DeliversQueuedMailToTheSmtpServer_AndMarksItSent()
+        Dim strMail As String = Path.Combine(Path.GetTempPath(), "icdas-test-mail-" & Guid.NewGuid().ToString("N"))
+        Dim smtp As Process = Start("-m aiosmtpd -n -l 127.0.0.1:2526 -c aiosmtpd.handlers.Mailbox " & strMail, strMail)
+        Try
+            Thread.Sleep(500)
+            Dim strSubject As String = "mail " & Guid.NewGuid().ToString("N")
+            SendQueuedEmail(2526, strSubject)
+            Assert.Equal(1, CInt(EmailRow(strSubject)("EmailStatus")))
+            Dim strDelivered As String = String.Join("", Directory.GetFiles(Path.Combine(strMail, "new")).Select(Function(f) File.ReadAllText(f)))
+            Assert.Contains(strSubject, strDelivered)
+            Assert.Contains("operator@example.org", strDelivered)
+        Finally
+            smtp.Kill()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SendEmail_MarksAMailThatCanNotBeSentFailed_WithTheError()
+        Dim strSubject As String = "unsent " & Guid.NewGuid().ToString("N")
+        SendQueuedEmail(2599, strSubject)
+        Dim row As DataRow = EmailRow(strSubject)
+        Assert.Equal(2, CInt(row("EmailStatus")))
+        Assert.NotEqual("", row("EmailErrorDesc").ToString())
+    End Sub
+
+    <Fact>
+    Public Sub SmsWorker_SendsAQueuedSmsThroughTheModem_AndMarksItSent()
+        Dim strStore As String = Path.Combine(Path.GetTempPath(), "icdas-test-sms-" & Guid.NewGuid().ToString("N") & ".jsonl")
+        Dim strLink As String = Path.Combine(Directory.GetCurrentDirectory(), "COM7")
+        File.Delete(strLink)
+        Dim modem As Process = Start(Path.Combine(strRoot, "stubs", "gsm_modem.py") & " --link " & strLink & " --store " & strStore, strLink)
+        Try
+            strCommunicationPort = "7"
+            intBaudRate = 9600
+            intDataBits = 8
+            Dim strText As String = "sms " & Guid.NewGuid().ToString("N").Substring(0, 8)
+            UpdateTableQuery("Execute SMSLog_ManageTestSMS 0,'" & TranslateDateTime(Now) & "','SYSTEM','12345','" & strText & "',0", "TEST")
+            GetType(clsPollSMS).GetMethod("Opt_SendSMS", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(New clsPollSMS, Nothing)
+            Assert.Contains(strText, File.ReadAllText(strStore))
+            Assert.Equal(1, CInt(GetDATATable("Select * From SMSLog").Select("SMSMessage='" & strText & "'").Single()("SMSStatus")))
+        Finally
+            modem.Kill()
+            File.Delete(strLink)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DBBackup_BacksTheMainAndArchiveDatabasesUpIntoTheBackupFolder()
+        Dim strFolder As String = Path.Combine(Path.GetTempPath(), "icdas-test-backup-" & Guid.NewGuid().ToString("N"))
+        Execute("UPDATE App_ApplicationSetup SET BackupLocalPath = @Folder", New SqlParameter("@Folder", strFolder))
+        Dim backup As Process = Process.Start(New ProcessStartInfo("mono", Path.Combine(strRoot, "002_ICDAS3ServerService", "src", "bin", "Debug", "DBBackup.exe") & " A") With {.UseShellExecute = False})
+        backup.WaitForExit()
+        Assert.Equal(0, backup.ExitCode)
+        Assert.Contains("CREATE TABLE `emaillog`", File.ReadAllText(Path.Combine(strFolder, strDBName & "_" & Now.ToString("dd-MM-yyyy") & ".bak")), StringComparison.OrdinalIgnoreCase)
+        Assert.True(File.Exists(Path.Combine(strFolder, strDBName_Archive & "_" & Now.ToString("dd-MM-yyyy") & ".bak")))
+    End Sub
+End Class
