@@ -238,6 +238,11 @@ class Reader:
                 self.take(5)                              # collation
         elif c == DATETIME2N:
             t.scale = self.u8()
+        elif c == 0xF1:                                   # XML (SqlDbType.Xml): UTF-16 text
+            if self.u8():                                 # schema present: database, owner, collection
+                self.b_varchar(), self.b_varchar(), self.take(2 * self.u16())
+            raw = self.plp()
+            return t, None if raw is None else raw.decode('utf-16-le').lstrip('\ufeff')
         elif c != DATEN:
             raise ValueError(f'parameter type 0x{c:02X} is not supported by the stand-in')
         if c in USHORT_LEN:

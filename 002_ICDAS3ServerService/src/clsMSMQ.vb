@@ -183,7 +183,8 @@ Public Class clsMSMQ
                             System.IO.Directory.CreateDirectory(strStartupPath & "\XMLDATA\" & strQueueName)
                         End If
 
-                        Dim strFilePath As String = GetPathInFolder(strStartupPath & "\XMLDATA\" & strQueueName, MSMQMessage.Label)
+                        ' Stored as the site reads it: <id>_REALTIME.xml, <id>_IOSTATUS.xml, <id>_RUNNINGHOURS.xml.
+                        Dim strFilePath As String = GetPathInFolder(strStartupPath & "\XMLDATA\" & strQueueName, Path.GetFileNameWithoutExtension(MSMQMessage.Label).ToUpper() & Path.GetExtension(MSMQMessage.Label))
                         oDoc.Save(strFilePath)
                         If strQueueName.Contains("REALTIME") Then
                             UpdateSystemDiagnosisXml(strStepParameter22, "MSMQ REALTIME DUMPING SUCCESSFUL")

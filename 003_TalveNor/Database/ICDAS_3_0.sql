@@ -20,7 +20,12 @@ CREATE TABLE IF NOT EXISTS App_Company (
   MobileUserName VARCHAR(1000) NOT NULL DEFAULT '',
   MobileNo VARCHAR(1000) NOT NULL DEFAULT '',
   ArchiveEmailReminderDate DATETIME NULL,
-  RecordStatus TINYINT NOT NULL DEFAULT 0
+  RecordStatus TINYINT NOT NULL DEFAULT 0,
+  -- The local service's machine key, the activation key given for it, and the last check's
+  -- result (Company_Activation, Company_Activation_Update in ICDAS_3_0_Service.sql).
+  SoftKey VARCHAR(200) NOT NULL DEFAULT '',
+  ActivationKey VARCHAR(200) NOT NULL DEFAULT '',
+  ActivationStatus TINYINT NOT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS App_ApplicationSetup (
@@ -59,7 +64,8 @@ CREATE TABLE IF NOT EXISTS App_ApplicationSetup (
   LoginType TINYINT NOT NULL DEFAULT 0,
   DomainInformation VARCHAR(100) NOT NULL DEFAULT '',
   SynchRTCTime DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
-  BioSynchRTCTime DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
+  BioSynchRTCTime DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  ApplicationVersion VARCHAR(20) NOT NULL DEFAULT '3.0'
 );
 
 CREATE TABLE IF NOT EXISTS App_Users_Login_Temp (
@@ -87,7 +93,19 @@ CREATE TABLE IF NOT EXISTS EquipmentMaster (
   CompanyCode VARCHAR(20) NOT NULL DEFAULT '',
   DoorAccessType VARCHAR(5) NOT NULL DEFAULT '',
   BiometricIPAddress VARCHAR(50) NOT NULL DEFAULT '',
-  EquipmentStatus TINYINT NOT NULL DEFAULT 0
+  EquipmentStatus TINYINT NOT NULL DEFAULT 0,
+  -- What the local service reads (EquipmentMaster_List_Service) and stores (the web service's
+  -- EquipmentStatusXML: 1 offline; EquipmentMaster_Update_Service).
+  EquipmentOnlineStatus TINYINT NOT NULL DEFAULT 0,
+  ActiveChannel INT NOT NULL DEFAULT 0,
+  EquipmentAccessUserName VARCHAR(1000) NOT NULL DEFAULT '',
+  EquipmentAccessUserCode VARCHAR(1000) NOT NULL DEFAULT '',
+  TempratureSetValue DECIMAL(10,2) NULL, TempratureLowerLimit DECIMAL(10,2) NULL,
+  TempratureUpperLimit DECIMAL(10,2) NULL, TempratureLowerLowerLimit DECIMAL(10,2) NULL,
+  TempratureUpperUpperLimit DECIMAL(10,2) NULL,
+  HumiditySetValue DECIMAL(10,2) NULL, HumidityLowerLimit DECIMAL(10,2) NULL,
+  HumidityUpperLimit DECIMAL(10,2) NULL, HumidityLowerLowerLimit DECIMAL(10,2) NULL,
+  HumidityUpperUpperLimit DECIMAL(10,2) NULL
 );
 
 CREATE TABLE IF NOT EXISTS EquipmentMasterWrite (
@@ -123,7 +141,9 @@ CREATE TABLE IF NOT EXISTS AlarmCodeLookUp (
   AlarmCodeLookUpId BIGINT AUTO_INCREMENT PRIMARY KEY,
   EquipmentType VARCHAR(10) NOT NULL DEFAULT '',
   AlarmCode VARCHAR(20) NOT NULL DEFAULT '',
-  AlarmDescription VARCHAR(250) NOT NULL DEFAULT ''
+  AlarmDescription VARCHAR(250) NOT NULL DEFAULT '',
+  ParameterNo VARCHAR(20) NOT NULL DEFAULT '',
+  AlarmType VARCHAR(5) NOT NULL DEFAULT ''
 );
 
 CREATE TABLE IF NOT EXISTS EquipmentAlarmConfig (
@@ -252,7 +272,7 @@ CREATE PROCEDURE ApplicationSetup_TestSMSTime_Update()
   UPDATE App_ApplicationSetup SET TestSMSTime = TodayAt(TestSMSTime)$$
 
 -- A log-in is refused (ReturnId 1) while the user's last session is younger than SessionTime
--- minutes; otherwise it is recorded. A log-out, or a call with SessionTime 0 (the server
+-- minutes; otherwise it is recorded, for an active user (App_UserMaster). A log-out, or a call with SessionTime 0 (the server
 -- service's clean-up of sessions older than six hours), removes the user's session.
 DROP PROCEDURE IF EXISTS App_Users_Login_Temp_List$$
 CREATE PROCEDURE App_Users_Login_Temp_List(LoginName VARCHAR(100), strLoginName VARCHAR(100), LogType VARCHAR(100),
@@ -263,7 +283,7 @@ BEGIN
     IF EXISTS (SELECT 1 FROM App_Users_Login_Temp t WHERE t.LoginName = LoginName
                AND TIMESTAMPDIFF(MINUTE, t.LoginDateTime, NOW()) < SessionTime) THEN
       SET ReturnId = 1, ReturnMessage = 'SESSION ACTIVE';
-    ELSE
+    ELSEIF EXISTS (SELECT 1 FROM App_UserMaster u WHERE u.LoginName = LoginName AND u.RecordStatus = 0) THEN
       DELETE FROM App_Users_Login_Temp WHERE App_Users_Login_Temp.LoginName = LoginName;
       INSERT INTO App_Users_Login_Temp (LoginName, LoginDateTime) VALUES (LoginName, NOW());
     END IF;

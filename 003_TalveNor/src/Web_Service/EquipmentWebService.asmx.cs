@@ -161,28 +161,28 @@ namespace TalveNor.Web_Service
             CALVIVIO_DataLayer objDAL = new CALVIVIO_DataLayer();
             try
             {
-                string strBaseDir = Server.MapPath(@"..\..\XMLDATA");
-                if (!IsWithinFolder(Server.MapPath(@"..\..\XMLDATA\" + strType), strBaseDir) || !IsWithinFolder(Server.MapPath(@"..\..\XMLDATA\" + strType + @"\" + myDataSet.Tables[0].Rows[0]["EquipmentMasterId"] + "_" + strType + ".xml"), strBaseDir))
+                string strBaseDir = Server.MapPath(@"..\XMLData");
+                if (!IsWithinFolder(Server.MapPath(@"..\XMLData\" + strType), strBaseDir) || !IsWithinFolder(Server.MapPath(@"..\XMLData\" + strType + @"\" + myDataSet.Tables[0].Rows[0]["EquipmentMasterId"] + "_" + strType + ".xml"), strBaseDir))
                     return null;
-                if (System.IO.Directory.Exists(Server.MapPath(@"..\..\XMLDATA\" + strType)) == false)                                   //If XML directory doesnot exists
+                if (System.IO.Directory.Exists(Server.MapPath(@"..\XMLData\" + strType)) == false)                                   //If XML directory doesnot exists
                 {
-                    System.IO.Directory.CreateDirectory(Server.MapPath(@"..\..\XMLDATA\" + strType));                                   //Create new XML directory                                   
-                    if (System.IO.File.Exists(Server.MapPath(@"..\..\XMLDATA\" + strType + @"\" + myDataSet.Tables[0].Rows[0]["EquipmentMasterId"] + "_" + strType + ".xml")) == false)        //If XML File doesnot exists->Create an XML file and add datas
+                    System.IO.Directory.CreateDirectory(Server.MapPath(@"..\XMLData\" + strType));                                   //Create new XML directory                                   
+                    if (System.IO.File.Exists(Server.MapPath(@"..\XMLData\" + strType + @"\" + myDataSet.Tables[0].Rows[0]["EquipmentMasterId"] + "_" + strType + ".xml")) == false)        //If XML File doesnot exists->Create an XML file and add datas
                     {
-                        System.IO.File.CreateText(Server.MapPath(@"..\..\XMLDATA\" + strType + @"\" + myDataSet.Tables[0].Rows[0]["EquipmentMasterId"] + "_" + strType + ".xml")).Close();
-                        myDataSet.WriteXml(Server.MapPath(@"..\..\XMLDATA\" + strType + @"\" + myDataSet.Tables[0].Rows[0]["EquipmentMasterId"] + "_" + strType + ".xml"));
+                        System.IO.File.CreateText(Server.MapPath(@"..\XMLData\" + strType + @"\" + myDataSet.Tables[0].Rows[0]["EquipmentMasterId"] + "_" + strType + ".xml")).Close();
+                        myDataSet.WriteXml(Server.MapPath(@"..\XMLData\" + strType + @"\" + myDataSet.Tables[0].Rows[0]["EquipmentMasterId"] + "_" + strType + ".xml"));
                     }
                 }
                 else
                 {
-                    if (System.IO.File.Exists(Server.MapPath(@"..\..\XMLDATA\" + strType + @"\" + myDataSet.Tables[0].Rows[0]["EquipmentMasterId"] + "_" + strType + ".xml")) == false)             //If XML File doesnot exists->Create an XML file and add datas
+                    if (System.IO.File.Exists(Server.MapPath(@"..\XMLData\" + strType + @"\" + myDataSet.Tables[0].Rows[0]["EquipmentMasterId"] + "_" + strType + ".xml")) == false)             //If XML File doesnot exists->Create an XML file and add datas
                     {
-                        System.IO.File.CreateText(Server.MapPath(@"..\..\XMLDATA\" + strType + @"\" + myDataSet.Tables[0].Rows[0]["EquipmentMasterId"] + "_" + strType + ".xml")).Close();
-                        myDataSet.WriteXml(Server.MapPath(@"..\..\XMLDATA\" + strType + @"\" + myDataSet.Tables[0].Rows[0]["EquipmentMasterId"] + "_" + strType + ".xml"));
+                        System.IO.File.CreateText(Server.MapPath(@"..\XMLData\" + strType + @"\" + myDataSet.Tables[0].Rows[0]["EquipmentMasterId"] + "_" + strType + ".xml")).Close();
+                        myDataSet.WriteXml(Server.MapPath(@"..\XMLData\" + strType + @"\" + myDataSet.Tables[0].Rows[0]["EquipmentMasterId"] + "_" + strType + ".xml"));
                     }
                     else                                                  //If XML File exists
                     {
-                        myDataSet.WriteXml(Server.MapPath(@"..\..\XMLDATA\" + strType + @"\" + myDataSet.Tables[0].Rows[0]["EquipmentMasterId"] + "_" + strType + ".xml"));                                //Write to existing XML File
+                        myDataSet.WriteXml(Server.MapPath(@"..\XMLData\" + strType + @"\" + myDataSet.Tables[0].Rows[0]["EquipmentMasterId"] + "_" + strType + ".xml"));                                //Write to existing XML File
                     }
                 }
                 return null;
@@ -205,23 +205,23 @@ namespace TalveNor.Web_Service
             DataSet dsServer = new DataSet();
             try
             {
-                if (System.IO.Directory.Exists(Server.MapPath(@"..\..\XMLDATA")) == true)                              //If XML directory exists
+                if (System.IO.Directory.Exists(Server.MapPath(@"..\XMLData")) == true)                              //If XML directory exists
                 {
-                    if (!IsWithinFolder(Server.MapPath(@"..\..\XMLDATA\" + myDataSet.Tables[0].TableName + ".xml"), Server.MapPath(@"..\..\XMLDATA")))
+                    if (!IsWithinFolder(Server.MapPath(@"..\XMLData\" + myDataSet.Tables[0].TableName + ".xml"), Server.MapPath(@"..\XMLData")))
                         return null;
-                    if (System.IO.File.Exists(Server.MapPath(@"..\..\XMLDATA\" + myDataSet.Tables[0].TableName + ".xml")) == true)    //Write to XML function
+                    if (System.IO.File.Exists(Server.MapPath(@"..\XMLData\" + myDataSet.Tables[0].TableName + ".xml")) == true)    //Write to XML function
                     {
-                        dsServer.ReadXml(Server.MapPath(@"..\..\XMLDATA\" + myDataSet.Tables[0].TableName + ".xml"));                     //Read XML file
-                        for (int intLoop = 0; intLoop < myDataSet.Tables[0].Rows.Count - 1; intLoop++)                    //Loop through 
+                        dsServer.ReadXml(Server.MapPath(@"..\XMLData\" + myDataSet.Tables[0].TableName + ".xml"));                     //Read XML file
+                        for (int intLoop = 0; intLoop < myDataSet.Tables[0].Rows.Count; intLoop++)                    //Loop through 
                         {
                             dsServer.Tables[0].Rows[intLoop]["Service Step Value"] = myDataSet.Tables[0].Rows[intLoop]["Service Step Value"];       //Updated read dataset
                         }
-                        dsServer.WriteXml(Server.MapPath(@"..\..\XMLDATA\" + myDataSet.Tables[0].TableName + ".xml"));                   //write to XML
+                        dsServer.WriteXml(Server.MapPath(@"..\XMLData\" + myDataSet.Tables[0].TableName + ".xml"));                   //write to XML
                     }
                     else                                                  //XML file doesnot exists
                     {
-                        System.IO.File.CreateText(Server.MapPath(@"..\..\XMLDATA\" + myDataSet.Tables[0].TableName + ".xml")).Close();    //Create file in XML directory
-                        myDataSet.WriteXml(Server.MapPath(@"..\..\XMLDATA\" + myDataSet.Tables[0].TableName + ".xml"));                   //write to file                    
+                        System.IO.File.CreateText(Server.MapPath(@"..\XMLData\" + myDataSet.Tables[0].TableName + ".xml")).Close();    //Create file in XML directory
+                        myDataSet.WriteXml(Server.MapPath(@"..\XMLData\" + myDataSet.Tables[0].TableName + ".xml"));                   //write to file                    
                     }
                 }
                 return null;                          //Return object with nothing
@@ -277,11 +277,11 @@ namespace TalveNor.Web_Service
             DataSet dsServer = new DataSet();
             try
             {
-                if (System.IO.Directory.Exists(Server.MapPath(@"..\..\XMLDATA")) == true)                                            //If XML directory exists
+                if (System.IO.Directory.Exists(Server.MapPath(@"..\XMLData")) == true)                                            //If XML directory exists
                 {
-                    if (System.IO.File.Exists(Server.MapPath(@"..\..\XMLDATA\UserValidation.xml")) == true)                             //Write to XML function
+                    if (System.IO.File.Exists(Server.MapPath(@"..\XMLData\UserValidation.xml")) == true)                             //Write to XML function
                     {
-                        dsServer.ReadXml(Server.MapPath(@"..\..\XMLDATA\UserValidation.xml"));                                          //Read XML file
+                        dsServer.ReadXml(Server.MapPath(@"..\XMLData\UserValidation.xml"));                                          //Read XML file
                         for (int intLoop = 0; intLoop < dsServer.Tables[0].Rows.Count; intLoop++)                                       //Loop through 
                         {
                             if (object.Equals(dsServer.Tables[0].Rows[intLoop]["LoginStatus"], "PENDING"))                              //If Status Flag update == PENDING 
@@ -289,10 +289,10 @@ namespace TalveNor.Web_Service
                                 dsServer.Tables[0].Rows[intLoop]["UserGroupId"] = myDataSet.Tables[0].Rows[0]["UserGroupId"];          //Update user group ID
                                 dsServer.Tables[0].Rows[intLoop]["BranchId"] = myDataSet.Tables[0].Rows[0]["BranchId"];                //Update branch ID 
                                 dsServer.Tables[0].Rows[intLoop]["BranchName"] = myDataSet.Tables[0].Rows[0]["BranchName"];            //Update branch Name
-                                dsServer.Tables[0].Rows[intLoop]["LoginStatus"] = "Done";                                               //Update status flag to DONE
+                                dsServer.Tables[0].Rows[intLoop]["LoginStatus"] = "DONE";                                               //Update status flag to DONE
                             }
                         }
-                        myDataSet.WriteXml(Server.MapPath(@"..\..\XMLDATA\UserValidation.xml"));                                        //write to XML                      
+                        dsServer.WriteXml(Server.MapPath(@"..\XMLData\UserValidation.xml"));                                        //write to XML                      
                     }
                     else
                     {
@@ -322,8 +322,8 @@ namespace TalveNor.Web_Service
             DataSet dsServer = new DataSet();
             try
             {
-                if (System.IO.File.Exists(Server.MapPath(@"..\..\XMLDATA\UserValidation.xml")) == true)                                     //Write to XML function
-                    dsServer.ReadXml(Server.MapPath(@"..\..\XMLDATA\UserValidation.xml"));                                                  //Read XML file
+                if (System.IO.File.Exists(Server.MapPath(@"..\XMLData\UserValidation.xml")) == true)                                     //Write to XML function
+                    dsServer.ReadXml(Server.MapPath(@"..\XMLData\UserValidation.xml"));                                                  //Read XML file
                 for (int intLoop = 0; intLoop < dsServer.Tables[0].Rows.Count; intLoop++)                                                   //Loop through 
                 {
                     if (dsServer.Tables[0].Rows.Count > 0)                                                                                  //Check if datas exist
@@ -332,7 +332,7 @@ namespace TalveNor.Web_Service
                         {
                             dsServer.Tables[0].Rows[intLoop]["LoginStatus"] = Value;                                                        //Update status flag                    
                             dsServer.Tables[0].AcceptChanges();                                                                             //Update dataset
-                            dsServer.WriteXml(Server.MapPath(@"..\..\XMLDATA\UserValidation.xml"));                                         //write to XML
+                            dsServer.WriteXml(Server.MapPath(@"..\XMLData\UserValidation.xml"));                                         //write to XML
                         }
                     }
                 }
@@ -342,9 +342,9 @@ namespace TalveNor.Web_Service
             {
                 if (dsServer.Tables[0].Rows.Count > 0)                                                                                      //Check if data exist
                 {
-                    dsServer.Tables[0].Rows[0]["LoginStatus"] = "Fail";                                                                     //Update Status Flag to Failed
+                    dsServer.Tables[0].Rows[0]["LoginStatus"] = "FAILED";                                                                     //Update Status Flag to Failed
                     dsServer.Tables[0].AcceptChanges();                                                                                     //Update dataset
-                    dsServer.WriteXml(Server.MapPath(@"..\..\XMLDATA\UserValidation.xml"));                                                 //Write to XML
+                    dsServer.WriteXml(Server.MapPath(@"..\XMLData\UserValidation.xml"));                                                 //Write to XML
                 }
                 return null;                                                                                                                //Return object with nothing
             }
@@ -362,11 +362,11 @@ namespace TalveNor.Web_Service
             CALVIVIO_DataLayer objDAL = new CALVIVIO_DataLayer();
             try
             {
-                if (System.IO.Directory.Exists(Server.MapPath(@"..\..\XMLDATA\REALTIME")) == true)
+                if (System.IO.Directory.Exists(Server.MapPath(@"..\XMLData\REALTIME")) == true)
                 {
-                    if (System.IO.File.Exists(Server.MapPath(@"..\..\XMLDATA\REALTIME\" + EquipmentMasterId + "_REALTIME.xml")) == true)
+                    if (System.IO.File.Exists(Server.MapPath(@"..\XMLData\REALTIME\" + EquipmentMasterId + "_REALTIME.xml")) == true)
                     {
-                        dsServer.ReadXml(Server.MapPath(@"..\..\XMLDATA\REALTIME\" + EquipmentMasterId + "_REALTIME.xml"));
+                        dsServer.ReadXml(Server.MapPath(@"..\XMLData\REALTIME\" + EquipmentMasterId + "_REALTIME.xml"));
                     }
                     if (dsServer.Tables[0].Rows.Count > 0)                  //If Returns datas->Return Dataset
                         return dsServer;
@@ -396,11 +396,11 @@ namespace TalveNor.Web_Service
             CALVIVIO_DataLayer objDAL = new CALVIVIO_DataLayer();
             try
             {
-                if (System.IO.Directory.Exists(Server.MapPath(@"..\..\XMLDATA")) == true)
+                if (System.IO.Directory.Exists(Server.MapPath(@"..\XMLData")) == true)
                 {
-                    if (System.IO.File.Exists(Server.MapPath(@"..\..\XMLDATA\UserValidation.xml")) == true)
+                    if (System.IO.File.Exists(Server.MapPath(@"..\XMLData\UserValidation.xml")) == true)
                     {
-                        dsServer.ReadXml(Server.MapPath(@"..\..\XMLDATA\UserValidation.xml"));
+                        dsServer.ReadXml(Server.MapPath(@"..\XMLData\UserValidation.xml"));
                         objGeneralFunction.WriteLogFile("test1");
                     }
                     if (dsServer.Tables[0].Rows.Count > 0)                  //If Returns datas->Return Dataset
@@ -570,16 +570,16 @@ namespace TalveNor.Web_Service
                 if (dsEquipmentType.Tables[0].Rows.Count > 0)
                 {
                     string xml = dsEquipmentType.GetXml().ToString();               //Get system XML File
-                    if (System.IO.File.Exists(Server.MapPath(@"..\..\XMLDATA\EquipmentWrite.xml")) == true)  //Write to XML function
+                    if (System.IO.File.Exists(Server.MapPath(@"..\XMLData\EquipmentWrite.xml")) == true)  //Write to XML function
                     {
-                        dsServer.ReadXml(Server.MapPath(@"..\..\XMLDATA\EquipmentWrite.xml"));				//Read XML File
+                        dsServer.ReadXml(Server.MapPath(@"..\XMLData\EquipmentWrite.xml"));				//Read XML File
                         for (int intLoop = 0; intLoop < dsServer.Tables[0].Rows.Count; intLoop++)           //Loop through to get the datas from XML File
                         {
                             if (object.Equals(dsServer.Tables[0].Rows[intLoop]["EquipmentMasterId"], EquipmentMasterId) && object.Equals(dsServer.Tables[0].Rows[intLoop]["SettingParameterType"], "ET") && object.Equals(dsServer.Tables[0].Rows[intLoop]["CompanyCode"], strCompanyCode) && object.Equals(dsServer.Tables[0].Rows[intLoop]["Status"], "PENDING"))  //.Loop if there is write action for Equipment type
                             {
                                 dsServer.Tables[0].Rows[intLoop]["EquipmentType"] = dsEquipmentType.Tables[0].Rows[0]["EquipmentType"].ToString();      //Update Fields
                                 dsServer.Tables[0].Rows[intLoop]["Status"] = Status;                                                                        //Update status flag
-                                dsServer.WriteXml(Server.MapPath(@"..\..\XMLDATA\EquipmentWrite.xml"));                                                    //Write to XML
+                                dsServer.WriteXml(Server.MapPath(@"..\XMLData\EquipmentWrite.xml"));                                                    //Write to XML
                             }
                         }
                         return "SUCCESS";                   //Return object with SUCCESS string
@@ -713,9 +713,9 @@ namespace TalveNor.Web_Service
             CALVIVIO_DataLayer objDAL = new CALVIVIO_DataLayer();
             try
             {
-                if (System.IO.File.Exists(Server.MapPath(@"..\..\XMLDATA\EquipmentWrite.xml")))
+                if (System.IO.File.Exists(Server.MapPath(@"..\XMLData\EquipmentWrite.xml")))
                 {
-                    dsServer.ReadXml(Server.MapPath(@"..\..\XMLDATA\EquipmentWrite.xml"));
+                    dsServer.ReadXml(Server.MapPath(@"..\XMLData\EquipmentWrite.xml"));
                     if (dsServer != null && dsServer.Tables.Count > 0 && dsServer.Tables[0].Rows.Count > 0)
                     {
                         if (CompanyId != "0")
@@ -776,8 +776,8 @@ namespace TalveNor.Web_Service
             {
                 DataSet dsServer = new DataSet();
                 int intLoop = 0;
-                if (System.IO.File.Exists(Server.MapPath(@"..\..\XMLDATA\SERVER_SERVICE_STATUS\SystemDiagnosis_Server.xml")))
-                    dsServer.ReadXml(Server.MapPath(@"..\..\XMLDATA\SERVER_SERVICE_STATUS\SystemDiagnosis_Server.xml"));
+                if (System.IO.File.Exists(Server.MapPath(@"..\XMLData\SERVER_SERVICE_STATUS\SystemDiagnosis_Server.xml")))
+                    dsServer.ReadXml(Server.MapPath(@"..\XMLData\SERVER_SERVICE_STATUS\SystemDiagnosis_Server.xml"));
                 else
                     return null;
                 if (dsServer.Tables[0].Rows.Count > 0)
@@ -809,7 +809,7 @@ namespace TalveNor.Web_Service
             CALVIVIO_DataLayer objDAL = new CALVIVIO_DataLayer();
             try
             {
-                if (System.IO.File.Exists(Server.MapPath(@"..\..\XMLDATA\EquipmentWrite.xml")) == true)                                     //Write to XML function
+                if (System.IO.File.Exists(Server.MapPath(@"..\XMLData\EquipmentWrite.xml")) == true)                                     //Write to XML function
                 {
                     string xmlPath = HttpContext.Current.Server.MapPath("~/XMLData/EquipmentWrite.xml");           //XML file path
                     for (int intLoop = 0; intLoop < myDataSet.Tables[0].Rows.Count; intLoop++)                                                   //Loop through 
@@ -910,16 +910,16 @@ namespace TalveNor.Web_Service
             try
             {
                 int intLoop = 0;
-                if (System.IO.File.Exists(Server.MapPath(@"..\..\XMLDATA\EquipmentWrite.xml")) == true)                                       //Write to XML function
+                if (System.IO.File.Exists(Server.MapPath(@"..\XMLData\EquipmentWrite.xml")) == true)                                       //Write to XML function
                 {
-                    dsServer.ReadXml(Server.MapPath(@"..\..\XMLDATA\EquipmentWrite.xml"));                                                  //Read XML file
-                    for (intLoop = 0; intLoop < dsServer.Tables[0].Rows.Count; intLoop++)                                                   //Loop through 
+                    dsServer.ReadXml(Server.MapPath(@"..\XMLData\EquipmentWrite.xml"));                                                  //Read XML file
+                    for (intLoop = dsServer.Tables[0].Rows.Count - 1; intLoop >= 0; intLoop--)                                             //Loop through, last row first
                     {
                         if (object.Equals(dsServer.Tables[0].Rows[intLoop]["EquipmentMasterId"], Id) && object.Equals(dsServer.Tables[0].Rows[intLoop]["SettingParameterType"], "EI"))   //Check if data match the object EquipmentId
                         {
                             dsServer.Tables[0].Rows[intLoop].Delete();                                                                  //Delete in Datatable
                             dsServer.Tables[0].AcceptChanges();                                                                         //Update Dataset                            
-                            dsServer.WriteXml(Server.MapPath(@"..\..\XMLDATA\EquipmentWrite.xml"));                                     //write to XML
+                            dsServer.WriteXml(Server.MapPath(@"..\XMLData\EquipmentWrite.xml"));                                     //write to XML
                         }
                     }
                 }
@@ -947,8 +947,8 @@ namespace TalveNor.Web_Service
             {
                 int intLoop = 0;
                 List<SqlParameter> objSqlParameter = new List<SqlParameter>();
-                if (System.IO.File.Exists(Server.MapPath(@"..\..\XMLDATA\EquipmentWrite.xml")) == true)                                     //Write to XML function
-                    dsServer.ReadXml(Server.MapPath(@"..\..\XMLDATA\EquipmentWrite.xml"));                                                  //Read XML file
+                if (System.IO.File.Exists(Server.MapPath(@"..\XMLData\EquipmentWrite.xml")) == true)                                     //Write to XML function
+                    dsServer.ReadXml(Server.MapPath(@"..\XMLData\EquipmentWrite.xml"));                                                  //Read XML file
                 for (intLoop = 0; intLoop < myDataSet.Tables[0].Rows.Count; intLoop++)                                                     //Loop through 
                 {
                     objSqlParameter.Add(objGeneralFunction.GetSqlParameter("@" + myDataSet.Tables[0].Rows[intLoop]["Name"], myDataSet.Tables[0].Rows[intLoop]["Values"], SqlDbType.NVarChar, 100, ParameterDirection.Input));        //Update stored procedure array
@@ -962,7 +962,7 @@ namespace TalveNor.Web_Service
                         {
                             dsServer.Tables[0].Rows[intLoopChild]["Status"] = "DONE";                                                       //Update the Status
                             dsServer.Tables[0].AcceptChanges();                                                                             //Update the dataset to clear the cache
-                            dsServer.WriteXml(Server.MapPath(@"..\..\XMLDATA\EquipmentWrite.xml"));                                         //Write to XML
+                            dsServer.WriteXml(Server.MapPath(@"..\XMLData\EquipmentWrite.xml"));                                         //Write to XML
                             return dsOutput;
                         }
                     }
@@ -975,7 +975,7 @@ namespace TalveNor.Web_Service
                 {
                     dsServer.Tables[0].Rows[0]["Status"] = "FAILED";                                                                        //Update Status Flag to Failed
                     dsServer.Tables[0].AcceptChanges();                                                                                     //Update dataset
-                    dsServer.WriteXml(Server.MapPath(@"..\..\XMLDATA\EquipmentWrite.xml"));                                                 //Write to XML
+                    dsServer.WriteXml(Server.MapPath(@"..\XMLData\EquipmentWrite.xml"));                                                 //Write to XML
                 }
                 return null;                                                                                                                //Return object with nothing
             }
@@ -996,8 +996,8 @@ namespace TalveNor.Web_Service
             DataSet dsServer = new DataSet();
             try
             {
-                if (System.IO.File.Exists(Server.MapPath(@"..\..\XMLDATA\EquipmentWrite.xml")) == true)                                      //Write to XML function
-                    dsServer.ReadXml(Server.MapPath(@"..\..\XMLDATA\EquipmentWrite.xml"));                                                  //Read XML file
+                if (System.IO.File.Exists(Server.MapPath(@"..\XMLData\EquipmentWrite.xml")) == true)                                      //Write to XML function
+                    dsServer.ReadXml(Server.MapPath(@"..\XMLData\EquipmentWrite.xml"));                                                  //Read XML file
                 if (dsServer != null && dsServer.Tables.Count > 0 && dsServer.Tables[0].Rows.Count > 0)
                 {
                     for (int intLoop = 0; intLoop < dsServer.Tables[0].Rows.Count; intLoop++)                                               //Loop through 
@@ -1009,7 +1009,7 @@ namespace TalveNor.Web_Service
                                 dsServer.Tables[0].Rows[intLoop]["Status"] = strStatus;                                                     //Update Status Column                    
                                 dsServer.Tables[0].Rows[intLoop]["StatusDescription"] = StatusDescription;                                  //Update Error Message
                                 dsServer.Tables[0].AcceptChanges();                                                                         //Update dataset
-                                dsServer.WriteXml(Server.MapPath(@"..\..\XMLDATA\EquipmentWrite.xml"));                                     //Write to XML
+                                dsServer.WriteXml(Server.MapPath(@"..\XMLData\EquipmentWrite.xml"));                                     //Write to XML
                             }
                         }
                     }
@@ -1023,7 +1023,7 @@ namespace TalveNor.Web_Service
                 {
                     dsServer.Tables[0].Rows[0]["Status"] = "FAILED";                                                                        //Update Status Flag to Failed
                     dsServer.Tables[0].AcceptChanges();                                                                                     //Update dataset
-                    dsServer.WriteXml(Server.MapPath(@"..\..\XMLDATA\EquipmentWrite.xml"));                                                 //Write to XML
+                    dsServer.WriteXml(Server.MapPath(@"..\XMLData\EquipmentWrite.xml"));                                                 //Write to XML
                 }
                 return null;                                                                                                                //Return object with nothing
             }
@@ -1081,11 +1081,11 @@ namespace TalveNor.Web_Service
             XmlWriter xWriter = null;
             try
             {
-                if (!System.IO.File.Exists(Server.MapPath(@"..\..\XMLDATA\Error_" + DateTime.Now.ToString("yyyyMMdd") + ".xml")))
+                if (!System.IO.File.Exists(Server.MapPath(@"..\XMLData\Error_" + DateTime.Now.ToString("yyyyMMdd") + ".xml")))
                 {
                     XmlWriterSettings xSettings = new XmlWriterSettings();
                     xSettings.Indent = true;
-                    xWriter = XmlWriter.Create(Server.MapPath(@"..\..\XMLDATA\Error_" + DateTime.Now.ToString("yyyyMMdd") + ".xml"));
+                    xWriter = XmlWriter.Create(Server.MapPath(@"..\XMLData\Error_" + DateTime.Now.ToString("yyyyMMdd") + ".xml"));
 
                     xWriter.WriteStartDocument(true);
                     xWriter.WriteStartElement("ErrorLog");
@@ -1094,7 +1094,7 @@ namespace TalveNor.Web_Service
                     xWriter.Close();
                 }
 
-                xDoc = XDocument.Load(Server.MapPath(@"..\..\XMLDATA\Error_" + DateTime.Now.ToString("yyyyMMdd") + ".xml"));
+                xDoc = XDocument.Load(Server.MapPath(@"..\XMLData\Error_" + DateTime.Now.ToString("yyyyMMdd") + ".xml"));
                 XElement NewTable = new XElement("ErrorLogFile");
 
                 NewTable.Add(new XElement("LogDateTime", DateTime.Now.ToString()));
@@ -1102,11 +1102,11 @@ namespace TalveNor.Web_Service
                 NewTable.Add(new XElement("Error", strMsg));
                 xDoc.Root.Add(NewTable);
 
-                xDoc.Save(Server.MapPath(@"..\..\XMLDATA\Error_" + DateTime.Now.ToString("yyyyMMdd") + ".xml"));
+                xDoc.Save(Server.MapPath(@"..\XMLData\Error_" + DateTime.Now.ToString("yyyyMMdd") + ".xml"));
 
-                if (System.IO.File.Exists(Server.MapPath(@"..\..\XMLDATA\Error_" + DateTime.Now.AddDays(-7).ToString("yyyyMMdd") + ".xml")))
+                if (System.IO.File.Exists(Server.MapPath(@"..\XMLData\Error_" + DateTime.Now.AddDays(-7).ToString("yyyyMMdd") + ".xml")))
                 {
-                    System.IO.File.Delete(Server.MapPath(@"..\..\XMLDATA\Error_" + DateTime.Now.AddDays(-7).ToString("yyyyMMdd") + ".xml"));
+                    System.IO.File.Delete(Server.MapPath(@"..\XMLData\Error_" + DateTime.Now.AddDays(-7).ToString("yyyyMMdd") + ".xml"));
                 }
             }
             catch (Exception ex)

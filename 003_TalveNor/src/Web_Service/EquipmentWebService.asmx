@@ -1,0 +1,1 @@
+<%@ WebService Language="C#" CodeBehind="EquipmentWebService.asmx.cs" Class="TalveNor.Web_Service.EquipmentWebService" %>
