@@ -28,7 +28,8 @@ start)
     background smtp /usr/bin/python3 -m aiosmtpd -n -l 127.0.0.1:2525 -c aiosmtpd.handlers.Mailbox "$RUN/mail"
     make -s -C stubs/ptymodem
     background modem /usr/bin/python3 stubs/gsm_modem.py --link "$SERVER/COM1" --store "$RUN/sms.jsonl"
-    ln -sfn "$ROOT/003_TalveNor/src/XMLData" "$SERVER/XMLDATA"
+    ln -sfn "$ROOT/003_TalveNor/src/XMLData" "$SERVER/XMLDATA"      # the code names it both ways
+    ln -sfn "$ROOT/003_TalveNor/src/XMLData" "$SERVER/XMLData"
     (cd "$SERVER" && LD_PRELOAD=$ROOT/stubs/ptymodem/ptymodem.so mono-service -l:"$RUN/server.pid" ICDAS3ServerService.exe)
     (cd "$LOCAL" && xvfb-run -a mono-service -l:"$RUN/local.pid" WelmeNo.exe >"$RUN/local.log" 2>&1 &)
     echo "started; logs and process ids in $RUN"
