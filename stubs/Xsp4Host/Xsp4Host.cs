@@ -25,11 +25,23 @@ public class Xsp4Host : MarshalByRefObject
             else if (args[i] == "--root") root = args[i + 1];
         }
         root = Path.GetFullPath(root);
-        Xsp4Host host = (Xsp4Host)ApplicationHost.CreateApplicationHost(typeof(Xsp4Host), "/", root);
-        host.Start("http://" + address + ":" + port + "/", root);
         Console.WriteLine("Listening on address: " + address + ", port: " + port + ", root: " + root);
-        Thread.Sleep(Timeout.Infinite);
+        while (true)
+        {
+            // ASP.NET unloads the site's domain when its bin or web.config changes: host it again.
+            Xsp4Host host = (Xsp4Host)ApplicationHost.CreateApplicationHost(typeof(Xsp4Host), "/", root);
+            host.Start("http://" + address + ":" + port + "/", root);
+            try
+            {
+                while (host.Running) Thread.Sleep(1000);
+            }
+            catch (AppDomainUnloadedException)
+            {
+            }
+        }
     }
+
+    public bool Running { get { return listener.IsListening; } }
 
     public override object InitializeLifetimeService()
     {
@@ -42,14 +54,21 @@ public class Xsp4Host : MarshalByRefObject
         listener = new HttpListener();
         listener.Prefixes.Add(prefix);
         listener.Start();
+        AppDomain.CurrentDomain.DomainUnload += (sender, e) => listener.Close();
         new Thread(() =>
         {
-            while (true)
+            try
             {
-                HttpListenerContext context = listener.GetContext();
-                ThreadPool.QueueUserWorkItem(_ => HttpRuntime.ProcessRequest(new ListenerWorkerRequest(context, root)));
+                while (listener.IsListening)
+                {
+                    HttpListenerContext context = listener.GetContext();
+                    ThreadPool.QueueUserWorkItem(_ => HttpRuntime.ProcessRequest(new ListenerWorkerRequest(context, root)));
+                }
             }
-        }).Start();
+            catch (HttpListenerException)
+            {
+            }
+        }) { IsBackground = true }.Start();
     }
 }
 
