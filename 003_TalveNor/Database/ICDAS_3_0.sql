@@ -272,8 +272,9 @@ CREATE PROCEDURE ApplicationSetup_TestSMSTime_Update()
   UPDATE App_ApplicationSetup SET TestSMSTime = TodayAt(TestSMSTime)$$
 
 -- A log-in is refused (ReturnId 1) while the user's last session is younger than SessionTime
--- minutes; otherwise it is recorded, for an active user (App_UserMaster). A log-out, or a call with SessionTime 0 (the server
--- service's clean-up of sessions older than six hours), removes the user's session.
+-- minutes; otherwise it is recorded, for an active user (App_UserMaster). A log-out, or a call
+-- with SessionTime 0 (the server service's clean-up of sessions older than six hours), removes the
+-- user's session.
 DROP PROCEDURE IF EXISTS App_Users_Login_Temp_List$$
 CREATE PROCEDURE App_Users_Login_Temp_List(LoginName VARCHAR(100), strLoginName VARCHAR(100), LogType VARCHAR(100),
     SessionTime SMALLINT, OUT ReturnMessage VARCHAR(500), OUT ReturnId BIGINT)

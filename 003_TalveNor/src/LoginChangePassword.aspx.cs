@@ -90,7 +90,8 @@ namespace TalveNor
                     ilstSQLParam2.Add(objGeneralFunction.GetSqlParameter("@Name", Session["LoginName"].ToString(), SqlDbType.NVarChar, 100, ParameterDirection.Input));                   
                     ilstSQLParam2.Add(objGeneralFunction.GetSqlParameter("@AuditTrail", "ULOGOUT", SqlDbType.NVarChar, 500, ParameterDirection.Input));
                     ilstSQLParam2.Add(objGeneralFunction.GetSqlParameter("@TableName", string.Empty, SqlDbType.NVarChar, 100, ParameterDirection.Input));
-                    objData.ExecuteSP("App_UserMaster_AuditTrail", ilstSQLParam2.ToArray());
+                    // Recorded only when the password was changed: the change ends the session (RediretToHomePage).
+                    if (lngRecordId == 0) objData.ExecuteSP("App_UserMaster_AuditTrail", ilstSQLParam2.ToArray());
                     if (lngRecordId == 0)
                     {
                         ScriptManager.RegisterStartupScript(this, this.GetType(), "alert", "RediretToHomePage();", true);

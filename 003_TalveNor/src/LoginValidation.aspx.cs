@@ -115,7 +115,7 @@ namespace TalveNor
                         else
                         {
                             Session["LoginValidationError"] = "UNABLE TO VERIFY USER FOR VALIDAITON";
-                            UpdateLoginStatus(objDAL, dsValidation.Tables[0].Rows[0]["LoginName"].ToString(), "IVLLD", "0");
+                            UpdateLoginStatus(objDAL, drValidation[0]["LoginName"].ToString(), "IVLLD", "0");
                             RemoveFromXML(drValidation[0]["LoginName"].ToString());
                             Response.Redirect("Login", false);
                             return;
@@ -145,7 +145,7 @@ namespace TalveNor
                         }
                         // The valid-login status is recorded only after a local profile row is
                         // found.
-                        UpdateLoginStatus(objDAL, dsValidation.Tables[0].Rows[0]["LoginName"].ToString(), "VL", "0");
+                        UpdateLoginStatus(objDAL, dsValidation.Tables[0].Rows[0]["UserName"].ToString(), "VL", "0");
                         Session["UserId"] = dsValidation.Tables[0].Rows[0]["UserId"].ToString();
                         Session["UserName"] = dsValidation.Tables[0].Rows[0]["UserName"].ToString();
                         Session["UserGroupId"] = dsValidation.Tables[0].Rows[0]["UserGroupId"].ToString();

@@ -39,7 +39,7 @@ namespace TalveNor.User_Controls
 
             GeneralFunction.UserRighs.Clear();
 
-            if (!File.Exists(Server.MapPath("\\CALVIVIO\\" + Session["UserId"].ToString() + ".xml")))
+            if (!File.Exists(Server.MapPath("~/CALVIVIO/" + Session["UserId"].ToString() + ".xml")))
             {
                 List<SqlParameter> prm = new List<SqlParameter>();
                 prm.Add(objGeneralFunction.GetSqlParameter("@UserGroupId", Session["UserGroupId"].ToString(), SqlDbType.BigInt, 0, ParameterDirection.Input));
@@ -47,11 +47,11 @@ namespace TalveNor.User_Controls
                 ds = objDAL.GetDataSet("App_ProjectMenu_List",prm.ToArray(),objDAL.strDBDatabaseName);
                 if (ds == null) return;
                 if (ds.Tables[0].Rows.Count == 0) return;
-                if (Directory.Exists(Server.MapPath("CALVIVIO")))
+                if (Directory.Exists(Server.MapPath("~/CALVIVIO")))
                 {
                     try
                     {
-                        ds.Tables[0].WriteXml(Server.MapPath("\\CALVIVIO\\" + Session["UserId"].ToString() + ".xml"));
+                        ds.Tables[0].WriteXml(Server.MapPath("~/CALVIVIO/" + Session["UserId"].ToString() + ".xml"));
                     }
                     catch (Exception ex)
                     {
@@ -62,7 +62,7 @@ namespace TalveNor.User_Controls
             else
             {
                 XmlDocument xml = new XmlDocument();
-                xml.Load(Server.MapPath("\\CALVIVIO\\" + Session["UserId"].ToString() + ".xml"));
+                xml.Load(Server.MapPath("~/CALVIVIO/" + Session["UserId"].ToString() + ".xml"));
                 XmlNodeReader xnr = new XmlNodeReader(xml);
                 DataSet ds1 = new DataSet();
                 ds.ReadXml(xnr);
