@@ -80,11 +80,23 @@ Module modProjectRelatedFunction
                 dt.Columns.Add("Service Step Value")
                 Dim ds As New DataSet("SystemDiagnosis")
                 ds.Tables.Add(dt)
-                ds.WriteXml(strSystemDignosisFilePath, XmlWriteMode.WriteSchema)
+                WriteDiagnosis(ds)
             End SyncLock
         Catch ex As Exception
             WriteErrorLogFile(ex.Message, "CreateSystemDiagnosisFile")
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Replaces the diagnosis file in one step, so that the site never reads it half written.
+    ''' </summary>
+    Private Sub WriteDiagnosis(ByVal ds As DataSet)
+        ds.WriteXml(strSystemDignosisFilePath & ".tmp", XmlWriteMode.WriteSchema)
+        If File.Exists(strSystemDignosisFilePath) Then
+            File.Replace(strSystemDignosisFilePath & ".tmp", strSystemDignosisFilePath, Nothing)
+        Else
+            File.Move(strSystemDignosisFilePath & ".tmp", strSystemDignosisFilePath)
+        End If
     End Sub
 
     ''' <summary>
@@ -107,7 +119,7 @@ Module modProjectRelatedFunction
                     dt.Rows.Add(dr)
                 End If
                 dr("Service Step Value") = strValue & Now.ToString("dd-MM-yyyy HH:mm:ss")
-                ds.WriteXml(strSystemDignosisFilePath, XmlWriteMode.WriteSchema)
+                WriteDiagnosis(ds)
             End SyncLock
         Catch ex As Exception
             WriteErrorLogFile(ex.Message, "UpdateSystemDiagnosisXml")
