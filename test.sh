@@ -9,5 +9,6 @@ trap 'bash stubs/db.sh stop' EXIT
 bash stubs/db.sh start
 make -s -C stubs/ptymodem
 export MONO_IOMAP=all
-LD_PRELOAD=$PWD/stubs/ptymodem/ptymodem.so mono "${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe" \
+# The local service pumps window messages (Application.DoEvents): it needs a display.
+LD_PRELOAD=$PWD/stubs/ptymodem/ptymodem.so xvfb-run -a mono "${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe" \
     */tests/bin/Debug/*.Tests.dll -noshadow

@@ -1,0 +1,123 @@
+Imports System.Data.SqlClient
+Imports System.Threading
+Imports WelmeNo
+
+''' <summary>
+''' Starts the site, the controller stand-in and the local service from its build folder, as the
+''' README's command does (the test run already has a display), with its own settings: the seeded
+''' chamber of company 1 at 127.0.0.1:15020.
+''' </summary>
+Public Class LocalServiceFixture
+    Implements IDisposable
+
+    Public Shared ReadOnly ServiceFolder As String = Path.Combine(RepositoryRoot, "001_WelmeNo", "src", "bin", "Debug")
+    Public Site As Process = StartSite()
+    Public Controller As Process = StartController()
+    Public Service As Process
+
+    Public Sub New()
+        For Each strFolder As String In {"REALTIME", "IOSTATUS", "RUNNINGHOURS", "SYSTEM_DIAGNOSIS"}
+            If Directory.Exists(Path.Combine(ServiceFolder, strFolder)) Then Directory.Delete(Path.Combine(ServiceFolder, strFolder), True)
+        Next
+        File.Delete(Path.Combine(ServiceFolder, "service.lock"))
+        Service = Process.Start(New ProcessStartInfo("mono-service", "--no-daemon -l:" & Path.Combine(ServiceFolder, "service.lock") & " WelmeNo.exe") With {.UseShellExecute = False, .WorkingDirectory = ServiceFolder})
+    End Sub
+
+    Public Shared Function StartController() As Process
+        Return StartStandIn("modbus_controller.py", "--port 15020", 15020)
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        [Stop](Service)
+        [Stop](Controller)
+        [Stop](Site)
+    End Sub
+End Class
+
+Public Class LocalServiceTests
+    Implements IClassFixture(Of LocalServiceFixture)
+
+    Private ReadOnly fixture As LocalServiceFixture
+
+    Public Sub New(ByVal fixture As LocalServiceFixture)
+        Me.fixture = fixture
+    End Sub
+
+    Private Shared Function WaitFor(ByVal condition As Func(Of Boolean), ByVal intSeconds As Integer) As Boolean
+        Dim deadline As Date = Now.AddSeconds(intSeconds)
+        Do Until condition() OrElse Now > deadline
+            Thread.Sleep(500)
+        Loop
+        Return condition()
+    End Function
+
+    Private Shared Function OnlineStatus() As Integer
+        Using conn As New SqlConnection("Data Source=127.0.0.1,14330;Initial Catalog=ICDAS_3_0;User ID=icdas;Password=Icdas#3")
+            conn.Open()
+            Return CInt(New SqlCommand("SELECT EquipmentOnlineStatus FROM EquipmentMaster WHERE EquipmentMasterId = 1", conn).ExecuteScalar())
+        End Using
+    End Function
+
+    Private Shared Function RealTimeValues() As String()
+        Try
+            Dim ds As New DataSet
+            ds.ReadXml(Path.Combine(LocalServiceFixture.ServiceFolder, "REALTIME", "1_RealTime.xml"))
+            Return ds.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) clsCryptography.Decrypt(r("ParameterLastValue").ToString())).ToArray()
+        Catch ex As Exception
+            Return New String() {}
+        End Try
+    End Function
+
+    Private Shared Function ReadRegister(ByVal intAddress As Integer) As Integer
+        Dim master As New ModbusTCP.Master
+        master.connect(1, "127.0.0.1", 15020)
+        Dim values As Byte() = Nothing
+        master.ReadHoldingRegister(1, 1, intAddress, 1, values)
+        master.disconnect()
+        Return CInt(GetDataValue(values)(0))
+    End Function
+
+    <Fact>
+    Public Sub Poll_FillsTheRealTimeFileWithTheControllersValues_AndMarksTheEquipmentOnline()
+        ' Registers 13 and 34 of the controller stand-in: 250 and 550 at resolution 1.
+        Assert.True(WaitFor(Function() RealTimeValues().SequenceEqual({"25.0", "55.0"}), 90), String.Join(",", RealTimeValues()))
+        Assert.True(WaitFor(Function() OnlineStatus() = 0, 60))
+    End Sub
+
+    <Fact>
+    Public Sub Poll_OfAControllerThatDoesNotAnswer_MarksTheEquipmentOffline()
+        [Stop](fixture.Controller)
+        Try
+            Assert.True(WaitFor(Function() OnlineStatus() = 1, 90))
+        Finally
+            fixture.Controller = LocalServiceFixture.StartController()
+        End Try
+        Assert.True(WaitFor(Function() OnlineStatus() = 0, 90))
+    End Sub
+
+    <Fact>
+    Public Sub SettingWriteRequest_ReachesTheControllersRegister_AndIsMarkedDone()
+        ' A temperature set value request as the site writes it into XMLData/EquipmentWrite.xml.
+        Dim strFile As String = Path.Combine(RepositoryRoot, "003_TalveNor", "src", "XMLData", "EquipmentWrite.xml")
+        Directory.CreateDirectory(Path.GetDirectoryName(strFile))
+        Dim table As New DataTable("EquipmetWrite")
+        For Each strColumn As String In {"EquipmentMasterWriteId", "EquipmentMasterId", "EquipmentName", "EquipmentId", "EquipmentType", "LogDatetime",
+                                         "SettingParameterLabel", "SettingParameterValue", "SettingParameterType", "Status", "StatusDescription", "CompanyId", "CompanyCode", "ModbusAddress"}
+            table.Columns.Add(strColumn)
+        Next
+        table.Rows.Add("0", "1", "HUMIDITY CHAMBER 1", "127.0.0.1", "HC", Now.ToString("dd-MM-yyyy HH:mm:ss"), "TEMPERATURE SET VALUE", "26.5", "TSV", "PENDING", "", "1", "1", "4")
+        Dim ds As New DataSet("NewDataSet")
+        ds.Tables.Add(table)
+        ds.WriteXml(strFile)
+        Try
+            Assert.True(WaitFor(Function() ReadRegister(4) = 265, 90))
+            Assert.True(WaitFor(Function()
+                                    Dim result As New DataSet
+                                    result.ReadXml(strFile)
+                                    Return result.Tables(0).Rows(0)("Status").ToString() = "DONE"
+                                End Function, 60))
+        Finally
+            File.Delete(strFile)
+        End Try
+    End Sub
+End Class
