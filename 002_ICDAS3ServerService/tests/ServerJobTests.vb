@@ -9,26 +9,6 @@ Imports ICDAS3ServerService
 ''' pseudo-terminal through stubs/ptymodem, which the test command preloads).
 ''' </summary>
 Public Class ServerJobTests
-    Private Shared ReadOnly strRoot As String = FindRoot()
-
-    Private Shared Function FindRoot() As String
-        Dim strFolder As String = AppDomain.CurrentDomain.BaseDirectory
-        Do Until Directory.Exists(Path.Combine(strFolder, "stubs"))
-            strFolder = Path.GetDirectoryName(strFolder.TrimEnd("/"c))
-        Loop
-        Return strFolder
-    End Function
-
-    ''' <summary>Starts a program and waits until the file it makes appears.</summary>
-    Private Shared Function Start(ByVal strArguments As String, ByVal strReadyFile As String) As Process
-        Dim objProcess As Process = Process.Start(New ProcessStartInfo("/usr/bin/python3", strArguments) With {.UseShellExecute = False})
-        Dim deadline As Date = Now.AddSeconds(20)
-        Do Until File.Exists(strReadyFile) OrElse Directory.Exists(strReadyFile) OrElse Now > deadline
-            Thread.Sleep(100)
-        Loop
-        Return objProcess
-    End Function
-
     Private Shared Sub Execute(ByVal strSql As String, ByVal ParamArray parameters() As SqlParameter)
         Using conn As New SqlConnection(strConnectionString)
             conn.Open()
@@ -53,9 +33,8 @@ Public Class ServerJobTests
     <Fact>
     Public Sub SendEmail_DeliversQueuedMailToTheSmtpServer_AndMarksItSent()
         Dim strMail As String = Path.Combine(Path.GetTempPath(), "icdas-test-mail-" & Guid.NewGuid().ToString("N"))
-        Dim smtp As Process = Start("-m aiosmtpd -n -l 127.0.0.1:2526 -c aiosmtpd.handlers.Mailbox " & strMail, strMail)
+        Dim smtp As Process = StartProcess("/usr/bin/python3", "-m aiosmtpd -n -l 127.0.0.1:2526 -c aiosmtpd.handlers.Mailbox " & strMail, 2526)
         Try
-            Thread.Sleep(500)
             Dim strSubject As String = "mail " & Guid.NewGuid().ToString("N")
             SendQueuedEmail(2526, strSubject)
             Assert.Equal(1, CInt(EmailRow(strSubject)("EmailStatus")))
@@ -81,7 +60,7 @@ Public Class ServerJobTests
         Dim strStore As String = Path.Combine(Path.GetTempPath(), "icdas-test-sms-" & Guid.NewGuid().ToString("N") & ".jsonl")
         Dim strLink As String = Path.Combine(Directory.GetCurrentDirectory(), "COM7")
         File.Delete(strLink)
-        Dim modem As Process = Start(Path.Combine(strRoot, "stubs", "gsm_modem.py") & " --link " & strLink & " --store " & strStore, strLink)
+        Dim modem As Process = StartStandIn("gsm_modem.py", "--link " & strLink & " --store " & strStore, 0, strLink)
         Try
             strCommunicationPort = "7"
             intBaudRate = 9600
@@ -101,7 +80,7 @@ Public Class ServerJobTests
     Public Sub DBBackup_BacksTheMainAndArchiveDatabasesUpIntoTheBackupFolder()
         Dim strFolder As String = Path.Combine(Path.GetTempPath(), "icdas-test-backup-" & Guid.NewGuid().ToString("N"))
         Execute("UPDATE App_ApplicationSetup SET BackupLocalPath = @Folder", New SqlParameter("@Folder", strFolder))
-        Dim backup As Process = Process.Start(New ProcessStartInfo("mono", Path.Combine(strRoot, "002_ICDAS3ServerService", "src", "bin", "Debug", "DBBackup.exe") & " A") With {.UseShellExecute = False})
+        Dim backup As Process = Process.Start(New ProcessStartInfo("mono", Path.Combine(RepositoryRoot, "002_ICDAS3ServerService", "src", "bin", "Debug", "DBBackup.exe") & " A") With {.UseShellExecute = False})
         backup.WaitForExit()
         Assert.Equal(0, backup.ExitCode)
         Assert.Contains("CREATE TABLE `emaillog`", File.ReadAllText(Path.Combine(strFolder, strDBName & "_" & Now.ToString("dd-MM-yyyy") & ".bak")), StringComparison.OrdinalIgnoreCase)
