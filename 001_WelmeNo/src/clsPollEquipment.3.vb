@@ -290,7 +290,7 @@ Partial Public Class clsPollEquipment
             ElseIf Val(Val(intReadAlarmLogCount(0)) - Val(intReadAlarmLogCount(1))) = 240 Then
                 objClsModbus.ReadHoldingRegister(myLocalDataRow("EquipmentMasterId"), intAlarmLogCount, 410 + (4 * Val(intReadAlarmLogCount(1))), 4 * 1, AlarmLog)
             Else
-                objClsModbus.ReadHoldingRegister(myLocalDataRow("EquipmentMasterId"), intAlarmLogCount, 410 + (4 * Val(intReadAlarmLogCount(1))), (4 * Val(Val(intReadAlarmLogCount(0)))) - Val(intReadAlarmLogCount(1)), AlarmLog)
+                objClsModbus.ReadHoldingRegister(myLocalDataRow("EquipmentMasterId"), intAlarmLogCount, 410 + (4 * Val(intReadAlarmLogCount(1))), 4 * Val(Val(intReadAlarmLogCount(0)) - Val(intReadAlarmLogCount(1))), AlarmLog)
             End If
             If AlarmLog Is Nothing Then
                 CreateAlarmLog = False

@@ -213,7 +213,6 @@ Public Class clsPollService
                                 .Verb = "runas"
                             End With
                             my_Process = Process.Start(my_ProcessStartInfo)
-                            my_Process = Process.Start(my_ProcessStartInfo)
                         End If
                     Catch ex As Exception
                         WriteErrorLogFile(ex.ToString, "EquipmentWriteFile")

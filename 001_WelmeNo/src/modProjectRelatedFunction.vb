@@ -551,8 +551,8 @@ Module modProjectRelatedFunction
                     objWriter.WriteLine("System Date Time : " & Now.ToString("yyyy-MM-dd HH:mm:ss") & vbTab & strMsg.ToUpper())
                 End If
 
-                If File.Exists(strStartupPath & "\LogFiles\LogFiles-" & Now.AddMonths(-1).ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini") Then
-                    File.Delete(strStartupPath & "\LogFiles\LogFiles-" & Now.AddMonths(-1).ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini")
+                If File.Exists(strStartupPath & "\LogFiles\LogFile-" & Now.AddMonths(-1).ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini") Then
+                    File.Delete(strStartupPath & "\LogFiles\LogFile-" & Now.AddMonths(-1).ToString("MMM-yyyy") & "-" & strLogEquipmentId & ".ini")
                 End If
             End If
 

@@ -16,7 +16,7 @@ Public Class LocalServiceFixture
     Public Service As Process
 
     Public Sub New()
-        For Each strFolder As String In {"REALTIME", "IOSTATUS", "RUNNINGHOURS", "SYSTEM_DIAGNOSIS"}
+        For Each strFolder As String In {"REALTIME", "IOSTATUS", "RUNNINGHOURS", "SYSTEM_DIAGNOSIS", "ALARMLOG"}
             If Directory.Exists(Path.Combine(ServiceFolder, strFolder)) Then Directory.Delete(Path.Combine(ServiceFolder, strFolder), True)
         Next
         File.Delete(Path.Combine(ServiceFolder, "service.lock"))
@@ -85,10 +85,13 @@ Public Class LocalServiceTests
     End Sub
 
     <Fact>
-    Public Sub Poll_OfAControllerThatDoesNotAnswer_MarksTheEquipmentOffline()
+    Public Sub Poll_OfAControllerThatDoesNotAnswer_MarksTheEquipmentOffline_WithItsAlarm()
         [Stop](fixture.Controller)
         Try
             Assert.True(WaitFor(Function() OnlineStatus() = 1, 90))
+            ' After CommFailureTime (1 minute) without an answer: the communication-failure alarm.
+            Dim strAlarms As String = Path.Combine(LocalServiceFixture.ServiceFolder, "ALARMLOG", "1_AlarmLog.xml")
+            Assert.True(WaitFor(Function() File.Exists(strAlarms) AndAlso File.ReadAllText(strAlarms).Contains("<AlarmCode>0</AlarmCode>"), 240))
         Finally
             fixture.Controller = LocalServiceFixture.StartController()
         End Try

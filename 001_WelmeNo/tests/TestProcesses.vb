@@ -1,6 +1,9 @@
 Imports System.Net.Sockets
 Imports System.Threading
 
+' The fixtures share the site's port and the stand-ins' ports: the test classes run one by one.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Starts the programs the tests run against (the site, the stand-ins) and waits until they answer.
 ''' </summary>
@@ -50,3 +53,14 @@ Public Module TestProcesses
         If objProcess IsNot Nothing Then objProcess.WaitForExit(5000)
     End Sub
 End Module
+
+''' <summary>The site for the tests of a class.</summary>
+Public Class SiteFixture
+    Implements IDisposable
+
+    Public Site As Process = StartSite()
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        [Stop](Site)
+    End Sub
+End Class

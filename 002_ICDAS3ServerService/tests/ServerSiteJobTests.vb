@@ -3,16 +3,6 @@ Imports System.Reflection
 Imports System.Threading
 Imports ICDAS3ServerService
 
-Public Class SiteFixture
-    Implements IDisposable
-
-    Public Site As Process = StartSite()
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        [Stop](Site)
-    End Sub
-End Class
-
 ''' <summary>
 ''' The server service's jobs that go through the site's web service and its XMLData files.
 ''' </summary>
