@@ -208,7 +208,7 @@ INSERT IGNORE INTO App_ProjectRoute (RouteName, RouteUrl, PhysicalFile, RouteDef
   ('UnitMaster', 'UnitMaster', '~/Administration/UnitMaster.aspx', 'Access=111111;SearchCode=UnitMaster'),
   ('Currency', 'Currency', '~/BrasaRen/Administration/Currency.aspx', 'Access=111111;SearchCode=Currency'),
   ('UserGroup', 'UserGroup', '~/Administration/UserGroup.aspx', 'Access=111111;SearchCode=UserGroup'),
-  ('UserMaster', 'UserMaster', '~/Administration/UserMaster.aspx', 'Access=111111;CompanyLevel=3;StrongPassword=Y;SearchCode=UserMaster');
+  ('UserMaster', 'UserMaster', '~/Administration/UserMaster.aspx', 'Access=111111;CompanyLevel=4;StrongPassword=Y;SearchCode=UserMaster');
 
 DELIMITER $$
 

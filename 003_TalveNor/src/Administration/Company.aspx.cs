@@ -317,7 +317,7 @@ namespace TalveNor.Administration
             if (pnlCompanyGroup.Visible==true)
             {
                 DropDownList ddlCompany = (DropDownList)ddlCompanyGroup.FindControl("ddl");
-                if (ddlCompanyGroup != null)
+                if (ddlCompany != null)
                 {
                     if (ddlCompany.SelectedIndex == 0)
                     {

@@ -254,7 +254,7 @@ namespace TalveNor.Administration
                 string strUserGroupId = "0";
 
                 DropDownList theCompanyUsrGropDropDownList = (DropDownList)ddlUserGroup.FindControl("ddl");
-                if (ddlCompanyGroup != null)
+                if (theCompanyUsrGropDropDownList != null)
                 {
                     if (theCompanyUsrGropDropDownList.SelectedIndex == 0)
                     {

@@ -1,0 +1,200 @@
+using System;
+using System.Collections.Generic;
+using System.Configuration;
+using System.Data.SqlClient;
+using System.IO;
+using System.Linq;
+using System.Net;
+using System.Text;
+using System.Text.RegularExpressions;
+using Xunit;
+
+namespace TalveNor.Tests
+{
+    /// <summary>
+    /// A browser of the master pages: every field of the form is posted back as rendered (text
+    /// boxes, hidden fields, checked boxes, selected options), with the changes a user makes.
+    /// Each browser signs in as a new user of the administrator group.
+    /// </summary>
+    public class AdminBrowser
+    {
+        public const string C = "ctl00$ContentPlaceHolder1$", W = C + "wzMain$", T = C + "ucToolBar$", G = W + "ucSearchGrid$";
+        private readonly CookieContainer cookies = new CookieContainer();
+        public string Body;
+
+        public static object Sql(string strSql, params object[] values)
+        {
+            using (SqlConnection conn = new SqlConnection(ConfigurationManager.ConnectionStrings["ICDAS"].ConnectionString))
+            using (SqlCommand cmd = new SqlCommand(strSql, conn))
+            {
+                conn.Open();
+                for (int i = 0; i < values.Length; i++) cmd.Parameters.AddWithValue("@p" + i, values[i] ?? DBNull.Value);
+                return cmd.ExecuteScalar();
+            }
+        }
+
+        public static string Unique(string strPrefix) { return strPrefix + Guid.NewGuid().ToString("N").Substring(0, 8); }
+
+        public AdminBrowser(string strLoginName = null, string strPassword = "Passw0rd1")
+        {
+            if (strLoginName == null)
+            {
+                strLoginName = Unique("a");
+                Sql("INSERT INTO App_UserMaster (CompanyId, UserGroupId, UserName, LoginName, LoginPassword, AccessibleCompanyId, LastPasswordChange) " +
+                    "VALUES (1, 1, @p0, @p1, @p2, '1', NOW())", "Admin " + strLoginName, clsCryptography.Encrypt(strLoginName), clsCryptography.Encrypt(strPassword));
+            }
+            Open("Login");
+            Post("Login", "", "ucLogin$txtLoginName", strLoginName, "ucLogin$txtPassword", strPassword, "ucLogin$btnLogin", "Log in");
+            SignedIn = Post("Login", "ucLogin$tmrLogin", "ucLogin$txtLoginName", strLoginName, "ucLogin$txtPassword", strPassword) == "/Main";
+        }
+
+        public bool SignedIn;
+
+        /// <summary>GET or POST; the body lands in Body, the redirect's target comes back.</summary>
+        public string Send(string path, IDictionary<string, string> form = null)
+        {
+            HttpWebRequest request = (HttpWebRequest)WebRequest.Create(SiteFixture.BaseUrl + path);
+            request.AllowAutoRedirect = false;
+            request.CookieContainer = cookies;
+            request.Timeout = 120000;
+            if (form != null)
+            {
+                byte[] data = Encoding.UTF8.GetBytes(string.Join("&", form.Select(f => Uri.EscapeDataString(f.Key) + "=" + Uri.EscapeDataString(f.Value))));
+                request.Method = "POST";
+                request.ContentType = "application/x-www-form-urlencoded";
+                using (Stream stream = request.GetRequestStream()) stream.Write(data, 0, data.Length);
+            }
+            HttpWebResponse response;
+            try { response = (HttpWebResponse)request.GetResponse(); }
+            catch (WebException ex) when (ex.Response != null) { response = (HttpWebResponse)ex.Response; }
+            using (response)
+            using (StreamReader reader = new StreamReader(response.GetResponseStream(), Encoding.UTF8))
+            {
+                Body = reader.ReadToEnd();
+                Assert.True(response.StatusCode != HttpStatusCode.InternalServerError, Regex.Match(Body, "<h2 class=\"exceptionMessage\">[\\s\\S]{0,1500}").Value);
+                return response.Headers["Location"];
+            }
+        }
+
+        public string Open(string path) { return Send(path); }
+
+        /// <summary>A postback of the page shown: its fields, the event target and the changed fields.</summary>
+        public string Post(string path, string target, params string[] fields)
+        {
+            Dictionary<string, string> form = new Dictionary<string, string>();
+            foreach (Match m in Regex.Matches(Body, "<input[^>]*>"))
+            {
+                string tag = m.Value, name = Attr(tag, "name"), type = Attr(tag, "type") ?? "text";
+                if (name == null || type == "submit" || type == "button" || type == "image") continue;
+                if ((type == "checkbox" || type == "radio") && !tag.Contains("checked")) continue;
+                form[name] = WebUtility.HtmlDecode(Attr(tag, "value") ?? (type == "checkbox" ? "on" : ""));
+            }
+            foreach (Match m in Regex.Matches(Body, "<select[^>]*name=\"([^\"]*)\"[^>]*>(.*?)</select>", RegexOptions.Singleline))
+            {
+                Match o = Regex.Match(m.Groups[2].Value, "<option selected=\"selected\" value=\"([^\"]*)\"");
+                if (!o.Success) o = Regex.Match(m.Groups[2].Value, "<option value=\"([^\"]*)\"");
+                if (o.Success) form[m.Groups[1].Value] = WebUtility.HtmlDecode(o.Groups[1].Value);
+            }
+            form["__EVENTTARGET"] = target;
+            form["__EVENTARGUMENT"] = string.Empty;
+            for (int i = 0; i < fields.Length; i += 2) form[fields[i]] = fields[i + 1];
+            return Send(path, form);
+        }
+
+        private static string Attr(string tag, string name)
+        {
+            Match m = Regex.Match(tag, "\\s" + name + "=\"([^\"]*)\"");
+            return m.Success ? m.Groups[1].Value : null;
+        }
+
+        /// <summary>The alerts the page raised (BootBoxAlert).</summary>
+        public string Alerts { get { return string.Join("|", Regex.Matches(Body, "bootbox.alert\\('([^']*)'\\)").Cast<Match>().Select(m => m.Groups[1].Value)); } }
+
+        public string Value(string id) { return WebUtility.HtmlDecode(Regex.Match(Body, "value=\"([^\"]*)\"[^>]*name=\"" + Regex.Escape(id) + "\"").Groups[1].Value); }
+
+        /// <summary>The search grid's rows: the row index and the texts of its cells.</summary>
+        public List<string[]> Grid()
+        {
+            return Regex.Matches(Body, "<tr[^>]*ondblclick=\"DblclickRow\\((\\d+)\\);\"[^>]*>(.*?)</tr>", RegexOptions.Singleline).Cast<Match>()
+                .Select(m => new[] { m.Groups[1].Value }.Concat(Regex.Matches(m.Groups[2].Value, "<td[^>]*>([^<]*)</td>").Cast<Match>().Select(c => WebUtility.HtmlDecode(c.Groups[1].Value))).ToArray())
+                .ToList();
+        }
+
+        /// <summary>Searches the page's grid for the text and opens the one row found.</summary>
+        public void OpenFound(string path, string strSearch)
+        {
+            Open(path);
+            Post(path, G + "btnSearch1", G + "txtSearch", strSearch);
+            List<string[]> rows = Grid();
+            Assert.Single(rows);
+            Post(path, G + "btnDblclickRow", G + "hdnRowIndex", rows[0][0]);
+        }
+    }
+
+    /// <summary>Administration masters (issue 9): each page adds, finds, edits and deletes its records.</summary>
+    public class AdministrationTests : IClassFixture<SiteFixture>
+    {
+        private const string W = AdminBrowser.W, T = AdminBrowser.T;
+
+        /// <summary>Add with the fields, find by the search text, change one field and save, delete on the record's step.</summary>
+        private static void AddFindEditDelete(string path, string strSearch, string[] add, string field, string newValue, string table, string column)
+        {
+            AdminBrowser b = new AdminBrowser();
+            Assert.True(b.SignedIn);
+            b.Open(path);
+            b.Post(path, T + "btnAdd");
+            b.Post(path, T + "btnSave", add);
+            Assert.Contains("RECORD ADDED SUCCESSFULLY", b.Alerts);
+            b.OpenFound(path, strSearch);
+            Assert.Equal(add[Array.IndexOf(add, field) + 1], b.Value(field));
+            b.Post(path, T + "btnSave", field, newValue);
+            Assert.Contains("RECORD UPDATED SUCCESSFULLY", b.Alerts);
+            Assert.Equal(1L, Convert.ToInt64(AdminBrowser.Sql("SELECT COUNT(*) FROM " + table + " WHERE " + column + " = @p0", newValue)));
+            b.OpenFound(path, strSearch);
+            b.Post(path, T + "btnDelete");
+            Assert.Contains("1 RECORD(S) DELETED SUCCESSFULLY", b.Alerts);
+            Assert.Equal(0L, Convert.ToInt64(AdminBrowser.Sql("SELECT COUNT(*) FROM " + table + " WHERE " + column + " = @p0", newValue)));
+        }
+
+        [Fact]
+        public void UnitMaster_AddFindEditDelete()
+        {
+            string strName = AdminBrowser.Unique("Unit");
+            AddFindEditDelete("UnitMaster", strName, new[] { W + "txtUnitName", strName, W + "txtUnitNameAlias", "U" }, W + "txtUnitNameAlias", strName + "A", "App_UnitMaster", "UnitNameAlias");
+        }
+
+        [Fact]
+        public void UnitMaster_SaveWithoutName_IsRefused()
+        {
+            AdminBrowser b = new AdminBrowser();
+            b.Open("UnitMaster");
+            b.Post("UnitMaster", T + "btnAdd");
+            b.Post("UnitMaster", T + "btnSave", W + "txtUnitName", "", W + "txtUnitNameAlias", "NoName");
+            Assert.Equal("PLEASE ENTER UNIT NAME", b.Alerts);
+        }
+
+        [Fact]
+        public void Currency_AddFindEditDelete()
+        {
+            string strCode = AdminBrowser.Unique("C").Substring(0, 8);
+            AddFindEditDelete("Currency", strCode, new[] { W + "txtCurrencyCode", strCode, W + "txtCurrencyName", "Name" + strCode, W + "txtCurrencyValue", "2.5",
+                W + "optBaseCurrency", "No", W + "optRecordStatus", "Active" }, W + "txtCurrencyName", "Renamed" + strCode, "App_Currency", "CurrencyName");
+        }
+
+        [Fact]
+        public void UserMaster_CreatedUser_SignsIn()
+        {
+            string strLogin = AdminBrowser.Unique("n");
+            AdminBrowser b = new AdminBrowser();
+            b.Open("UserMaster");
+            b.Post("UserMaster", T + "btnAdd");
+            string[] fields = { W + "txtUserName", "User " + strLogin, W + "txtLoginName", strLogin, W + "txtLoginPassword", "Secret123",
+                W + "optRecordStatus", "Active", W + "ddlCompanyGroup$ddl", "1" };
+            b.Post("UserMaster", T + "btnSave", fields);
+            Assert.Equal("PLEASE SELECT ACCESS GROUP", b.Alerts);
+            b.Post("UserMaster", T + "btnSave", fields.Concat(new[] { W + "ddlUserGroup$ddl", "1" }).ToArray());
+            Assert.Contains("RECORD ADDED SUCCESSFULLY", b.Alerts);
+            Assert.True(new AdminBrowser(strLogin, "Secret123").SignedIn);
+        }
+    }
+}
