@@ -98,29 +98,52 @@ Public Class LocalServiceTests
         Assert.True(WaitFor(Function() OnlineStatus() = 0, 90))
     End Sub
 
-    <Fact>
-    Public Sub SettingWriteRequest_ReachesTheControllersRegister_AndIsMarkedDone()
-        ' A temperature set value request as the site writes it into XMLData/EquipmentWrite.xml.
-        Dim strFile As String = Path.Combine(RepositoryRoot, "003_TalveNor", "src", "XMLData", "EquipmentWrite.xml")
-        Directory.CreateDirectory(Path.GetDirectoryName(strFile))
+    Private Shared ReadOnly strWriteFile As String = Path.Combine(RepositoryRoot, "003_TalveNor", "src", "XMLData", "EquipmentWrite.xml")
+
+    ''' <summary>A request for equipment 1 as the site writes it into XMLData/EquipmentWrite.xml.</summary>
+    Private Shared Sub WriteRequest(ByVal strType As String, ByVal strValue As String, ByVal strAddress As String)
+        Directory.CreateDirectory(Path.GetDirectoryName(strWriteFile))
         Dim table As New DataTable("EquipmetWrite")
         For Each strColumn As String In {"EquipmentMasterWriteId", "EquipmentMasterId", "EquipmentName", "EquipmentId", "EquipmentType", "LogDatetime",
                                          "SettingParameterLabel", "SettingParameterValue", "SettingParameterType", "Status", "StatusDescription", "CompanyId", "CompanyCode", "ModbusAddress"}
             table.Columns.Add(strColumn)
         Next
-        table.Rows.Add("0", "1", "HUMIDITY CHAMBER 1", "127.0.0.1", "HC", Now.ToString("dd-MM-yyyy HH:mm:ss"), "TEMPERATURE SET VALUE", "26.5", "TSV", "PENDING", "", "1", "1", "4")
+        table.Rows.Add("0", "1", "HUMIDITY CHAMBER 1", "127.0.0.1", "HC", Now.ToString("dd-MM-yyyy HH:mm:ss"), strType, strValue, strType, "PENDING", "", "1", "1", strAddress)
         Dim ds As New DataSet("NewDataSet")
         ds.Tables.Add(table)
-        ds.WriteXml(strFile)
+        ds.WriteXml(strWriteFile)
+    End Sub
+
+    Private Shared Function RequestDone() As Boolean
+        Dim result As New DataSet
+        result.ReadXml(strWriteFile)
+        Return result.Tables(0).Rows(0)("Status").ToString() = "DONE"
+    End Function
+
+    <Fact>
+    Public Sub SettingWriteRequest_ReachesTheControllersRegister_AndIsMarkedDone()
+        WriteRequest("TSV", "26.5", "4")
         Try
             Assert.True(WaitFor(Function() ReadRegister(4) = 265, 90))
-            Assert.True(WaitFor(Function()
-                                    Dim result As New DataSet
-                                    result.ReadXml(strFile)
-                                    Return result.Tables(0).Rows(0)("Status").ToString() = "DONE"
-                                End Function, 60))
+            Assert.True(WaitFor(AddressOf RequestDone, 60))
         Finally
-            File.Delete(strFile)
+            File.Delete(strWriteFile)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub EquipmentInformationRequest_UpdatesTheEquipmentMasterFromTheController()
+        Using conn As New SqlConnection("Data Source=127.0.0.1,14330;Initial Catalog=ICDAS_3_0;User ID=icdas;Password=Icdas#3")
+            conn.Open()
+            Call New SqlCommand("UPDATE EquipmentMaster SET TempratureLowerLimit = 0 WHERE EquipmentMasterId = 1", conn).ExecuteNonQuery()
+            WriteRequest("EIR", "", "")
+            Try
+                ' Register 5 of the controller stand-in: the temperature lower limit, 230 in tenths.
+                Assert.True(WaitFor(Function() CDbl(New SqlCommand("SELECT TempratureLowerLimit FROM EquipmentMaster WHERE EquipmentMasterId = 1", conn).ExecuteScalar()) = 23, 90))
+                Assert.True(WaitFor(AddressOf RequestDone, 30))
+            Finally
+                File.Delete(strWriteFile)
+            End Try
+        End Using
     End Sub
 End Class
