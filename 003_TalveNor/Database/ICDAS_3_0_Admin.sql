@@ -75,6 +75,9 @@ INSERT IGNORE INTO App_ProjectSearch (SearchCode, SearchQuery, SearchColumns, Se
   ('CompanyMaster', 'App_Company_Search#CompanyLevel|1|TinyInt|0|I',
    'Id@0@L,Total@0@L,Name@40@L,Code@20@L,Belongs To@30@L',
    'App_Company_Delete#RecordIds|@Col1|NVarChar|4000|I,CompanyLevel|1|TinyInt|0|I,UserName|sssLoginName|NVarChar|100|I'),
+  ('BranchMaster', 'App_Company_Search#CompanyLevel|3|TinyInt|0|I',
+   'Id@0@L,Total@0@L,Name@40@L,Code@20@L,Belongs To@30@L',
+   'App_Company_Delete#RecordIds|@Col1|NVarChar|4000|I,CompanyLevel|3|TinyInt|0|I,UserName|sssLoginName|NVarChar|100|I'),
   ('UnitMaster', 'App_UnitMaster_Search', 'Id@0@L,Total@0@L,Unit@40@L,Alias@30@L,Details@28@L',
    'App_UnitMaster_Delete#RecordIds|@Col1|NVarChar|4000|I,UserName|sssLoginName|NVarChar|100|I'),
   ('UserGroup', 'App_UserGroup_Search', 'Id@0@L,Total@0@L,User Group@40@L,Details@40@L,Status@18@C',
@@ -178,7 +181,7 @@ CREATE PROCEDURE App_Company_Delete(RecordIds VARCHAR(4000), CompanyLevel TINYIN
 BEGIN
   DELETE c FROM App_Company c
   WHERE FIND_IN_SET(c.BranchId, REPLACE(RecordIds, '@', ',')) AND c.CompanyLevel = CompanyLevel
-    AND NOT EXISTS (SELECT 1 FROM App_Company k WHERE k.GroupId = c.BranchId AND k.BranchId <> c.BranchId)
+    AND c.BranchId NOT IN (SELECT p.GroupId FROM (SELECT DISTINCT k.GroupId FROM App_Company k WHERE k.BranchId <> k.GroupId) p)
     AND NOT EXISTS (SELECT 1 FROM App_UserMaster u WHERE u.CompanyId = c.BranchId);
   SET ReturnMessage = CONCAT(ROW_COUNT(), ' RECORD(S) DELETED SUCCESSFULLY');
 END$$
@@ -279,7 +282,7 @@ CREATE PROCEDURE App_UserGroup_List(RecordKeyId BIGINT)
 -- Every menu entry with the group's rights on it (0 where none are stored yet).
 DROP PROCEDURE IF EXISTS App_UserGroupAccess_ListData$$
 CREATE PROCEDURE App_UserGroupAccess_ListData(UserGroupId BIGINT)
-  SELECT g.UserGroupId, g.UserGroupName, IFNULL(a.AccessId, 0) AS AccessId, m.MenuCode, m.MenuName, m.MenuLevel,
+  SELECT g.UserGroupId, g.UserGroupName, IFNULL(a.AccessId, 0) AS AccessId, m.MenuCode, m.MenuGroup, m.MenuName, m.MenuLevel,
          m.MenuLevelType, m.MenuType, IFNULL(a.ViewAccess, 0) AS ViewAccess, IFNULL(a.AddAccess, 0) AS AddAccess,
          IFNULL(a.EditAccess, 0) AS EditAccess, IFNULL(a.SaveAccess, 0) AS SaveAccess,
          IFNULL(a.DeleteAccess, 0) AS DeleteAccess, IFNULL(a.PrintAccess, 0) AS PrintAccess

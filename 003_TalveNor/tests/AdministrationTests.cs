@@ -20,7 +20,7 @@ namespace TalveNor.Tests
     {
         public const string C = "ctl00$ContentPlaceHolder1$", W = C + "wzMain$", T = C + "ucToolBar$", G = W + "ucSearchGrid$";
         private readonly CookieContainer cookies = new CookieContainer();
-        public string Body;
+        public string Body, ContentType;
 
         public static object Sql(string strSql, params object[] values)
         {
@@ -51,15 +51,28 @@ namespace TalveNor.Tests
         public bool SignedIn;
 
         /// <summary>GET or POST; the body lands in Body, the redirect's target comes back.</summary>
-        public string Send(string path, IDictionary<string, string> form = null)
+        public string Send(string path, IDictionary<string, string> form = null, string fileField = null, byte[] file = null)
         {
             HttpWebRequest request = (HttpWebRequest)WebRequest.Create(SiteFixture.BaseUrl + path);
             request.AllowAutoRedirect = false;
             request.CookieContainer = cookies;
             request.Timeout = 120000;
-            if (form != null)
+            if (file != null)
             {
-                byte[] data = Encoding.UTF8.GetBytes(string.Join("&", form.Select(f => Uri.EscapeDataString(f.Key) + "=" + Uri.EscapeDataString(f.Value))));
+                string boundary = "----b" + Guid.NewGuid().ToString("N");
+                MemoryStream ms = new MemoryStream();
+                Action<string> write = t => { byte[] d = Encoding.UTF8.GetBytes(t); ms.Write(d, 0, d.Length); };
+                foreach (KeyValuePair<string, string> f in form) write("--" + boundary + "\r\nContent-Disposition: form-data; name=\"" + f.Key + "\"\r\n\r\n" + f.Value + "\r\n");
+                write("--" + boundary + "\r\nContent-Disposition: form-data; name=\"" + fileField + "\"; filename=\"logo.png\"\r\nContent-Type: image/png\r\n\r\n");
+                ms.Write(file, 0, file.Length);
+                write("\r\n--" + boundary + "--\r\n");
+                request.Method = "POST";
+                request.ContentType = "multipart/form-data; boundary=" + boundary;
+                using (Stream stream = request.GetRequestStream()) ms.WriteTo(stream);
+            }
+            else if (form != null)
+            {
+                byte[] data = Encoding.UTF8.GetBytes(string.Join("&", form.Select(f => WebUtility.UrlEncode(f.Key) + "=" + WebUtility.UrlEncode(f.Value))));
                 request.Method = "POST";
                 request.ContentType = "application/x-www-form-urlencoded";
                 using (Stream stream = request.GetRequestStream()) stream.Write(data, 0, data.Length);
@@ -67,6 +80,7 @@ namespace TalveNor.Tests
             HttpWebResponse response;
             try { response = (HttpWebResponse)request.GetResponse(); }
             catch (WebException ex) when (ex.Response != null) { response = (HttpWebResponse)ex.Response; }
+            ContentType = response.ContentType;
             using (response)
             using (StreamReader reader = new StreamReader(response.GetResponseStream(), Encoding.UTF8))
             {
@@ -79,7 +93,10 @@ namespace TalveNor.Tests
         public string Open(string path) { return Send(path); }
 
         /// <summary>A postback of the page shown: its fields, the event target and the changed fields.</summary>
-        public string Post(string path, string target, params string[] fields)
+        public string Post(string path, string target, params string[] fields) { return PostFile(path, target, null, null, fields); }
+
+        /// <summary>A postback with a file in the field fileField (multipart), or without one (file null).</summary>
+        public string PostFile(string path, string target, string fileField, byte[] file, params string[] fields)
         {
             Dictionary<string, string> form = new Dictionary<string, string>();
             foreach (Match m in Regex.Matches(Body, "<input[^>]*>"))
@@ -98,7 +115,7 @@ namespace TalveNor.Tests
             form["__EVENTTARGET"] = target;
             form["__EVENTARGUMENT"] = string.Empty;
             for (int i = 0; i < fields.Length; i += 2) form[fields[i]] = fields[i + 1];
-            return Send(path, form);
+            return Send(path, form, fileField, file);
         }
 
         private static string Attr(string tag, string name)
@@ -195,6 +212,80 @@ namespace TalveNor.Tests
             b.Post("UserMaster", T + "btnSave", fields.Concat(new[] { W + "ddlUserGroup$ddl", "1" }).ToArray());
             Assert.Contains("RECORD ADDED SUCCESSFULLY", b.Alerts);
             Assert.True(new AdminBrowser(strLogin, "Secret123").SignedIn);
+        }
+
+        [Fact]
+        public void Company_AddFindEditDelete()
+        {
+            string strName = AdminBrowser.Unique("Co");
+            AddFindEditDelete("CompanyMaster", strName, new[] { W + "txtCompanyName", strName, W + "txtCompanyCode", "K" + strName.Substring(2, 6),
+                W + "ddlGeographicalGroup$ddl", "2", W + "optRecordStatus", "Active" }, W + "txtCompanyCode", "R" + strName.Substring(2, 6), "App_Company", "CompanyCode");
+        }
+
+        [Fact]
+        public void Branch_NeedsItsCompany_AndTakesALogo()
+        {
+            string strName = AdminBrowser.Unique("Br"), path = "BranchMaster";
+            AdminBrowser b = new AdminBrowser();
+            b.Open(path);
+            b.Post(path, T + "btnAdd");
+            string[] fields = { W + "txtCompanyName", strName, W + "ddlGeographicalGroup$ddl", "1", W + "optRecordStatus", "Active" };
+            b.Post(path, T + "btnSave", fields);
+            Assert.Equal("PLEASE SELECT COMPANY GROUP INFO", b.Alerts);
+            b.Post(path, T + "btnSave", fields.Concat(new[] { W + "ddlCompanyGroup$ddl", "1" }).ToArray());
+            Assert.Contains("RECORD ADDED SUCCESSFULLY", b.Alerts);
+            string strId = Convert.ToString(AdminBrowser.Sql("SELECT BranchId FROM App_Company WHERE CompanyName = @p0 AND CompanyLevel = 3 AND GroupId = 1", strName));
+            b.OpenFound(path, strName);
+            b.Post(path, W + "StepNavigationTemplateContainerID$btnStepNext");
+            byte[] png = Convert.FromBase64String("iVBORw0KGgoAAAANSUhEUgAAAAEAAAABCAYAAAAfFcSJAAAADUlEQVR42mNk+M9QDwADhgGAWjR9awAAAABJRU5ErkJggg==");
+            b.PostFile(path, "", AdminBrowser.C + "wzMain$fuplLogosmall", png);
+            string root = AppDomain.CurrentDomain.BaseDirectory;
+            while (!Directory.Exists(Path.Combine(root, "003_TalveNor", "src"))) root = Path.GetDirectoryName(root);
+            string strLogo = Path.Combine(root, "003_TalveNor", "src", "CompanyLogo", strId + "_Logo_Small.png");
+            try
+            {
+                byte[] saved = File.ReadAllBytes(strLogo);   // PNG: width and height at bytes 16 and 20 of IHDR
+                Assert.Equal(new byte[] { 0, 0, 0, 150, 0, 0, 0, 150 }, saved.Skip(16).Take(8).ToArray());
+                b.Post(path, W + "btnLogoRefresh");
+                Assert.Contains("CompanyLogo/" + strId + "_Logo_Small.png", b.Body);
+            }
+            finally { File.Delete(strLogo); AdminBrowser.Sql("DELETE FROM App_Company WHERE BranchId = @p0", strId); }
+        }
+
+        [Fact]
+        public void UserGroup_AddWithRights()
+        {
+            string strName = AdminBrowser.Unique("Grp");
+            AdminBrowser b = new AdminBrowser();
+            b.Open("UserGroup");
+            b.Post("UserGroup", T + "btnAdd");
+            b.Post("UserGroup", T + "btnSave", W + "txtGroupName", strName, W + "txtUserGroupDetails", "d", W + "optRecordStatus", "Active");
+            Assert.Contains("RECORDS ADDED / UPDATED SUCCESSFULLY", b.Alerts);
+            Match row = Regex.Match(b.Body, ">UM02</td>.*?name=\"([^\"]*chkViewAccess)\"", RegexOptions.Singleline);
+            Assert.True(row.Success);
+            b.Post("UserGroup", T + "btnSave", row.Groups[1].Value, "on");
+            Assert.Contains("RECORDS ADDED / UPDATED SUCCESSFULLY", b.Alerts);
+            Assert.Equal("UM02", Convert.ToString(AdminBrowser.Sql("SELECT GROUP_CONCAT(a.MenuCode) FROM App_UserGroupAccess a JOIN App_UserGroup g ON g.UserGroupId = a.UserGroupId " +
+                "WHERE g.UserGroupName = @p0 AND a.ViewAccess = 1", strName)));
+            AdminBrowser.Sql("DELETE FROM App_UserGroup WHERE UserGroupName = @p0", strName);
+        }
+
+        /// <summary>Print on the search step opens the PDF page, which sends the PDF on its own postback.</summary>
+        [Theory]
+        [InlineData("UserGroup")]
+        [InlineData("UserMaster")]
+        public void Print_GivesPdf(string path)
+        {
+            AdminBrowser b = new AdminBrowser();
+            b.Open(path);
+            b.Post(path, AdminBrowser.G + "btnSearch1", AdminBrowser.G + "txtSearch", "");
+            b.Post(path, T + "btnPrint");
+            string strReport = Regex.Match(b.Body, "window.open\\('([^']*)'").Groups[1].Value;
+            Assert.Contains("PdfReport.aspx?", strReport);
+            b.Open(strReport);
+            b.Post(strReport, "", "btnDisplayReport", "Display Report");
+            Assert.StartsWith("application/pdf", b.ContentType);
+            Assert.StartsWith("%PDF", b.Body);
         }
     }
 }

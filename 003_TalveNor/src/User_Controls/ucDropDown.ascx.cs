@@ -39,9 +39,8 @@ namespace TalveNor.User_Controls
         {
             DropDownChangeArgs e = new DropDownChangeArgs(SelectedText, SelectedValue);
 
-            // Throws if no handler is attached; host pages must subscribe before the list can post
-            // a change.
-            DropDownChange(this, e);
+            // A host page that does not subscribe (Company) just takes the new selection.
+            DropDownChange?.Invoke(this, e);
         }
         #endregion
         #endregion

@@ -455,11 +455,11 @@ namespace TalveNor.ICDAS_3_0.Administrator
                     txtCommunicationPort.Text = dr["CommunicationPort"].ToString() ;
                     if (dr["Parity"].ToString() != "")
                     {
-                        optParity.SelectedItem.Text = dr["Parity"].ToString() ;
+                        optParity.SelectedValue = dr["Parity"].ToString() ;
                     }
                     if (dr["BaudRate"].ToString() != "")
                     {
-                        optBaudRate.SelectedItem.Text = dr["BaudRate"].ToString() ;
+                        optBaudRate.SelectedValue = dr["BaudRate"].ToString() ;
                     }
                     if (dr["DataBits"].ToString() != "")
                     {
