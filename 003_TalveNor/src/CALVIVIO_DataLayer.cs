@@ -266,7 +266,7 @@ public class CALVIVIO_DataLayer
     /// <summary>Backs the main database up into the folder; the file's path comes back.</summary>
     public void NewDatabaseBackup(string strFolder, out string strBackupFile)
     {
-        strBackupFile = Path.Combine(strFolder, strDBDatabaseName + "_" + DateTime.Now.ToString("dd-MM-yyyy") + ".bak");
+        strBackupFile = Path.Combine(strFolder, strDBDatabaseName + ".bak"); // the name the page downloads
         SqlParameter[] parameters = { new SqlParameter("@DatabaseName", strDBDatabaseName), new SqlParameter("@BackupFile", strBackupFile) };
         Execute("BACKUP DATABASE @DatabaseName TO DISK = @BackupFile WITH INIT", parameters, CommandType.Text);
     }

@@ -58,5 +58,152 @@ namespace TalveNor.Tests
             Assert.Contains("TEST SMS SENT SUCCESSFULLY", b.Alerts);
             Assert.Equal(1L, Convert.ToInt64(AdminBrowser.Sql("SELECT COUNT(*) FROM SMSLog WHERE MobileNo = @p0", strMobile)));
         }
+
+        private static string XmlData(params string[] parts)
+        {
+            string root = AppDomain.CurrentDomain.BaseDirectory;
+            while (!System.IO.Directory.Exists(System.IO.Path.Combine(root, "003_TalveNor", "src"))) root = System.IO.Path.GetDirectoryName(root);
+            return System.IO.Path.Combine(new[] { root, "003_TalveNor", "src", "XMLData" }.Concat(parts).ToArray());
+        }
+
+        private static int DrhdCount()
+        {
+            string strPath = XmlData("EquipmentWrite.xml");
+            return System.IO.File.Exists(strPath) ? Regex.Matches(System.IO.File.ReadAllText(strPath), "<SettingParameterType>DRHD</SettingParameterType>").Count : 0;
+        }
+
+        /// <summary>A restore request is queued for the server service (DRHD in EquipmentWrite.xml) and its state shown.</summary>
+        [Fact]
+        public void RestoreHistoryDatabase_QueuesRequest()
+        {
+            int intBefore = DrhdCount();
+            AdminBrowser b = new AdminBrowser();
+            b.Open("Restore_History_Database");
+            b.Post("Restore_History_Database", "", C + "btnGenerateRequest", "Generate Request");
+            try
+            {
+                Assert.True(DrhdCount() > intBefore);
+                Assert.Contains("PENDING", b.Body);
+            }
+            finally
+            {
+                // Take the request back, so that no server service restores the history database for a test.
+                System.Data.DataSet ds = new System.Data.DataSet();
+                ds.ReadXml(XmlData("EquipmentWrite.xml"));
+                System.Data.DataRow[] rows = ds.Tables[0].Select("SettingParameterType = 'DRHD' AND Status = 'PENDING'");
+                if (rows.Length > 0) { rows[rows.Length - 1].Delete(); ds.AcceptChanges(); ds.WriteXml(XmlData("EquipmentWrite.xml")); }
+            }
+        }
+
+        /// <summary>The page shows what the local service wrote for a communication group and what the server service wrote.</summary>
+        [Fact]
+        public void SystemDiagnosis_ShowsStatusFiles()
+        {
+            string strCode = AdminBrowser.Unique("g"), strState = AdminBrowser.Unique("ONLINE");
+            AdminBrowser.Sql("INSERT INTO App_Company (CompanyLevel, GroupId, CompanyCode, CompanyName) VALUES (2, 1, @p0, @p0)", strCode);
+            string strLocal = XmlData("LOCAL_SERVICE_STATUS", "SystemDiagnosis_" + strCode + ".xml"), strServer = XmlData("SERVER_SERVICE_STATUS", "SystemDiagnosis_Server.xml");
+            string strSaved = System.IO.File.Exists(strServer) ? System.IO.File.ReadAllText(strServer) : null;
+            try
+            {
+                System.IO.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(strLocal));
+                System.IO.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(strServer));
+                System.Data.DataTable t = new System.Data.DataTable("SystemDiagnosis");
+                foreach (string c in "EquipmentMasterId,EquipmentName,StatusOnline,ServiceStatus,LogStatus,AlarmLogsStatus,RealTime,BioMetric,CompanyCode,MSMQStatus,LastLogDateTime".Split(',')) t.Columns.Add(c);
+                t.Rows.Add("1", "HUMIDITY CHAMBER 1", "ONLINE", strState, "", "", "OK", "", strCode, "OK", "");
+                t.WriteXml(strLocal);
+                System.Data.DataTable s = new System.Data.DataTable("ServiceStatus");
+                s.Columns.Add("Service Step"); s.Columns.Add("Service Step Value");
+                s.Rows.Add("MSMQ READER", strState + "S");
+                s.WriteXml(strServer, System.Data.XmlWriteMode.WriteSchema);
+                AdminBrowser b = new AdminBrowser();
+                b.Open("SystemDiagnosis");
+                b.Post("SystemDiagnosis", C + "ddlCommGroup", C + "ddlCommGroup", strCode);
+                Assert.Contains(">" + strState + "<", b.Body);
+                b.Post("SystemDiagnosis", "", C + "wzMain$StartNavigationTemplateContainerID$btnNext", "Server Service");
+                Assert.Contains(">" + strState + "S<", b.Body);
+            }
+            finally
+            {
+                System.IO.File.Delete(strLocal);
+                if (strSaved != null) System.IO.File.WriteAllText(strServer, strSaved); else System.IO.File.Delete(strServer);
+                AdminBrowser.Sql("DELETE FROM App_Company WHERE CompanyCode = @p0", strCode);
+            }
+        }
+
+        /// <summary>A department is saved with one of its alarm events as an event, found again with it, and printed.</summary>
+        [Fact]
+        public void Department_SavesAlarmEventsAndPrints()
+        {
+            string W = AdminBrowser.W, T = AdminBrowser.T, strName = AdminBrowser.Unique("Dept");
+            try
+            {
+                AdminBrowser b = new AdminBrowser();
+                b.Open("Department");
+                b.Post("Department", T + "btnAdd");
+                b.Post("Department", T + "btnSave", W + "txtDepartmentName", strName, W + "ddlCommGroup$ddl", "1", W + "ddlArchiveMonth", "6");
+                Assert.Contains("RECORDS ADDED / UPDATED SUCCESSFULLY", b.Alerts);
+                b.Post("Department", T + "btnSave", W + "grdAlarmEvent$ctl02$chkAlarmEventId", "on", W + "grdAlarmEvent$ctl02$AlarmType", "E");
+                Assert.Contains("RECORDS ADDED / UPDATED SUCCESSFULLY", b.Alerts);
+                Assert.Equal(1L, Convert.ToInt64(AdminBrowser.Sql("SELECT COUNT(*) FROM App_Company_AlarmEvent e JOIN App_Company c ON c.BranchId = e.CompanyId " +
+                    "WHERE c.CompanyName = @p0 AND c.CompanyLevel = 3 AND c.AchiveMonth = 6 AND e.AlarmType = 'E'", strName)));
+                b.OpenFound("Department", strName);
+                Assert.Equal(strName, b.Value(W + "txtDepartmentName"));
+                b.Post("Department", "", W + "StepNavigationTemplateContainerID$btnStepNext", "Next");
+                Assert.Matches("checked=\"checked\"[^>]*name=\"" + Regex.Escape(W + "grdAlarmEvent$ctl02$chkAlarmEventId") + "\"|name=\"" + Regex.Escape(W + "grdAlarmEvent$ctl02$chkAlarmEventId") + "\"[^>]*checked=\"checked\"", b.Body);
+                Assert.Equal("E", Selected(b.Body, W + "grdAlarmEvent$ctl02$AlarmType"));
+                b.Post("Department", T + "btnPrint");
+                string strReport = Regex.Match(b.Body, "window.open\\('([^']*)'").Groups[1].Value;
+                b.Open(strReport);
+                b.Post(strReport, "", "btnDisplayReport", "Display Report");
+                Assert.StartsWith("%PDF", b.Body);
+            }
+            finally
+            {
+                AdminBrowser.Sql("DELETE e FROM App_Company_AlarmEvent e JOIN App_Company c ON c.BranchId = e.CompanyId WHERE c.CompanyName = @p0", strName);
+                AdminBrowser.Sql("DELETE FROM App_Company WHERE CompanyName = @p0 AND CompanyLevel = 3", strName);
+            }
+        }
+
+        /// <summary>A backup is made into the local backup path and downloaded.</summary>
+        [Fact]
+        public void Backup_MakesAndDownloadsBackup()
+        {
+            string W = AdminBrowser.W, strFolder = System.IO.Path.Combine(System.IO.Path.GetTempPath(), AdminBrowser.Unique("bk"));
+            System.IO.Directory.CreateDirectory(strFolder);
+            object saved = AdminBrowser.Sql("SELECT BackupLocalPath FROM App_ApplicationSetup ORDER BY ApplicationSetupId LIMIT 1");
+            object remote = AdminBrowser.Sql("SELECT BackupRemotePath FROM App_ApplicationSetup ORDER BY ApplicationSetupId LIMIT 1");
+            try
+            {
+                AdminBrowser.Sql("UPDATE App_ApplicationSetup SET BackupLocalPath = @p0, BackupRemotePath = '' ORDER BY ApplicationSetupId LIMIT 1", strFolder);
+                AdminBrowser b = new AdminBrowser();
+                b.Open("Backup");
+                b.Post("Backup", "", W + "btnStepNext1", "Backup Now");
+                string strFile = System.IO.Path.Combine(strFolder, "ICDAS_3_0.bak");
+                Assert.True(System.IO.File.Exists(strFile), b.Body.Length > 0 ? Regex.Match(b.Body, "lblBackupMsg[^>]*>[^<]*").Value : "");
+                b.Post("Backup", W + "Timer1");
+                Assert.Contains("Database Backup Request sent", b.Body);
+                b.Post("Backup", W + "btnDownload");
+                Assert.StartsWith("application/octet-stream", b.ContentType);
+                Assert.Equal(new System.IO.FileInfo(strFile).Length, (long)b.Body.Length);
+                b.Open("ICDAS_3_0/Administrator/DownloadFile.ashx?FilePath=" + Uri.EscapeDataString(strFile));
+                Assert.StartsWith("application/octet-stream", b.ContentType);
+                // Contains, not StartsWith: the xsp4 stand-in chunks the flushed handler's output twice (chunk sizes show in the body).
+                Assert.Contains(System.IO.File.ReadAllText(strFile).Substring(0, 20), b.Body);
+            }
+            finally
+            {
+                AdminBrowser.Sql("UPDATE App_ApplicationSetup SET BackupLocalPath = @p0, BackupRemotePath = @p1 ORDER BY ApplicationSetupId LIMIT 1", saved, remote);
+                System.IO.Directory.Delete(strFolder, true);
+            }
+        }
+
+        /// <summary>Company information names the application's edition.</summary>
+        [Fact]
+        public void CompanyInformation_ShowsVersion()
+        {
+            AdminBrowser b = new AdminBrowser();
+            b.Open("Company_Information");
+            Assert.Matches(">ICDAS 3\\.0[^<]*</span>", b.Body);
+        }
     }
 }

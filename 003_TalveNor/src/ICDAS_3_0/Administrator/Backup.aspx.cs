@@ -228,7 +228,7 @@ namespace TalveNor.ICDAS_3_0.Administrator
             DAL = null;
             dsConfigData.Dispose();
 
-            System.IO.FileInfo file = new System.IO.FileInfo(backupPath + "\\" + ConfigurationManager.AppSettings["DatabaseName"].ToString() + ".bak");
+            System.IO.FileInfo file = new System.IO.FileInfo(backupPath + "\\" + clsCryptography.Decrypt(ConfigurationManager.AppSettings["DBDatabaseName"].ToString()) + ".bak");
           
             if (file.Exists)
             {

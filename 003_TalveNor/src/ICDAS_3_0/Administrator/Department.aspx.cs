@@ -543,6 +543,9 @@ namespace TalveNor.ICDAS_3_0.Administrator
                 {
                     List<SqlParameter> sqlList = new List<SqlParameter>();
                     
+                    // Under Mono a radio list in a hidden panel (e-mail/SMS off system-wide) loses its choice on postback: keep it off.
+                    if (optEmailStatus.SelectedIndex < 0) optEmailStatus.SelectedValue = "1";
+                    if (optSMSSystem.SelectedIndex < 0) optSMSSystem.SelectedValue = "1";
                     // Index 0 of the status list is the "on" choice. Hours and minutes must both
                     // be chosen away from the "-1" placeholder before saving.
                     if(optEmailStatus.SelectedIndex==0)

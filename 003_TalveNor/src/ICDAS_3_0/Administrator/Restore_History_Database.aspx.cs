@@ -100,7 +100,7 @@ namespace TalveNor.ICDAS_3_0.Administrator
                         DataRow[] dr = objds.Tables[0].Select("SettingParameterType = 'DRHD'");
                         if (dr.ToList().Count > 0)
                         {
-                            lblWriteDateTime.Text = Convert.ToDateTime(dr[dr.Length - 1]["LogDatetime"].ToString()).ToString("dd-MM-yyyy HH:mm:ss");
+                            lblWriteDateTime.Text = dr[dr.Length - 1]["LogDatetime"].ToString(); // stored as dd-MM-yyyy HH:mm:ss, which Convert.ToDateTime misreads outside day-first cultures
                             lblStatus.Text = dr[dr.Length - 1]["Status"].ToString();
                             lblStatusDecription.Text = dr[dr.Length - 1]["StatusDescription"].ToString();
                         }
