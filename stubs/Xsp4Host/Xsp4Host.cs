@@ -97,7 +97,9 @@ internal class ListenerWorkerRequest : HttpWorkerRequest
     public override string GetQueryString() { return Request.Url.Query.TrimStart('?'); }
     public override string GetRawUrl() { return Request.RawUrl; }
     public override string GetHttpVerbName() { return Request.HttpMethod; }
-    public override string GetHttpVersion() { return "HTTP/" + Request.ProtocolVersion; }
+    // HTTP/1.0 towards System.Web, so that it leaves the framing of a response without a length
+    // (chunked) to the listener rather than writing chunks itself.
+    public override string GetHttpVersion() { return "HTTP/1.0"; }
     public override string GetRemoteAddress() { return Request.RemoteEndPoint.Address.ToString(); }
     public override int GetRemotePort() { return Request.RemoteEndPoint.Port; }
     public override string GetLocalAddress() { return Request.LocalEndPoint.Address.ToString(); }
@@ -161,8 +163,8 @@ internal class ListenerWorkerRequest : HttpWorkerRequest
     public override void SendUnknownResponseHeader(string name, string value)
     {
         if (string.Equals(name, "Content-Length", StringComparison.OrdinalIgnoreCase)) Response.ContentLength64 = long.Parse(value);
-        else if (string.Equals(name, "Transfer-Encoding", StringComparison.OrdinalIgnoreCase)) Response.SendChunked = true;
-        else if (!string.Equals(name, "Keep-Alive", StringComparison.OrdinalIgnoreCase)) Response.Headers.Add(name, value);
+        else if (!string.Equals(name, "Keep-Alive", StringComparison.OrdinalIgnoreCase) && !string.Equals(name, "Transfer-Encoding", StringComparison.OrdinalIgnoreCase))
+            Response.Headers.Add(name, value);
     }
 
     public override void SendResponseFromMemory(byte[] data, int length)
