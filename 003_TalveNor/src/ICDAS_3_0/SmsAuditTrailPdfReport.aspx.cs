@@ -39,6 +39,9 @@ namespace TalveNor.ICDAS_3_0
         GeneralFunction objGeneralFunction = new GeneralFunction();        
         #endregion
 
+        /// <summary>The log the report reads (EmailAuditTrailPdfReport reads the e-mail log).</summary>
+        protected virtual string ReportProcedure { get { return "SMSLog_Rpt"; } }
+
         #region Page Load
         protected void Page_Load(object sender, EventArgs e)
         {
@@ -123,7 +126,7 @@ namespace TalveNor.ICDAS_3_0
             }
             Parameterlist.Add(objGeneralFunction.GetSqlParameter("@OrderBy", Session["SMSATOrderBy"].ToString(), SqlDbType.TinyInt, 0, ParameterDirection.Input));
 
-            myDataset = dlayer.GetDataSet("SMSLog_Rpt", Parameterlist.ToArray(), string.Empty);
+            myDataset = dlayer.GetDataSet(ReportProcedure, Parameterlist.ToArray(), string.Empty);
 
             DataTable reportData = myDataset.Tables[0];
 

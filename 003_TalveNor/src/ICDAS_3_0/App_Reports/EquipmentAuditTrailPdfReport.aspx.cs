@@ -368,8 +368,8 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 if (Session["EATUserList"] == null)
                     Session["EATUserList"] = string.Empty;
 
-                if (Session["EATEquipmentList"] == null)
-                    Session["EATEquipmentList"] = string.Empty;
+                if (Session["EATEquipmentName"] == null)
+                    Session["EATEquipmentName"] = string.Empty;
             }
         }
 

@@ -589,7 +589,7 @@ namespace TalveNor.ICDAS_3_0.App_Reports
         }
         protected void ddlFormats_SelectedIndexChanged(object sender, EventArgs e)
         {
-            if (this.Page.RouteData.Values["BookType"].ToString() == "EMAT" && ddlFormats.SelectedValue == "EMATEM")
+            if (this.Page.RouteData.Values["BookType"].ToString() == "EMAT" && ddlFormats.SelectedValue == "S")
                 dvEmailMsg.Attributes.Add("class", "hidden");
             else
                 dvEmailMsg.Attributes.Add("class", "row");

@@ -442,9 +442,10 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 if (this.ddlEquipment.SelectedIndex > 0)
                 {
                     GetReportDates();
-                    Session["AATReportName"] = "Alarm AuditTrail Trend Report";
-                    Session["AATEquipmentName"] = this.ddlEquipment.SelectedValue;
-                    Session["AATAlarmType"] = this.ddlAlarmType.SelectedValue;
+                    Session["ATRReportName"] = "Alarm AuditTrail Trend Report";
+                    Session["ATRReportFromDate"] = Session["AATReportFromDate"]; Session["ATRReportToDate"] = Session["AATReportToDate"];
+                    Session["ATRReportBranchId"] = Session["BranchId"].ToString(); Session["ATRFilterParameter"] = string.Empty;
+                    Session["ATREquipmentName"] = this.ddlEquipment.SelectedValue;
                     System.Web.UI.ScriptManager.RegisterClientScriptBlock(Page, Page.GetType(), "windowKey", "window.open('AlarmLogTrendPdfReport');", true);
                 }
                 else

@@ -1,0 +1,165 @@
+using System;
+using System.Collections.Generic;
+using System.Data;
+using System.Data.SqlClient;
+using System.IO;
+using System.Linq;
+using System.Net;
+using System.Text;
+using System.Text.RegularExpressions;
+using iTextSharp.text.pdf;
+using Xunit;
+
+namespace TalveNor.Tests
+{
+    /// <summary>A signed-in browser of its own new user (pages and PDFs), shared by the report and data-log tests.</summary>
+    public sealed class Browser
+    {
+        public const string P = "ctl00$ContentPlaceHolder1$";
+        private readonly CookieContainer cookies = new CookieContainer();
+        public readonly string Login = "r" + Guid.NewGuid().ToString("N").Substring(0, 8);
+        public string ContentType;
+        public byte[] Bytes;
+        public string Body { get { return Encoding.UTF8.GetString(Bytes); } }
+
+        public Browser()
+        {
+            Sql("INSERT INTO App_UserMaster (CompanyId, UserGroupId, UserName, LoginName, LoginPassword, AccessibleCompanyId, LastPasswordChange) VALUES (1, 1, @p0, @p1, @p2, '1', NOW())",
+                "@p0", "User " + Login, "@p1", clsCryptography.Encrypt(Login), "@p2", clsCryptography.Encrypt("Passw0rd1"));
+            PostBack("Login", Get("Login"), "", "ucLogin$txtLoginName", Login, "ucLogin$txtPassword", "Passw0rd1", "ucLogin$btnLogin", "Log in");
+            PostBack("Login", Body, "ucLogin$tmrLogin", "ucLogin$txtLoginName", Login, "ucLogin$txtPassword", "Passw0rd1");
+        }
+
+        public static DataTable Sql(string sql, params object[] nameValues)
+        {
+            List<SqlParameter> parameters = new List<SqlParameter>();
+            for (int i = 0; i < nameValues.Length; i += 2) parameters.Add(new SqlParameter((string)nameValues[i], nameValues[i + 1]));
+            DataSet ds = new CALVIVIO_DataLayer().GetDataSetSql(sql, parameters.ToArray());
+            return ds.Tables.Count > 0 ? ds.Tables[0] : null;
+        }
+
+        public string Get(string path, IDictionary<string, string> form = null)
+        {
+            HttpWebRequest request = (HttpWebRequest)WebRequest.Create(SiteFixture.BaseUrl + path);
+            request.CookieContainer = cookies;
+            request.Timeout = 180000;
+            if (form != null)
+            {
+                byte[] data = Encoding.UTF8.GetBytes(string.Join("&", form.Select(f => f.Key + "=" + Uri.EscapeDataString(f.Value))));
+                request.Method = "POST";
+                request.ContentType = "application/x-www-form-urlencoded";
+                using (Stream stream = request.GetRequestStream()) stream.Write(data, 0, data.Length);
+            }
+            HttpWebResponse response;
+            try { response = (HttpWebResponse)request.GetResponse(); }
+            catch (WebException ex) when (ex.Response != null) { response = (HttpWebResponse)ex.Response; }
+            using (response)
+            using (MemoryStream memory = new MemoryStream())
+            {
+                response.GetResponseStream().CopyTo(memory);
+                ContentType = response.ContentType;
+                Bytes = memory.ToArray();
+            }
+            return Body;
+        }
+
+        /// <summary>A postback of the page (its hidden fields, the event target, the fields given).</summary>
+        public string PostBack(string path, string page, string target, params string[] fields)
+        {
+            Dictionary<string, string> form = Regex.Matches(page, "<input type=\"hidden\" name=\"(__\\w+)\" id=\"__\\w+\" value=\"([^\"]*)\"")
+                .Cast<Match>().ToDictionary(m => m.Groups[1].Value, m => WebUtility.HtmlDecode(m.Groups[2].Value));
+            form["__EVENTTARGET"] = target;
+            form["__EVENTARGUMENT"] = string.Empty;
+            for (int i = 0; i < fields.Length; i += 2) form[fields[i]] = fields[i + 1];
+            return Get(path, form);
+        }
+
+        /// <summary>A report page as its markup opens it: the page, then its display button posted back.</summary>
+        public void OpenReport(string report)
+        {
+            PostBack(report, Get(report), "", "btnDisplayReport", "Display");
+        }
+
+        /// <summary>The text drawn on the pages of the PDF just received.</summary>
+        public string PdfText()
+        {
+            Assert.Equal("application/pdf", ContentType);
+            Assert.Equal("%PDF", Encoding.ASCII.GetString(Bytes, 0, 4));
+            PdfReader reader = new PdfReader(Bytes);
+            return string.Concat(Enumerable.Range(1, reader.NumberOfPages).Select(i => Encoding.GetEncoding(1252).GetString(reader.GetPageContent(i))));
+        }
+    }
+
+    /// <summary>The audit reports: the report builder's print for each book type and the PDF page it opens.</summary>
+    public class ReportTests : IClassFixture<SiteFixture>
+    {
+        public ReportTests(SiteFixture site) { }
+
+        private static readonly string SiteRoot = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "src"));
+
+        private static string Print(Browser browser, string route, string format, DateTime from, DateTime to, params string[] fields)
+        {
+            string page = browser.Get(route);
+            List<string> form = new List<string> { Browser.P + "ddlFormats", format, Browser.P + "txtFromDate", from.ToString("dd-MM-yyyy"),
+                Browser.P + "ddlFromHours", "00", Browser.P + "ddlFromMins", "00", Browser.P + "txtTodate", to.ToString("dd-MM-yyyy"),
+                Browser.P + "ddlToHrs", "23", Browser.P + "ddlToMins", "59", Browser.P + "btnPrint", "Print" };
+            return browser.PostBack(route, page, "", form.Concat(fields).ToArray());
+        }
+
+        [Theory]
+        [InlineData("UserAuditTrail", "UAT", "U")]
+        [InlineData("CombinedAuditTrail", "CAT", "D")]
+        [InlineData("EquipmentAuditTrail", "EAT", "E")]
+        [InlineData("EmailAuditTrail", "EMAT", "D")]
+        [InlineData("SMSAuditTrail", "SMSAT", "D")]
+        [InlineData("AlarmAuditTrail", "AAT", "D")]
+        [InlineData("AlarmTrend", "ATR", "D")]
+        [InlineData("ReviewedApprovedAuditTrail", "RAAT", "0")]
+        public void EachBookTypesPrint_GivesAPdf_WithTheRowsOfItsFilter(string route, string bookType, string format)
+        {
+            Browser browser = new Browser();
+            string mark = "M" + browser.Login, expected = mark;
+            List<string> fields = new List<string>();
+            switch (bookType)
+            {
+                case "UAT": case "CAT": fields.AddRange(new[] { Browser.P + "txtUserName", browser.Login }); expected = browser.Login; break;
+                case "EAT": Browser.Sql("INSERT INTO EquipmentMasterAuditTrail (EquipmentMasterId, EquipmentName, Parameter, ParameterOldValue, ParameterNewValue, UserName) VALUES (1, 'HUMIDITY CHAMBER 1', @m, '1', '2', @u)", "@m", mark, "@u", browser.Login); break;
+                case "EMAT": Browser.Sql("INSERT INTO EmailLog (EquipmentMasterId, EmailSubject, EmailMessage, EmailToAddress) VALUES (1, @m, 'test', 'a@b.c')", "@m", mark); break;
+                case "SMSAT": Browser.Sql("INSERT INTO SMSLog (EquipmentMasterId, MobileNo, SMSMessage) VALUES (1, '1234', @m)", "@m", mark); break;
+                case "AAT": case "ATR":
+                    Browser.Sql("INSERT INTO EquipmentMasterAlarmAuditTrail (EquipmentMasterId, EquipmentName, AlarmLogDateTime, AlarmEvent, AlarmType) VALUES (1, 'HUMIDITY CHAMBER 1', NOW(), @m, 'A')", "@m", mark);
+                    break;
+                case "RAAT": Browser.Sql("INSERT INTO EquipmentMasterLogReview (EquipmentMasterId, FromDateTime, ToDateTime, ReviewType, UserName) VALUES (1, NOW(), NOW(), 'R', @m)", "@m", mark); break;
+            }
+            string page = Print(browser, route, format, DateTime.Today.AddDays(-1), DateTime.Today, fields.ToArray());
+            string report = Regex.Match(page, "window.open\\('(\\w+)'\\)").Groups[1].Value;
+            Assert.NotEqual("", report);
+            browser.OpenReport(report);
+            Assert.True(browser.ContentType == "application/pdf", browser.Body);
+            string text = browser.PdfText();
+            if (bookType == "ATR") // the trend is a chart: its image is drawn into ~/Image
+                Assert.Contains(Directory.GetFiles(Path.Combine(SiteRoot, "Image"), "imgAlarm*.png"), f => File.GetLastWriteTime(f) > DateTime.Now.AddMinutes(-1));
+            else
+                Assert.True(text.Contains(expected), text);
+        }
+
+        [Fact]
+        public void AnEmptyRange_ShowsTheNoDataImage()
+        {
+            Browser browser = new Browser();
+            Print(browser, "AlarmTrend", "D", new DateTime(2001, 1, 1), new DateTime(2001, 1, 2));
+            browser.OpenReport("AlarmLogTrendPdfReport");
+            Assert.Contains("NoData.png", browser.Body);
+            Assert.DoesNotContain("Session.png", browser.Body);
+        }
+
+        [Fact]
+        public void ARangeOverAYear_IsRefused()
+        {
+            Browser browser = new Browser();
+            string page = Print(browser, "UserAuditTrail", "D", DateTime.Today.AddDays(-400), DateTime.Today);
+            Assert.Contains("bootbox.alert('Invalid Date Range...')", page);
+            Assert.DoesNotContain("window.open", page);
+        }
+    }
+}
