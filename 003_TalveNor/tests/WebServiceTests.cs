@@ -32,7 +32,7 @@ namespace TalveNor.Tests
         // ---------------------------------------------------------------- helpers
 
         /// <summary>Calls a web method; the result element, or null when the method returned nothing.</summary>
-        private static XmlElement Call(string method, params object[] nameValues)
+        internal static XmlElement Call(string method, params object[] nameValues)
         {
             StringBuilder body = new StringBuilder();
             using (XmlWriter w = XmlWriter.Create(body, new XmlWriterSettings { OmitXmlDeclaration = true }))
@@ -82,7 +82,7 @@ namespace TalveNor.Tests
                 .Deserialize(new XmlNodeReader(result));
         }
 
-        private static string CallString(string method, params object[] nameValues)
+        internal static string CallString(string method, params object[] nameValues)
         {
             XmlElement result = Call(method, nameValues);
             return result == null ? null : result.InnerText;
@@ -97,7 +97,7 @@ namespace TalveNor.Tests
             return ds.Tables.Count > 0 ? ds.Tables[0] : null;
         }
 
-        private static string XmlDataPath(params string[] parts)
+        internal static string XmlDataPath(params string[] parts)
         {
             string root = AppDomain.CurrentDomain.BaseDirectory;
             while (!Directory.Exists(Path.Combine(root, "003_TalveNor", "src"))) root = Path.GetDirectoryName(root);
@@ -139,7 +139,7 @@ namespace TalveNor.Tests
         /// A file under XMLData the test adds rows to: created (root only) when missing and then
         /// deleted afterwards; otherwise the test's rows are taken out again.
         /// </summary>
-        private sealed class SharedXmlFile : IDisposable
+        internal sealed class SharedXmlFile : IDisposable
         {
             public readonly string Path;
             private readonly bool created;

@@ -56,7 +56,7 @@ namespace TalveNor.User_Controls
             try
             {   
                 string strDecrypted = clsCryptography.Decrypt(Session["AccessRight"].ToString());
-                if (strDecrypted == null && strDecrypted == string.Empty) { return; }
+                if (strDecrypted == null || strDecrypted == string.Empty) { return; }
                 if (strDecrypted.Substring(3, 1) == "0") { btnContinue.Enabled = false; }
             }
             catch (Exception ex) { }

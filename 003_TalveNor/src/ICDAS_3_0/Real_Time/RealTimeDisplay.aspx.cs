@@ -193,6 +193,8 @@ namespace TalveNor.ICDAS_3_0.Real_Time
                     // limits.
                     BindRealTime();
                     GetLowHighValue();
+                    // The chart and its feed (OnlineGraphData reads Session["EquipmentId"]) follow the pick.
+                    CreateLineChart();
 
                     tblRealTime.Visible = true;
 

@@ -16,6 +16,7 @@ namespace TalveNor.ICDAS_3_0.Real_Time
     public partial class RealTimeRunningHours : System.Web.UI.Page
     {
         GeneralFunction objGeneralFunction = new GeneralFunction();
+        const string strResetFilter = "(SettingParameterType = 'RSRHRCOMP1' or SettingParameterType = 'RSRHRCOMP2' or SettingParameterType = 'RSRHRDH' or SettingParameterType = 'RSRHRHH1' or SettingParameterType = 'RSRHRHH2' or SettingParameterType = 'RSRHRCM')";
         protected void SetStepHighlight()
         {
             try
@@ -348,7 +349,12 @@ namespace TalveNor.ICDAS_3_0.Real_Time
             DataTable dt = new DataTable();
             DataTable eqwritetable = (DataTable)ViewState["EqWriteTable"];
 
-            DataTable Table1 = (DataTable)ViewState["Table"];
+            // The file's other requests (those the grid doesn't list), kept when the file is rewritten.
+            DataSet dsFile = new DataSet();
+            dsFile.ReadXml(Server.MapPath("~/XMLData/EquipmentWrite.xml"));
+            DataTable Table1 = dsFile.Tables[0];
+            foreach (DataRow rowListed in Table1.Select(strResetFilter + " AND CompanyId = '" + Session["BranchId"] + "'")) rowListed.Delete();
+            Table1.AcceptChanges();
 
             bool flag = false;
             int rows = grdWriteEvents.Rows.Count;
@@ -407,10 +413,8 @@ namespace TalveNor.ICDAS_3_0.Real_Time
 
                 try
                 {
-                    // The filtered and updated rows are merged with the table held in
-                    // ViewState["Table"] before the whole file is overwritten. If the merge
-                    // throws, only the filtered rows are written, and all other entries in the
-                    // file are lost.
+                    // The listed rows, with their cancellations, are merged with the file's other
+                    // rows before the whole file is overwritten.
                     dt.Merge(Table1);
                     // This overwrites the shared write file, which holds every equipment's pending
                     // writes.
@@ -463,7 +467,7 @@ namespace TalveNor.ICDAS_3_0.Real_Time
                     {
                         // Only reset request types are shown. This list must match the type codes
                         // written in UserControlLogin.
-                        DataRow[] results = ds.Tables[0].Select("(SettingParameterType = 'RSRHRCOMP1' or SettingParameterType = 'RSRHRCOMP2' or SettingParameterType = 'RSRHRDH' or SettingParameterType = 'RSRHRHH1' or SettingParameterType = 'RSRHRHH2' or SettingParameterType = 'RSRHRCM')");
+                        DataRow[] results = ds.Tables[0].Select(strResetFilter);
 
 
                         DataTable FilteredWriteEvents = ds.Tables[0].Clone();
