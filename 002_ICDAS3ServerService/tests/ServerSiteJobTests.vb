@@ -91,12 +91,17 @@ Public Class ServerSiteJobTests
         worker.Start()
         Dim result As New DataSet
         Dim deadline As Date = Now.AddSeconds(30)
-        Do
-            Thread.Sleep(500)
-            result = New DataSet
-            result.ReadXml(Path.Combine(strXmlData, "UserValidation.xml"))
-        Loop Until result.Tables(0).Select("LoginStatus = 'PENDING'").Length = 0 OrElse Now > deadline
-        Assert.Equal("DONE", result.Tables(0).Select("LoginPassword = 'Operator@123'")(0)("LoginStatus"))
-        Assert.Equal("FAILED", result.Tables(0).Select("LoginPassword = 'wrong'")(0)("LoginStatus"))
+        Try
+            Do
+                Thread.Sleep(500)
+                result = New DataSet
+                result.ReadXml(Path.Combine(strXmlData, "UserValidation.xml"))
+            Loop Until result.Tables(0).Select("LoginStatus = 'PENDING'").Length = 0 OrElse Now > deadline
+            Assert.Equal("DONE", result.Tables(0).Select("LoginPassword = 'Operator@123'")(0)("LoginStatus"))
+            Assert.Equal("FAILED", result.Tables(0).Select("LoginPassword = 'wrong'")(0)("LoginStatus"))
+        Finally
+            File.Delete(Path.Combine(strXmlData, "UserValidation.xml"))
+            File.Delete(Path.Combine(strStartupPath, "XMLData", "UserValidation.xml"))
+        End Try
     End Sub
 End Class
