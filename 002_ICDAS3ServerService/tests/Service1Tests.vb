@@ -15,9 +15,22 @@ Public Class Service1Tests
         Dim strLog As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "LogFiles", "LogFile-" & Now.ToString("dd-MM-yyyy") & "-SERVICE.ini")
         File.Delete(strLog)
 
-        Dim service As New Service1
-        GetType(Service1).GetMethod("OnStart", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(service, New Object() {New String() {}})
+        ' In a domain of its own, so that unloading it ends the workers, which would otherwise read
+        ' the other tests' message queues.
+        Dim domain As AppDomain = AppDomain.CreateDomain("Service1", Nothing, AppDomain.CurrentDomain.SetupInformation)
+        Try
+            domain.DoCallBack(AddressOf StartService)
+            CheckStart(strLog)
+        Finally
+            AppDomain.Unload(domain)
+        End Try
+    End Sub
 
+    Private Shared Sub StartService()
+        GetType(Service1).GetMethod("OnStart", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(New Service1, New Object() {New String() {}})
+    End Sub
+
+    Private Shared Sub CheckStart(ByVal strLog As String)
         Assert.Contains("SERVICE Started", File.ReadAllText(strLog))
         Dim steps = DiagnosisSteps()
         Assert.Contains("EMAIL NOT ENABLED", steps("EMAIL ENABLED"))
