@@ -33,11 +33,11 @@ INSERT IGNORE INTO ComponentRunningHours (ComponentRunningHoursId, ComponentName
 DELIMITER $$
 
 -- The equipment of a branch (and of the branches under it) for the pages' lists: id, name.
--- EquipmentStatus 0 active, 1 not active; none: all.
+-- EquipmentStatus 0 active, 1 not active; 2 (the alarm-log page) or none: all.
 DROP PROCEDURE IF EXISTS EquipmentMaster_Populate$$
 CREATE PROCEDURE EquipmentMaster_Populate(EquipmentStatus BIGINT, BranchId BIGINT)
   SELECT e.EquipmentMasterId AS Equipmentmasterid, e.EquipmentName FROM EquipmentMaster e
-  WHERE (EquipmentStatus IS NULL OR e.EquipmentStatus = EquipmentStatus)
+  WHERE (IFNULL(EquipmentStatus, 2) = 2 OR e.EquipmentStatus = EquipmentStatus)
     AND (IFNULL(BranchId, 0) = 0 OR e.BranchId = BranchId
          OR e.BranchId IN (SELECT d.BranchId FROM App_Company d WHERE d.GroupId = BranchId)
          OR e.CompanyCode IN (SELECT g.CompanyCode FROM App_Company g WHERE g.BranchId = BranchId))

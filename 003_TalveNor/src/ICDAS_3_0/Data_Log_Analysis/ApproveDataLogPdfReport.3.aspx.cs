@@ -204,7 +204,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                             // value is underlined as well as bold, and this
                                             // overrides the font chosen above.
                                             if (Convert.ToInt32(myDataset.Tables[0].Rows[j]["Version"].ToString()) > 400)
-                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())) &&
+                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())) ||
                                             (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())))
                                                 {
                                                     chunkDryBulbValue1.Font = fontTableRowRed;
@@ -266,7 +266,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                             else
                                                 chunkWetBulbVaule2.Font = fontTableRowRed;
                                             if (Convert.ToInt32(myDataset.Tables[0].Rows[j]["Version"].ToString()) > 400)
-                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())) &&
+                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())) ||
                                             (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())))
                                                 {
                                                     chunkWetBulbVaule2.Font = fontTableRowRed;
@@ -400,7 +400,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                             else
                                                 chunkDryBulbValue1.Font = fontTableRowRed;
                                             if (Convert.ToInt32(myDataset.Tables[0].Rows[j]["Version"].ToString()) > 400)
-                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())) &&
+                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())) ||
                                             (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())))
                                                 {
                                                     chunkDryBulbValue1.Font = fontTableRowRed;
@@ -452,7 +452,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                                 // <=, so a value equal to a limit also counts. The
                                                 // other branches use strict comparisons.
                                                 if (Convert.ToInt32(myDataset.Tables[0].Rows[j]["Version"].ToString()) > 400)
-                                                    if ((Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) >= Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())) &&
+                                                    if ((Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) >= Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())) ||
                                             (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue1"].ToString()) <= Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())))
                                                     {
                                                         chunkDryBulbValue1.Font = fontTableRowRed;
@@ -556,7 +556,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                             else
                                                 chunkWetBulbVaule2.Font = fontTableRowRed;
                                             if (Convert.ToInt32(myDataset.Tables[0].Rows[j]["Version"].ToString()) > 400)
-                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())) &&
+                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())) ||
                                         (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())))
                                                 {
                                                     chunkWetBulbVaule2.Font = fontTableRowRed;
@@ -704,7 +704,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                         else
                                             chunkDryBulbValue1.Font = fontTableRowRed;
                                         if (Convert.ToInt32(myDataset.Tables[0].Rows[j]["Version"].ToString()) > 400)
-                                            if ((Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())) &&
+                                            if ((Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())) ||
                                         (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())))
                                             {
                                                 chunkDryBulbValue1.Font = fontTableRowRed;
@@ -848,7 +848,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                     else
                                         chunkDryBulbValue1.Font = fontTableRowRed;
                                     if (Convert.ToInt32(myDataset.Tables[0].Rows[j]["Version"].ToString()) > 400)
-                                        if ((Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())) &&
+                                        if ((Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())) ||
                                     (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())))
                                         {
                                             chunkDryBulbValue1.Font = fontTableRowRed;
@@ -1058,7 +1058,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                                 else
                                                     chunkDryBulbValue1.Font = fontTableRowRed;
                                                 if (Convert.ToInt32(myDataset.Tables[0].Rows[j]["Version"].ToString()) > 400)
-                                                    if ((Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())) &&
+                                                    if ((Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())) ||
                                             (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())))
                                                     {
                                                         chunkDryBulbValue1.Font = fontTableRowRed;
@@ -1344,7 +1344,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                                 else
                                                     chunkWetBulbVaule2.Font = fontTableRowRed;
                                                 if (Convert.ToInt32(myDataset.Tables[0].Rows[j]["Version"].ToString()) > 400)
-                                                    if ((Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())) &&
+                                                    if ((Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())) ||
                                             (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())))
                                                     {
                                                         chunkWetBulbVaule2.Font = fontTableRowRed;
@@ -1512,7 +1512,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                                 else
                                                     chunkWetBulbVaule2.Font = fontTableRowRed;
                                                 if (Convert.ToInt32(myDataset.Tables[0].Rows[j]["Version"].ToString()) > 400)
-                                                    if ((Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())) &&
+                                                    if ((Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())) ||
                                             (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())))
                                                     {
                                                         chunkWetBulbVaule2.Font = fontTableRowRed;
@@ -1614,7 +1614,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                                 else
                                                     chunkDryBulbValue1.Font = fontTableRowRed;
                                                 if (Convert.ToInt32(myDataset.Tables[0].Rows[j]["Version"].ToString()) > 400)
-                                                    if ((Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())) &&
+                                                    if ((Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())) ||
                                             (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())))
                                                     {
                                                         chunkDryBulbValue1.Font = fontTableRowRed;
@@ -1666,7 +1666,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                                 else
                                                     chunkWetBulbVaule2.Font = fontTableRowRed;
                                                 if (Convert.ToInt32(myDataset.Tables[0].Rows[j]["Version"].ToString()) > 400)
-                                                    if ((Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())) &&
+                                                    if ((Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())) ||
                                             (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())))
                                                     {
                                                         chunkWetBulbVaule2.Font = fontTableRowRed;
@@ -1822,7 +1822,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                                 else
                                                     chunkDryBulbValue1.Font = fontTableRowRed;
                                                 if (Convert.ToInt32(myDataset.Tables[0].Rows[j]["Version"].ToString()) > 400)
-                                                    if ((Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())) &&
+                                                    if ((Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())) ||
                                             (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())))
                                                     {
                                                         chunkDryBulbValue1.Font = fontTableRowRed;
@@ -1870,7 +1870,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                                 else
                                                     chunkWetBulbVaule2.Font = fontTableRowRed;
                                                 if (Convert.ToInt32(myDataset.Tables[0].Rows[j]["Version"].ToString()) > 400)
-                                                    if ((Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())) &&
+                                                    if ((Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())) ||
                                             (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString())))
                                                     {
                                                         chunkWetBulbVaule2.Font = fontTableRowRed;

@@ -50,7 +50,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
             {
                 var HR = clsCryptography.Decrypt(Session["AccessRight"].ToString());
 
-                if (HR == null && HR == string.Empty)
+                if (HR == null || HR == string.Empty)
                 {
                     return;
                 }
@@ -715,7 +715,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 System.IO.Directory.CreateDirectory(dir);
                 string strNewPath = Server.MapPath("~/GraphImages/" + strImageName);
                 myChart.SaveImage(strNewPath);
-                imgChart.ImageUrl = "..\\..\\GraphImages\\" + strNewPath.Split('\\')[strNewPath.Split('\\').Length - 1].ToString();
+                imgChart.ImageUrl = "..\\..\\GraphImages\\" + strImageName;
                 imgChart.DataBind();
 
 

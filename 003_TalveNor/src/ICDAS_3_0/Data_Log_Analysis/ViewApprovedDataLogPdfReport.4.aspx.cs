@@ -205,7 +205,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                             //if v>400 check upper upper, lower lower
                                             if (Convert.ToInt32(myDataset.Tables[0].Rows[intIndex]["Version"].ToString()) > 400)
                                                 if (Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnT.ToString()].ToString())
-                                                    && Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnT.ToString()].ToString()))
+                                                    || Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnT.ToString()].ToString()))
                                                 {
                                                     // Any reading that gets underlined is also bold.
                                                     chunkSensor.Font = pdfColumnFont1;
@@ -278,7 +278,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                             // alarm limits with suffix 2.
                                             if (Convert.ToInt32(myDataset.Tables[0].Rows[intIndex]["Version"].ToString()) > 400)
                                                 if (Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnRH.ToString()].ToString())
-                                                    && Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnRH.ToString()].ToString()))
+                                                    || Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnRH.ToString()].ToString()))
                                                 {
                                                     chunkSensor.Font = pdfColumnFont1;
                                                     chunkSensor.SetUnderline(0.5f, -1.5f);
@@ -401,7 +401,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                             //if v>400 check upper upper, lower lower
                                             if (Convert.ToInt32(myDataset.Tables[0].Rows[intIndex]["Version"].ToString()) > 400)
                                                 if (Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnT.ToString()].ToString())
-                                                    && Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnT.ToString()].ToString()))
+                                                    || Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnT.ToString()].ToString()))
                                                 {
                                                     chunkSensor.Font = pdfColumnFont1;
                                                     chunkSensor.SetUnderline(0.5f, -1.5f);
@@ -453,7 +453,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                                 //if v>400 check upper upper, lower lower
                                                 if (Convert.ToInt32(myDataset.Tables[0].Rows[intIndex]["Version"].ToString()) > 400)
                                                     if (Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorLowerLowerValue1"].ToString()) >= Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnT.ToString()].ToString())
-                                                        && Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorUpperUpperValue1"].ToString()) <= Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnT.ToString()].ToString()))
+                                                        || Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorUpperUpperValue1"].ToString()) <= Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnT.ToString()].ToString()))
                                                     {
                                                         chunkSensor.Font = pdfColumnFont1;
                                                         chunkSensor.SetUnderline(0.5f, -1.5f);
@@ -575,7 +575,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                             //if v>400 check upper upper, lower lower
                                             if (Convert.ToInt32(myDataset.Tables[0].Rows[intIndex]["Version"].ToString()) > 400)
                                                 if (Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnRH.ToString()].ToString())
-                                                    && Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnRH.ToString()].ToString()))
+                                                    || Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnRH.ToString()].ToString()))
                                                 {
                                                     chunkSensor.Font = pdfColumnFont1;
                                                     chunkSensor.SetUnderline(0.5f, -1.5f);
@@ -717,7 +717,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                         //if v>400 check upper upper, lower lower
                                         if (Convert.ToInt32(myDataset.Tables[0].Rows[intIndex]["Version"].ToString()) > 400)
                                             if (Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnT.ToString()].ToString())
-                                                && Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnT.ToString()].ToString()))
+                                                || Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnT.ToString()].ToString()))
                                             {
                                                 chunkSensor.Font = pdfColumnFont1;
                                                 chunkSensor.SetUnderline(0.5f, -1.5f);
@@ -865,7 +865,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                     //if v>400 check upper upper, lower lower
                                     if (Convert.ToInt32(myDataset.Tables[0].Rows[intIndex]["Version"].ToString()) > 400)
                                         if (Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnT.ToString()].ToString())
-                                            && Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnT.ToString()].ToString()))
+                                            || Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnT.ToString()].ToString()))
                                         {
                                             chunkSensor.Font = pdfColumnFont1;
                                             chunkSensor.SetUnderline(0.5f, -1.5f);
@@ -1074,7 +1074,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                         //if v>400 check upper upper, lower lower
                                         if (Convert.ToInt32(myDataset.Tables[0].Rows[intIndex]["Version"].ToString()) > 400)
                                             if (Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnT.ToString()].ToString())
-                                                && Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnT.ToString()].ToString()))
+                                                || Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnT.ToString()].ToString()))
                                             {
                                                 chunkSensor.Font = pdfColumnFont1;
                                                 chunkSensor.SetUnderline(0.5f, -1.5f);
@@ -1357,7 +1357,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                         //if v>400 check upper upper, lower lower
                                         if (Convert.ToInt32(myDataset.Tables[0].Rows[intIndex]["Version"].ToString()) > 400)
                                             if (Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnRH.ToString()].ToString())
-                                                && Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnRH.ToString()].ToString()))
+                                                || Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnRH.ToString()].ToString()))
                                             {
                                                 chunkSensor.Font = pdfColumnFont1;
                                                 chunkSensor.SetUnderline(0.5f, -1.5f);
@@ -1533,7 +1533,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                         //if v>400 check upper upper, lower lower
                                         if (Convert.ToInt32(myDataset.Tables[0].Rows[intIndex]["Version"].ToString()) > 400)
                                             if (Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnRH.ToString()].ToString())
-                                                && Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnRH.ToString()].ToString()))
+                                                || Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnRH.ToString()].ToString()))
                                             {
                                                 chunkSensor.Font = pdfColumnFont1;
                                                 chunkSensor.SetUnderline(0.5f, -1.5f);
@@ -1628,7 +1628,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                         //if v>400 check upper upper, lower lower
                                         if (Convert.ToInt32(myDataset.Tables[0].Rows[intIndex]["Version"].ToString()) > 400)
                                             if (Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnT.ToString()].ToString())
-                                                && Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnT.ToString()].ToString()))
+                                                || Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnT.ToString()].ToString()))
                                             {
                                                 chunkSensor.Font = pdfColumnFont1;
                                                 chunkSensor.SetUnderline(0.5f, -1.5f);
@@ -1681,7 +1681,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                         //if v>400 check upper upper, lower lower
                                         if (Convert.ToInt32(myDataset.Tables[0].Rows[intIndex]["Version"].ToString()) > 400)
                                             if (Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnRH.ToString()].ToString())
-                                                && Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnRH.ToString()].ToString()))
+                                                || Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnRH.ToString()].ToString()))
                                             {
                                                 chunkSensor.Font = pdfColumnFont1;
                                                 chunkSensor.SetUnderline(0.5f, -1.5f);
@@ -1837,7 +1837,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                         //if v>400 check upper upper, lower lower
                                         if (Convert.ToInt32(myDataset.Tables[0].Rows[intIndex]["Version"].ToString()) > 400)
                                             if (Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnT.ToString()].ToString())
-                                                && Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnT.ToString()].ToString()))
+                                                || Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnT.ToString()].ToString()))
                                             {
                                                 chunkSensor.Font = pdfColumnFont1;
                                                 chunkSensor.SetUnderline(0.5f, -1.5f);
@@ -1884,7 +1884,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                         //if v>400 check upper upper, lower lower
                                         if (Convert.ToInt32(myDataset.Tables[0].Rows[intIndex]["Version"].ToString()) > 400)
                                             if (Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnRH.ToString()].ToString())
-                                                && Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnRH.ToString()].ToString()))
+                                                || Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[intIndex]["SensorValue" + intColumnRH.ToString()].ToString()))
                                             {
                                                 chunkSensor.Font = pdfColumnFont1;
                                                 chunkSensor.SetUnderline(0.5f, -1.5f);

@@ -207,7 +207,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                             // bold/normal choice above is final.
                                             if (Convert.ToInt32(myDataset.Tables[0].Rows[i]["Version"].ToString()) > 400)
                                             {
-                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorLowerLowerValue1"].ToString()) > (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))) && (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorUpperUpperValue1"].ToString()) < (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))))
+                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorLowerLowerValue1"].ToString()) > (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))) || (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorUpperUpperValue1"].ToString()) < (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))))
                                                 {
                                                     c.Font = font8R;
                                                     // This underlines the bold text with a 0.5pt line
@@ -265,7 +265,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                             else { c.Font = font8R; }
                                             if (Convert.ToInt32(myDataset.Tables[0].Rows[i]["Version"].ToString()) > 400)
                                             {
-                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorLowerLowerValue2"].ToString()) > (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))) && (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorUpperUpperValue2"].ToString()) < (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))))
+                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorLowerLowerValue2"].ToString()) > (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))) || (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorUpperUpperValue2"].ToString()) < (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))))
                                                 {
                                                     c.Font = font8R;
                                                     c.SetUnderline(.5f, -1.5f);
@@ -382,7 +382,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                             else { c.Font = font8R; }
                                             if (Convert.ToInt32(myDataset.Tables[0].Rows[i1]["Version"].ToString()) > 400)
                                             {
-                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[i1]["SensorLowerLowerValue1"].ToString()) > (Convert.ToDecimal(myDataset.Tables[0].Rows[i1]["SensorValue" + j].ToString()))) && (Convert.ToDecimal(myDataset.Tables[0].Rows[i1]["SensorUpperUpperValue1"].ToString()) < (Convert.ToDecimal(myDataset.Tables[0].Rows[i1]["SensorValue" + j].ToString()))))
+                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[i1]["SensorLowerLowerValue1"].ToString()) > (Convert.ToDecimal(myDataset.Tables[0].Rows[i1]["SensorValue" + j].ToString()))) || (Convert.ToDecimal(myDataset.Tables[0].Rows[i1]["SensorUpperUpperValue1"].ToString()) < (Convert.ToDecimal(myDataset.Tables[0].Rows[i1]["SensorValue" + j].ToString()))))
                                                 {
                                                     c.Font = font8R;
                                                     c.SetUnderline(.5f, -1.5f);
@@ -429,7 +429,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                                 else { c.Font = font8R; }
                                                 if (Convert.ToInt32(myDataset.Tables[0].Rows[i]["Version"].ToString()) > 400)
                                                 {
-                                                    if ((Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorLowerLowerValue1"].ToString()) > (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))) && (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorUpperUpperValue1"].ToString()) < (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))))
+                                                    if ((Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorLowerLowerValue1"].ToString()) > (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))) || (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorUpperUpperValue1"].ToString()) < (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))))
                                                     {
                                                         c.Font = font8R;
                                                         c.SetUnderline(.5f, -1.5f);
@@ -528,7 +528,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                             else { c.Font = font8R; }
                                             if (Convert.ToInt32(myDataset.Tables[0].Rows[i]["Version"].ToString()) > 400)
                                             {
-                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorLowerLowerValue2"].ToString()) > (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))) && (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorUpperUpperValue2"].ToString()) < (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))))
+                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorLowerLowerValue2"].ToString()) > (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))) || (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorUpperUpperValue2"].ToString()) < (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))))
                                                 {
                                                     c.Font = font8R;
                                                     c.SetUnderline(.5f, -1.5f);
@@ -658,7 +658,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                         else { c.Font = font8R; }
                                         if (Convert.ToInt32(myDataset.Tables[0].Rows[i]["Version"].ToString()) > 400)
                                         {
-                                            if ((Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorLowerLowerValue1"].ToString()) > (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))) && (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorUpperUpperValue1"].ToString()) < (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))))
+                                            if ((Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorLowerLowerValue1"].ToString()) > (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))) || (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorUpperUpperValue1"].ToString()) < (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))))
                                             {
                                                 c.Font = font8R;
                                                 c.SetUnderline(.5f, -1.5f);
@@ -787,7 +787,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                     else { c.Font = font8R; }
                                     if (Convert.ToInt32(myDataset.Tables[0].Rows[i]["Version"].ToString()) > 400)
                                     {
-                                        if ((Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorLowerLowerValue1"].ToString()) > (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))) && (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorUpperUpperValue1"].ToString()) < (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))))
+                                        if ((Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorLowerLowerValue1"].ToString()) > (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))) || (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorUpperUpperValue1"].ToString()) < (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))))
                                         {
                                             c.Font = font8R;
                                             c.SetUnderline(.5f, -1.5f);
@@ -971,7 +971,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                             else { c.Font = font8R; }
                                             if (Convert.ToInt32(myDataset.Tables[0].Rows[i]["Version"].ToString()) > 400)
                                             {
-                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorLowerLowerValue1"].ToString()) > (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))) && (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorUpperUpperValue1"].ToString()) < (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))))
+                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorLowerLowerValue1"].ToString()) > (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))) || (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorUpperUpperValue1"].ToString()) < (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))))
                                                 {
                                                     c.Font = font8R;
                                                     c.SetUnderline(.5f, -1.5f);
@@ -1212,7 +1212,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                             else { c.Font = font8R; }
                                             if (Convert.ToInt32(myDataset.Tables[0].Rows[i]["Version"].ToString()) > 400)
                                             {
-                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorLowerLowerValue2"].ToString()) > (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))) && (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorUpperUpperValue2"].ToString()) < (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))))
+                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorLowerLowerValue2"].ToString()) > (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))) || (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorUpperUpperValue2"].ToString()) < (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j].ToString()))))
                                                 {
                                                     c.Font = font8R;
                                                     c.SetUnderline(.5f, -1.5f);
@@ -1360,7 +1360,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                             else { c.Font = font8R; }
                                             if (Convert.ToInt32(myDataset.Tables[0].Rows[i]["Version"].ToString()) > 400)
                                             {
-                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorLowerLowerValue2"].ToString()) > (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j.ToString()].ToString()))) && (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorUpperUpperValue2"].ToString()) < (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j.ToString()].ToString()))))
+                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorLowerLowerValue2"].ToString()) > (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j.ToString()].ToString()))) || (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorUpperUpperValue2"].ToString()) < (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j.ToString()].ToString()))))
                                                 {
                                                     c.Font = font8R;
                                                     c.SetUnderline(.5f, -1.5f);
@@ -1446,7 +1446,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                             else { c.Font = font8R; }
                                             if (Convert.ToInt32(myDataset.Tables[0].Rows[i]["Version"].ToString()) > 400)
                                             {
-                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorLowerLowerValue1"].ToString()) > (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j.ToString()].ToString()))) && (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorUpperUpperValue1"].ToString()) < (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j.ToString()].ToString()))))
+                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorLowerLowerValue1"].ToString()) > (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j.ToString()].ToString()))) || (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorUpperUpperValue1"].ToString()) < (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j.ToString()].ToString()))))
                                                 {
                                                     c.Font = font8R;
                                                     c.SetUnderline(.5f, -1.5f);
@@ -1492,7 +1492,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                             else { c.Font = font8R; }
                                             if (Convert.ToInt32(myDataset.Tables[0].Rows[i]["Version"].ToString()) > 400)
                                             {
-                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorLowerLowerValue2"].ToString()) > (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j.ToString()].ToString()))) && (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorUpperUpperValue2"].ToString()) < (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j.ToString()].ToString()))))
+                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorLowerLowerValue2"].ToString()) > (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j.ToString()].ToString()))) || (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorUpperUpperValue2"].ToString()) < (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j.ToString()].ToString()))))
                                                 {
                                                     c.Font = font8R;
                                                     c.SetUnderline(.5f, -1.5f);
@@ -1631,7 +1631,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                             else { c.Font = font8R; }
                                             if (Convert.ToInt32(myDataset.Tables[0].Rows[i]["Version"].ToString()) > 400)
                                             {
-                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorLowerLowerValue1"].ToString()) > (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j.ToString()].ToString()))) && (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorUpperUpperValue1"].ToString()) < (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j.ToString()].ToString()))))
+                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorLowerLowerValue1"].ToString()) > (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j.ToString()].ToString()))) || (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorUpperUpperValue1"].ToString()) < (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j.ToString()].ToString()))))
                                                 {
                                                     c.Font = font8R;
                                                     c.SetUnderline(.5f, -1.5f);
@@ -1674,7 +1674,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                             else { c.Font = font8R; }
                                             if (Convert.ToInt32(myDataset.Tables[0].Rows[i]["Version"].ToString()) > 400)
                                             {
-                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorLowerLowerValue2"].ToString()) > (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j.ToString()].ToString()))) && (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorUpperUpperValue2"].ToString()) < (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j.ToString()].ToString()))))
+                                                if ((Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorLowerLowerValue2"].ToString()) > (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j.ToString()].ToString()))) || (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorUpperUpperValue2"].ToString()) < (Convert.ToDecimal(myDataset.Tables[0].Rows[i]["SensorValue" + j.ToString()].ToString()))))
                                                 {
                                                     c.Font = font8R;
                                                     c.SetUnderline(.5f, -1.5f);

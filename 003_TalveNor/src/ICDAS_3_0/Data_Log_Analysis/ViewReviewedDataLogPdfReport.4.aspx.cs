@@ -212,7 +212,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                                 // When this LowerLower/UpperUpper condition holds,
                                                 // the value keeps the bold font and also gets an
                                                 // underline.
-                                                if (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()) && Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()))
+                                                if (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()) || Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()))
                                                 {
                                                     detail.Font = unds;
                                                     // The underline is 0.5 points thick and drawn 1.5
@@ -276,7 +276,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                                             if (Convert.ToInt32(myDataset.Tables[0].Rows[j]["Version"].ToString()) > 400)
                                             {
-                                                if (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()) && Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()))
+                                                if (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()) || Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()))
                                                 {
                                                     detail.Font = unds;
                                                     detail.SetUnderline(0.5F, -1.5F);
@@ -397,7 +397,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                                             if (Convert.ToInt32(myDataset.Tables[0].Rows[j]["Version"].ToString()) > 400)
                                             {
-                                                if (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()) && Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()))
+                                                if (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()) || Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()))
                                                 {
                                                     detail.Font = unds;
                                                     detail.SetUnderline(0.5F, -1.5F);
@@ -449,7 +449,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                                                 if (Convert.ToInt32(myDataset.Tables[0].Rows[j]["Version"].ToString()) > 400)
                                                 {
-                                                    if (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()) && Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()))
+                                                    if (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()) || Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()))
                                                     {
                                                         detail.Font = unds;
                                                         detail.SetUnderline(0.5F, -1.5F);
@@ -551,7 +551,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                                             if (Convert.ToInt32(myDataset.Tables[0].Rows[j]["Version"].ToString()) > 400)
                                             {
-                                                if (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()) && Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()))
+                                                if (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()) || Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()))
                                                 {
                                                     detail.Font = unds;
                                                     detail.SetUnderline(0.5F, -1.5F);
@@ -690,7 +690,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                             detail.Font = unds;
                                         if (Convert.ToInt32(myDataset.Tables[0].Rows[j]["Version"].ToString()) > 400)
                                         {
-                                            if (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()) && Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()))
+                                            if (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()) || Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()))
                                             {
                                                 detail.Font = unds;
                                                 detail.SetUnderline(0.5F, -1.5F);
@@ -819,7 +819,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                                     if (Convert.ToInt32(myDataset.Tables[0].Rows[j]["Version"].ToString()) > 400)
                                     {
-                                        if (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()) && Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()))
+                                        if (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()) || Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()))
                                         {
                                             detail.Font = unds;
                                             detail.SetUnderline(0.5F, -1.5F);
@@ -1007,7 +1007,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                                             if (Convert.ToInt32(myDataset.Tables[0].Rows[j]["Version"].ToString()) > 400)
                                             {
-                                                if (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()) && Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()))
+                                                if (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()) || Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()))
                                                 {
                                                     detail.Font = unds;
                                                     detail.SetUnderline(0.5F, -1.5F);
@@ -1268,7 +1268,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                                             if (Convert.ToInt32(myDataset.Tables[0].Rows[j]["Version"].ToString()) > 400)
                                             {
-                                                if (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()) && Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()))
+                                                if (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()) || Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()))
                                                 {
                                                     detail.Font = unds;
                                                     detail.SetUnderline(0.5F, -1.5F);
@@ -1435,7 +1435,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                                             if (Convert.ToInt32(myDataset.Tables[0].Rows[j]["Version"].ToString()) > 400)
                                             {
-                                                if (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()) && Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()))
+                                                if (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()) || Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()))
                                                 {
                                                     detail.Font = unds;
                                                     detail.SetUnderline(0.5F, -1.5F);
@@ -1534,7 +1534,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                                             if (Convert.ToInt32(myDataset.Tables[0].Rows[j]["Version"].ToString()) > 400)
                                             {
-                                                if (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()) && Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()))
+                                                if (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()) || Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()))
                                                 {
                                                     detail.Font = unds;
                                                     detail.SetUnderline(0.5F, -1.5F);
@@ -1587,7 +1587,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                                             if (Convert.ToInt32(myDataset.Tables[0].Rows[j]["Version"].ToString()) > 400)
                                             {
-                                                if (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()) && Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()))
+                                                if (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()) || Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()))
                                                 {
                                                     detail.Font = unds;
                                                     detail.SetUnderline(0.5F, -1.5F);
@@ -1736,7 +1736,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                                             if (Convert.ToInt32(myDataset.Tables[0].Rows[j]["Version"].ToString()) > 400)
                                             {
-                                                if (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()) && Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()))
+                                                if (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue1"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()) || Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue1"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()))
                                                 {
                                                     detail.Font = unds;
                                                     detail.SetUnderline(0.5F, -1.5F);
@@ -1785,7 +1785,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                                             if (Convert.ToInt32(myDataset.Tables[0].Rows[j]["Version"].ToString()) > 400)
                                             {
-                                                if (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()) && Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()))
+                                                if (Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorLowerLowerValue2"].ToString()) > Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()) || Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorUpperUpperValue2"].ToString()) < Convert.ToDecimal(myDataset.Tables[0].Rows[j]["SensorValue" + i.ToString()].ToString()))
                                                 {
                                                     detail.Font = unds;
                                                     detail.SetUnderline(0.5F, -1.5F);

@@ -43,7 +43,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 3);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.BeginText();
                 imghead = iTextSharp.text.Image.GetInstance(HttpContext.Current.Server.MapPath(logoURL));
                 // The logo is right-aligned to the right margin with its lower edge 69 points
                 // below the page top. Example: a 595-point page, 80-point-wide image and 36-point
