@@ -1,7 +1,7 @@
 -- ICDAS_3_0: the data-log pages (ICDAS_3_0/Data_Log_Analysis: DataLog.aspx for each book type, its
 -- graph and the PDF reports it opens): the log of an equipment over a range, its review and approval
 -- history (the password check before a review or an approval is UserMaster_LoginValidation, of
--- ICDAS_3_0_AlarmLog.sql). MariaDB's dialect (SQL Server stand-in); safe to load more than once.
+-- ICDAS_3_0_Configuration.sql). MariaDB's dialect (SQL Server stand-in); safe to load more than once.
 -- Tables of ICDAS_3_0_Logs.sql and ICDAS_3_0_Service.sql are only read here (they may load after
 -- this file).
 -- Log rows: ReviewedApprovedStatus 0 logged, 1 reviewed, 2 approved.
