@@ -23,7 +23,13 @@ start)
         --sql-mode=NO_BACKSLASH_ESCAPES,NO_ENGINE_SUBSTITUTION --skip-log-bin --user="$(whoami)" \
         >"$RUN/mariadb.log" 2>&1 &
     wait_for "mariadb-admin --socket='$SOCK' -uroot ping"
-    for f in 003_TalveNor/Database/*.sql; do mariadb --socket="$SOCK" -uroot <"$f"; done
+    # Each file into the main database and, the same, into the archive and history databases (the
+    # pages read those through the report builder's DBType; a history restore replaces the latter).
+    for f in 003_TalveNor/Database/*.sql; do
+        for db in ICDAS_3_0 ICDAS_3_0_Archive ICDAS_3_0_History; do
+            sed "s/^USE ICDAS_3_0;/USE $db;/" "$f" | mariadb --socket="$SOCK" -uroot
+        done
+    done
     sed "s#^mariadb_unix_socket *=.*#mariadb_unix_socket = $SOCK#" stubs/sqlserver_standin.ini >"$RUN/standin.ini"
     ICDAS_STANDIN_INI="$RUN/standin.ini" /usr/bin/python3 stubs/sqlserver_standin.py >"$RUN/standin.log" 2>&1 &
     echo $! >"$RUN/standin.pid"

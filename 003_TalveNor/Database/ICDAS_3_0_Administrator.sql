@@ -170,3 +170,58 @@ CREATE PROCEDURE ApplicationSetup_ListData(ApplicationSetupId BIGINT)
   WHERE IFNULL(ApplicationSetupId, 0) = 0 OR s.ApplicationSetupId = ApplicationSetupId
   ORDER BY s.ApplicationSetupId LIMIT 1$$
 DELIMITER ;
+
+-- Business units (BusinessUnitMaster.aspx): App_Company rows of CompanyLevel 2 under the company
+-- (GroupId), each a communication group whose code the local service runs under. The activation
+-- shown is the activation check's (Company_Activation_Update in ICDAS_3_0_Service.sql): no key is
+-- made here, and a key entered counts only once the local service's check has passed it.
+INSERT IGNORE INTO App_ProjectSearch (SearchCode, SearchQuery, SearchColumns, SearchDelete) VALUES
+  ('BusinessUnitMaster', 'App_Company_Search#CompanyLevel|2|TinyInt|0|I',
+   'Id@0@L,Total@0@L,Name@40@L,Code@20@L,Belongs To@30@L',
+   'App_Company_Delete#RecordIds|@Col1|NVarChar|4000|I,CompanyLevel|2|TinyInt|0|I,UserName|sssLoginName|NVarChar|100|I');
+
+DELIMITER $$
+
+DROP PROCEDURE IF EXISTS Company_List$$
+CREATE PROCEDURE Company_List(RecordKeyId BIGINT, CompanyLevel TINYINT)
+  SELECT c.BranchId AS CompanyId, c.CompanyName, c.CompanyCode, c.SoftKey, c.ActivationKey,
+         c.ActivationStatus AS ActivationRemainingTime
+  FROM App_Company c WHERE c.BranchId = RecordKeyId AND c.CompanyLevel = CompanyLevel$$
+
+-- A new business unit's code is its id. A changed activation key waits for the next check.
+DROP PROCEDURE IF EXISTS CommGroup_Manage$$
+CREATE PROCEDURE CommGroup_Manage(hdnRecordKeyId BIGINT, CompanyId BIGINT, CompanyLevel TINYINT, CompanyName VARCHAR(200),
+  GroupId BIGINT, ActivationKey VARCHAR(200), LoginName VARCHAR(100), OUT ReturnMessage VARCHAR(255), OUT ReturnId BIGINT)
+BEGIN
+  DECLARE v_Id BIGINT DEFAULT IFNULL(hdnRecordKeyId, 0);
+  IF EXISTS (SELECT 1 FROM App_Company d WHERE d.CompanyLevel = CompanyLevel AND d.CompanyName = CompanyName AND d.BranchId <> v_Id) THEN
+    SET ReturnMessage = 'BUSINESS UNIT ALREADY EXISTS', ReturnId = 0;
+  ELSE
+    IF v_Id = 0 THEN
+      INSERT INTO App_Company (CompanyLevel, GroupId, CompanyName) VALUES (CompanyLevel, IFNULL(GroupId, 0), CompanyName);
+      SET v_Id = LAST_INSERT_ID();
+      UPDATE App_Company c SET c.CompanyCode = v_Id WHERE c.BranchId = v_Id;
+    END IF;
+    UPDATE App_Company c SET c.CompanyName = CompanyName,
+      c.ActivationStatus = IF(c.ActivationKey = IFNULL(ActivationKey, ''), c.ActivationStatus, 0),
+      c.ActivationKey = IFNULL(ActivationKey, ''), c.ModifiedBy = IFNULL(LoginName, ''), c.ModifiedOn = NOW()
+    WHERE c.BranchId = v_Id AND c.CompanyLevel = CompanyLevel;
+    SET ReturnMessage = 'RECORDS ADDED / UPDATED SUCCESSFULLY', ReturnId = v_Id;
+  END IF;
+END$$
+
+-- The business units for the report: the ones chosen (ids joined by ',' or '@'), else those the search finds.
+DROP PROCEDURE IF EXISTS CommGroup_Search$$
+CREATE PROCEDURE CommGroup_Search(PageIndex INT, PageSize BIGINT, SearchText VARCHAR(50), CompanyLevel TINYINT, SelectedRecord VARCHAR(4000))
+BEGIN
+  DECLARE v_Take BIGINT DEFAULT IFNULL(NULLIF(PageSize, 0), 100000);
+  DECLARE v_Skip BIGINT DEFAULT (GREATEST(IFNULL(PageIndex, 1), 1) - 1) * v_Take;
+  SELECT c.BranchId, c.CompanyName, c.CompanyCode
+  FROM App_Company c
+  WHERE c.CompanyLevel = IFNULL(CompanyLevel, 2)
+    AND (IF(IFNULL(SelectedRecord, '') = '', IFNULL(SearchText, '') = '' OR c.CompanyName LIKE CONCAT('%', SearchText, '%')
+         OR c.CompanyCode LIKE CONCAT('%', SearchText, '%'), FIND_IN_SET(c.BranchId, REPLACE(SelectedRecord, '@', ','))))
+  ORDER BY c.CompanyName LIMIT v_Skip, v_Take;
+END$$
+
+DELIMITER ;

@@ -197,6 +197,99 @@ namespace TalveNor.Tests
             }
         }
 
+        /// <summary>A business unit is saved with an activation key, found again (the key not valid: no check has passed it), and printed.</summary>
+        [Fact]
+        public void BusinessUnit_SavesFindsAndPrints()
+        {
+            string W = AdminBrowser.W, T = AdminBrowser.T, strName = AdminBrowser.Unique("BU"), strKey = AdminBrowser.Unique("K");
+            try
+            {
+                AdminBrowser b = new AdminBrowser();
+                b.Open("BusinessUnitMaster");
+                b.Post("BusinessUnitMaster", T + "btnAdd");
+                b.Post("BusinessUnitMaster", T + "btnSave", W + "txtBussinessUnitName", strName, W + "txtActivationKey", strKey);
+                Assert.Contains("RECORDS ADDED / UPDATED SUCCESSFULLY", b.Alerts);
+                string strId = Convert.ToString(AdminBrowser.Sql("SELECT BranchId FROM App_Company WHERE CompanyName = @p0 AND CompanyLevel = 2 AND GroupId = 1", strName));
+                b.OpenFound("BusinessUnitMaster", strName);
+                Assert.Equal(strName, b.Value(W + "txtBussinessUnitName"));
+                Assert.Equal(strId, b.Value(W + "txtCode"));
+                Assert.Equal(strKey, b.Value(W + "txtActivationKey"));
+                Assert.Contains(">InValid Activation Key<", b.Body);
+                b.Post("BusinessUnitMaster", T + "btnPrint");
+                string strReport = Regex.Match(b.Body, "window.open\\('([^']*)'").Groups[1].Value;
+                Assert.StartsWith("ICDAS_3_0/App_Reports/CommGroupPdfReport.aspx?", strReport);
+                b.Open(strReport);
+                b.Post(strReport, "", "btnDisplayReport", "Display Report");
+                Assert.StartsWith("application/pdf", b.ContentType);
+                Assert.StartsWith("%PDF", b.Body);
+            }
+            finally
+            {
+                AdminBrowser.Sql("DELETE FROM App_Company WHERE CompanyName = @p0 AND CompanyLevel = 2", strName);
+            }
+        }
+
+        /// <summary>An archive run moves a department's log rows up to its archive date into the archive database; later rows stay.</summary>
+        [Fact]
+        public void DataArchive_MovesOldLogRowsToArchive()
+        {
+            string strName = AdminBrowser.Unique("Arch"), strYear = DateTime.Now.Year.ToString();
+            DateTime dtOld = new DateTime(DateTime.Now.Year - 1, 12, 1, 10, 0, 0);
+            const string Equipment = "(SELECT m.EquipmentMasterId FROM EquipmentMaster m JOIN App_Company c ON c.BranchId = m.BranchId WHERE c.CompanyName = @p0)";
+            try
+            {
+                AdminBrowser.Sql("INSERT INTO App_Company (CompanyLevel, GroupId, CompanyCode, CompanyName, AchiveMonth) VALUES (3, 1, '1', @p0, 1)", strName);
+                string strId = Convert.ToString(AdminBrowser.Sql("SELECT BranchId FROM App_Company WHERE CompanyName = @p0", strName));
+                AdminBrowser.Sql("INSERT INTO EquipmentMaster (BranchId, EquipmentName, EquipmentType) VALUES (@p0, @p1, 'HC')", Convert.ToInt64(strId), strName);
+                AdminBrowser.Sql("INSERT INTO EquipmentMasterLog (EquipmentMasterId, LogDateTime, SensorValue1) SELECT EquipmentMasterId, @p1, 1 FROM EquipmentMaster WHERE EquipmentName = @p0", strName, dtOld);
+                AdminBrowser.Sql("INSERT INTO EquipmentMasterLog (EquipmentMasterId, LogDateTime, SensorValue1) SELECT EquipmentMasterId, NOW(), 2 FROM EquipmentMaster WHERE EquipmentName = @p0", strName);
+                AdminBrowser.Sql("INSERT INTO EquipmentMasterAlarmAuditTrail (EquipmentMasterId, EquipmentName, AlarmLogDateTime, AlarmEvent) SELECT EquipmentMasterId, @p0, @p1, @p0 FROM EquipmentMaster WHERE EquipmentName = @p0", strName, dtOld);
+                AdminBrowser b = new AdminBrowser();
+                b.Open("DataArchive");
+                b.Post("DataArchive", C + "ddlDepartmentName", C + "ddlDepartmentName", strId);
+                Assert.Equal("01-Jan-" + strYear, b.Value(C + "txtDataArchiveDate"));
+                b.Post("DataArchive", "", C + "btnArchiveButton", "Archive");
+                Assert.Contains("2 RECORD(S) ARCHIVED SUCCESSFULLY", b.Alerts);
+                Assert.Equal("2", Convert.ToString(AdminBrowser.Sql("SELECT GROUP_CONCAT(FLOOR(SensorValue1)) FROM EquipmentMasterLog WHERE EquipmentMasterId IN " + Equipment, strName)));
+                Assert.Equal("1", Convert.ToString(AdminBrowser.Sql("SELECT GROUP_CONCAT(FLOOR(SensorValue1)) FROM ICDAS_3_0_Archive.EquipmentMasterLog WHERE EquipmentMasterId IN " + Equipment, strName)));
+                Assert.Equal(1L, Convert.ToInt64(AdminBrowser.Sql("SELECT COUNT(*) FROM ICDAS_3_0_Archive.EquipmentMasterAlarmAuditTrail WHERE AlarmEvent = @p0", strName)));
+                Assert.Equal(0L, Convert.ToInt64(AdminBrowser.Sql("SELECT COUNT(*) FROM EquipmentMasterAlarmAuditTrail WHERE AlarmEvent = @p0", strName)));
+            }
+            finally
+            {
+                foreach (string db in new[] { "ICDAS_3_0_Archive.", "" })
+                {
+                    AdminBrowser.Sql("DELETE FROM " + db + "EquipmentMasterLog WHERE EquipmentMasterId IN " + Equipment, strName);
+                    AdminBrowser.Sql("DELETE FROM " + db + "EquipmentMasterAlarmAuditTrail WHERE AlarmEvent = @p0", strName);
+                    AdminBrowser.Sql("DELETE FROM " + db + "EquipmentMaster WHERE EquipmentName = @p0", strName);
+                    AdminBrowser.Sql("DELETE FROM " + db + "App_Company WHERE CompanyName = @p0", strName);
+                }
+            }
+        }
+
+        /// <summary>The report builder's archive route (DBType 1) prints from the archive database: an alarm found only there.</summary>
+        [Fact]
+        public void ArchiveAlarmAuditTrail_PrintsArchivedRows()
+        {
+            Browser browser = new Browser();
+            string mark = "A" + browser.Login, P = Browser.P;
+            Browser.Sql("INSERT INTO ICDAS_3_0_Archive.EquipmentMasterAlarmAuditTrail (EquipmentMasterId, EquipmentName, AlarmLogDateTime, AlarmEvent, AlarmType) VALUES (1, 'HUMIDITY CHAMBER 1', NOW(), @m, 'A')", "@m", mark);
+            try
+            {
+                string page = browser.PostBack("ArchiveAlarmAuditTrail", browser.Get("ArchiveAlarmAuditTrail"), "", P + "ddlFormats", "D",
+                    P + "txtFromDate", DateTime.Today.AddDays(-1).ToString("dd-MM-yyyy"), P + "ddlFromHours", "00", P + "ddlFromMins", "00",
+                    P + "txtTodate", DateTime.Today.ToString("dd-MM-yyyy"), P + "ddlToHrs", "23", P + "ddlToMins", "59", P + "btnPrint", "Print");
+                Assert.Contains("window.open('AlarmAuditTrailPdfReport')", page);
+                browser.OpenReport("AlarmAuditTrailPdfReport");
+                string text = browser.PdfText();
+                Assert.True(text.Contains(mark), text);
+            }
+            finally
+            {
+                Browser.Sql("DELETE FROM ICDAS_3_0_Archive.EquipmentMasterAlarmAuditTrail WHERE AlarmEvent = @m", "@m", mark);
+            }
+        }
+
         /// <summary>Company information names the application's edition.</summary>
         [Fact]
         public void CompanyInformation_ShowsVersion()
