@@ -334,9 +334,8 @@ namespace TalveNor.ICDAS_3_0.Configuration
                 if (dtValidate.Tables[0].Rows.Count > 0)
                 {
                      
-                    // This is true only when the branch already has more than 16 active items in
-                    // the database.
-                    if (Convert.ToInt64(dtValidate.Tables[0].Rows[0]["ActiveEquipment"].ToString()) > 16)
+                    // This is true when the branch already has 16 active items in the database.
+                    if (Convert.ToInt64(dtValidate.Tables[0].Rows[0]["ActiveEquipment"].ToString()) >= 16)
                     {
                         blnSixAtiveEquip = true;
                     }

@@ -189,7 +189,7 @@ namespace TalveNor.ICDAS_3_0.Configuration
         private void viewUploadPhoto(string EquipmentIds)
         {
           DataSet dsTemp = new DataSet();
-          if (!Directory.Exists(Server.MapPath(@"~\UploadDocuments//")))
+          if (!Directory.Exists(Server.MapPath("~/UploadDocuments/")))
           { 
           }
           else
@@ -205,14 +205,14 @@ namespace TalveNor.ICDAS_3_0.Configuration
               dsTemp.Tables[0].Columns.Add("DocumentFile", typeof(System.String));
               dsTemp.Tables[0].AcceptChanges();
 
-              string[] estrDirFiles = Directory.GetFiles(Server.MapPath(@"~\UploadDocuments//"));
+              string[] estrDirFiles = Directory.GetFiles(Server.MapPath("~/UploadDocuments/"));
 
               List<ListItem> estrFiles = new List<ListItem>();
 
 
               foreach (string strDirFiles in estrDirFiles)
               {
-                  string strResult = (Server.MapPath(@"~\UploadDocuments//" + Session["DocEquipmentId"] + "_"));
+                  string strResult = (Server.MapPath("~/UploadDocuments/" + Session["DocEquipmentId"] + "_"));
                   if (strDirFiles.Contains(strResult))
                   {
                       estrFiles.Add(new ListItem(Path.GetFileName(strDirFiles), strDirFiles));
@@ -222,7 +222,7 @@ namespace TalveNor.ICDAS_3_0.Configuration
               for (int i = 0; i < estrFiles.Count; i++)
               {
                   DataRow row = dsTemp.Tables[0].NewRow();
-                  row["DocumentCaption"] = @"~\UploadDocuments//" + estrFiles[i].ToString();
+                  row["DocumentCaption"] = "~/UploadDocuments/" + estrFiles[i].ToString();
                   row["DocumentFile"] = estrFiles[i].ToString().Replace(EquipmentIds + "_", string.Empty);
                   row["EquipmentId"] = EquipmentIds;
                   dsTemp.Tables[0].Rows.Add(row);

@@ -402,17 +402,17 @@ namespace TalveNor.WELRANO_3_0.Configuration
                 dtLayer.ExecuteSP("DoorAccessUsers_Update", lstSqlParam.ToArray(), out OutputMessage, out ReturnId);
                 objGeneralFunction.BootBoxAlert(OutputMessage, this.Page);
                 if (hdnBannerText.Value != txtBioMetricBannerText.Text)
-                    objGeneralFunction.insertintoWriteXML("0", hdnRecordId.Value, txtEquipmentName.Text, txtBioIPAddress.Text, "", "", txtBioIPAddress.Text + txtBioMetricBannerText.Text, "BIOBNR", "", Session["CompanyCode"].ToString());
+                    objGeneralFunction.insertintoWriteXML("0", hdnRecordId.Value, txtEquipmentName.Text, txtBioIPAddress.Text, "", "", txtBioIPAddress.Text + "," + txtBioMetricBannerText.Text, "BIOBNR", "", Session["CompanyCode"].ToString());
                 if (txtDoorAccessType.Text == "BIOMETRIC")
                     if (hdnOldAccessUserName.Value != hdnNewAccessUserName.Value)
                     {
                         for (int i = 0; i < (hdnNewAccessUserName.Value.Split(',').Length - 1); i++)
                         {
-                            objGeneralFunction.insertintoWriteXML("0", hdnRecordId.Value, txtEquipmentName.Text, txtBioIPAddress.Text, "", "", hdnNewAccessUserName.Value.Split(',')[i].ToString() + "," + hdnNewAccessUserCode.Value.Split(',')[i].ToString(), "BIOUSR", "", Session["CompanyCode"].ToString());
+                            objGeneralFunction.insertintoWriteXML("0", hdnRecordId.Value, txtEquipmentName.Text, txtBioIPAddress.Text, "", "", txtBioIPAddress.Text + "," + hdnNewAccessUserName.Value.Split(',')[i].ToString() + "," + hdnNewAccessUserCode.Value.Split(',')[i].ToString(), "BIOUSR", "", Session["CompanyCode"].ToString());
                         }
                     }
                 if (hdnUsernameDisplay.Value != rdbDoorAccess.SelectedValue)
-                    objGeneralFunction.insertintoWriteXML("0", hdnRecordId.Value, txtEquipmentName.Text, txtBioIPAddress.Text, "", "", rdbDoorAccess.SelectedValue, "BIOUND", "", Session["CompanyCode"].ToString());
+                    objGeneralFunction.insertintoWriteXML("0", hdnRecordId.Value, txtEquipmentName.Text, txtBioIPAddress.Text, "", "", txtBioIPAddress.Text + "," + rdbDoorAccess.SelectedValue, "BIOUND", "", Session["CompanyCode"].ToString());
                 hdnOldAccessUserName.Value = hdnNewAccessUserName.Value;
                 hdnOldAccessUserCode.Value = hdnNewAccessUserCode.Value;
                 txtComments.InnerText = string.Empty;
