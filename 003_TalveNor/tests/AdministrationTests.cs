@@ -239,9 +239,7 @@ namespace TalveNor.Tests
             b.Post(path, W + "StepNavigationTemplateContainerID$btnStepNext");
             byte[] png = Convert.FromBase64String("iVBORw0KGgoAAAANSUhEUgAAAAEAAAABCAYAAAAfFcSJAAAADUlEQVR42mNk+M9QDwADhgGAWjR9awAAAABJRU5ErkJggg==");
             b.PostFile(path, "", AdminBrowser.C + "wzMain$fuplLogosmall", png);
-            string root = AppDomain.CurrentDomain.BaseDirectory;
-            while (!Directory.Exists(Path.Combine(root, "003_TalveNor", "src"))) root = Path.GetDirectoryName(root);
-            string strLogo = Path.Combine(root, "003_TalveNor", "src", "CompanyLogo", strId + "_Logo_Small.png");
+            string strLogo = SiteFixture.SitePath("CompanyLogo", strId + "_Logo_Small.png");
             try
             {
                 byte[] saved = File.ReadAllBytes(strLogo);   // PNG: width and height at bytes 16 and 20 of IHDR

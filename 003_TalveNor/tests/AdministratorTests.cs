@@ -59,16 +59,9 @@ namespace TalveNor.Tests
             Assert.Equal(1L, Convert.ToInt64(AdminBrowser.Sql("SELECT COUNT(*) FROM SMSLog WHERE MobileNo = @p0", strMobile)));
         }
 
-        private static string XmlData(params string[] parts)
-        {
-            string root = AppDomain.CurrentDomain.BaseDirectory;
-            while (!System.IO.Directory.Exists(System.IO.Path.Combine(root, "003_TalveNor", "src"))) root = System.IO.Path.GetDirectoryName(root);
-            return System.IO.Path.Combine(new[] { root, "003_TalveNor", "src", "XMLData" }.Concat(parts).ToArray());
-        }
-
         private static int DrhdCount()
         {
-            string strPath = XmlData("EquipmentWrite.xml");
+            string strPath = SiteFixture.SitePath("XMLData", "EquipmentWrite.xml");
             return System.IO.File.Exists(strPath) ? Regex.Matches(System.IO.File.ReadAllText(strPath), "<SettingParameterType>DRHD</SettingParameterType>").Count : 0;
         }
 
@@ -89,9 +82,9 @@ namespace TalveNor.Tests
             {
                 // Take the request back, so that no server service restores the history database for a test.
                 System.Data.DataSet ds = new System.Data.DataSet();
-                ds.ReadXml(XmlData("EquipmentWrite.xml"));
+                ds.ReadXml(SiteFixture.SitePath("XMLData", "EquipmentWrite.xml"));
                 System.Data.DataRow[] rows = ds.Tables[0].Select("SettingParameterType = 'DRHD' AND Status = 'PENDING'");
-                if (rows.Length > 0) { rows[rows.Length - 1].Delete(); ds.AcceptChanges(); ds.WriteXml(XmlData("EquipmentWrite.xml")); }
+                if (rows.Length > 0) { rows[rows.Length - 1].Delete(); ds.AcceptChanges(); ds.WriteXml(SiteFixture.SitePath("XMLData", "EquipmentWrite.xml")); }
             }
         }
 
@@ -101,7 +94,7 @@ namespace TalveNor.Tests
         {
             string strCode = AdminBrowser.Unique("g"), strState = AdminBrowser.Unique("ONLINE");
             AdminBrowser.Sql("INSERT INTO App_Company (CompanyLevel, GroupId, CompanyCode, CompanyName) VALUES (2, 1, @p0, @p0)", strCode);
-            string strLocal = XmlData("LOCAL_SERVICE_STATUS", "SystemDiagnosis_" + strCode + ".xml"), strServer = XmlData("SERVER_SERVICE_STATUS", "SystemDiagnosis_Server.xml");
+            string strLocal = SiteFixture.SitePath("XMLData", "LOCAL_SERVICE_STATUS", "SystemDiagnosis_" + strCode + ".xml"), strServer = SiteFixture.SitePath("XMLData", "SERVER_SERVICE_STATUS", "SystemDiagnosis_Server.xml");
             string strSaved = System.IO.File.Exists(strServer) ? System.IO.File.ReadAllText(strServer) : null;
             try
             {

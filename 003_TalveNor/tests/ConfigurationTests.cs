@@ -40,13 +40,6 @@ namespace TalveNor.Tests
             }
         }
 
-        private static string SitePath(params string[] parts)
-        {
-            string root = AppDomain.CurrentDomain.BaseDirectory;
-            while (!Directory.Exists(Path.Combine(root, "003_TalveNor", "src"))) root = Path.GetDirectoryName(root);
-            return Path.Combine(new[] { root, "003_TalveNor", "src" }.Concat(parts).ToArray());
-        }
-
         [Fact]
         public void ComponentSetHours_NeedsThePassword_ThenSetsTheHours()
         {
@@ -94,7 +87,7 @@ namespace TalveNor.Tests
         /// <summary>The restart requests (LSR) in the site's EquipmentWrite.xml.</summary>
         private static XmlNode[] LsrRequests(XmlDocument doc)
         {
-            string strPath = SitePath("XMLData", "EquipmentWrite.xml");
+            string strPath = SiteFixture.SitePath("XMLData", "EquipmentWrite.xml");
             if (File.Exists(strPath)) doc.Load(strPath); else doc.LoadXml("<NewDataSet />");
             return doc.DocumentElement.ChildNodes.Cast<XmlNode>().Where(n => n["SettingParameterType"] != null && n["SettingParameterType"].InnerText == "LSR").ToArray();
         }
@@ -147,7 +140,7 @@ namespace TalveNor.Tests
                     // Take the restart requests back, so that no local service restarts for a test.
                     XmlNode[] requests = LsrRequests(doc);
                     foreach (XmlNode node in requests.Skip(intRequests)) doc.DocumentElement.RemoveChild(node);
-                    if (requests.Length > intRequests) doc.Save(SitePath("XMLData", "EquipmentWrite.xml"));
+                    if (requests.Length > intRequests) doc.Save(SiteFixture.SitePath("XMLData", "EquipmentWrite.xml"));
                 }
             }
         }
@@ -157,7 +150,7 @@ namespace TalveNor.Tests
         {
             using (Equipment e = new Equipment())
             {
-                string strFile = SitePath("UploadDocuments", e.Id + "_logo.png");
+                string strFile = SiteFixture.SitePath("UploadDocuments", e.Id + "_logo.png");
                 try
                 {
                     AdminBrowser b = new AdminBrowser();

@@ -48,7 +48,7 @@ namespace TalveNor.Tests
                 foreach (string table in new[] { "EquipmentMasterParameter", "EquipmentComponentRunningHours", "EquipmentMasterAuditTrail", "EquipmentMaster" })
                     AdminBrowser.Sql("DELETE FROM " + table + " WHERE EquipmentMasterId = @p0", Id);
                 foreach (string type in new[] { "REALTIME", "IOSTATUS", "RUNNINGHOURS" })
-                    System.IO.File.Delete(WebServiceTests.XmlDataPath(type, Id + "_" + type + ".xml"));
+                    System.IO.File.Delete(SiteFixture.SitePath("XMLData", type, Id + "_" + type + ".xml"));
             }
         }
 

@@ -95,8 +95,6 @@ namespace TalveNor.Tests
     {
         public ReportTests(SiteFixture site) { }
 
-        private static readonly string SiteRoot = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "src"));
-
         private static string Print(Browser browser, string route, string format, DateTime from, DateTime to, params string[] fields)
         {
             string page = browser.Get(route);
@@ -138,7 +136,7 @@ namespace TalveNor.Tests
             Assert.True(browser.ContentType == "application/pdf", browser.Body);
             string text = browser.PdfText();
             if (bookType == "ATR") // the trend is a chart: its image is drawn into ~/Image
-                Assert.Contains(Directory.GetFiles(Path.Combine(SiteRoot, "Image"), "imgAlarm*.png"), f => File.GetLastWriteTime(f) > DateTime.Now.AddMinutes(-1));
+                Assert.Contains(Directory.GetFiles(SiteFixture.SitePath("Image"), "imgAlarm*.png"), f => File.GetLastWriteTime(f) > DateTime.Now.AddMinutes(-1));
             else
                 Assert.True(text.Contains(expected), text);
         }

@@ -1,6 +1,7 @@
 using System;
 using System.Diagnostics;
 using System.IO;
+using System.Linq;
 using System.Net;
 using System.Net.Sockets;
 using System.Threading;
@@ -23,9 +24,7 @@ namespace TalveNor.Tests
 
         public SiteFixture()
         {
-            string root = AppDomain.CurrentDomain.BaseDirectory;
-            while (!Directory.Exists(Path.Combine(root, "003_TalveNor", "src"))) root = Path.GetDirectoryName(root);
-            string site = Path.Combine(root, "003_TalveNor", "src");
+            string site = SitePath();
             xsp = Process.Start(new ProcessStartInfo("mono", Path.Combine(site, "bin", "Xsp4Host.exe") + " --address 127.0.0.1 --port " + Port + " --nonstop --root " + site)
             {
                 UseShellExecute = false,
@@ -48,6 +47,14 @@ namespace TalveNor.Tests
                 }
             }
             throw new InvalidOperationException("the site did not start");
+        }
+
+        /// <summary>A path in the site's folder (003_TalveNor/src), which the tests' folder lies under.</summary>
+        public static string SitePath(params string[] parts)
+        {
+            string root = AppDomain.CurrentDomain.BaseDirectory;
+            while (!Directory.Exists(Path.Combine(root, "003_TalveNor", "src"))) root = Path.GetDirectoryName(root);
+            return Path.Combine(new[] { root, "003_TalveNor", "src" }.Concat(parts).ToArray());
         }
 
         /// <summary>GET without following redirects.</summary>

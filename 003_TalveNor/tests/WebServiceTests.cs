@@ -97,13 +97,6 @@ namespace TalveNor.Tests
             return ds.Tables.Count > 0 ? ds.Tables[0] : null;
         }
 
-        internal static string XmlDataPath(params string[] parts)
-        {
-            string root = AppDomain.CurrentDomain.BaseDirectory;
-            while (!Directory.Exists(Path.Combine(root, "003_TalveNor", "src"))) root = Path.GetDirectoryName(root);
-            return Path.Combine(new[] { root, "003_TalveNor", "src", "XMLData" }.Concat(parts).ToArray());
-        }
-
         private static string UniqueId()
         {
             lock (random) return random.Next(800000, 900000).ToString();
@@ -147,7 +140,7 @@ namespace TalveNor.Tests
 
             public SharedXmlFile(string fileName, string rowName, string keyName, string key)
             {
-                Path = XmlDataPath(fileName);
+                Path = SiteFixture.SitePath("XMLData", fileName);
                 this.rowName = rowName;
                 this.keyName = keyName;
                 this.key = key;
@@ -401,7 +394,7 @@ namespace TalveNor.Tests
         public void RealTimeValues_WrittenForAnEquipment_AreReadBackDecrypted()
         {
             string id = UniqueId();
-            string path = XmlDataPath("REALTIME", id + "_REALTIME.xml");
+            string path = SiteFixture.SitePath("XMLData", "REALTIME", id + "_REALTIME.xml");
             DataSet ds = new DataSet();
             DataTable table = ds.Tables.Add("Equipment");
             foreach (string column in new[] { "EquipmentMasterId", "EquipmentMasterParameterId", "ParameterOldValue", "ParameterLastValue", "Type" })
@@ -427,7 +420,7 @@ namespace TalveNor.Tests
         public void AStatusFileOfTheLocalService_IsSavedUnderXMLData()
         {
             string id = UniqueId();
-            string path = XmlDataPath("LOCAL_SERVICE_STATUS", "SystemDiagnosis_" + id + ".xml");
+            string path = SiteFixture.SitePath("XMLData", "LOCAL_SERVICE_STATUS", "SystemDiagnosis_" + id + ".xml");
             try
             {
                 Assert.Equal("1", CallString("SaveXMlFile", "EquipmentMasterId", id, "XmlData", "<SystemDiagnosis><ServiceStatus>ONLINE</ServiceStatus></SystemDiagnosis>", "strFolderType", "SYSTEM_DIAGNOSIS"));
