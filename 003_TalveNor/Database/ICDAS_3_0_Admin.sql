@@ -435,7 +435,3 @@ BEGIN
 END$$
 
 DELIMITER ;
-
--- A user belongs to a branch: UserMaster's CompanyLevel 4 lists the levels above 4 (App_Company_Populate).
-UPDATE App_ProjectRoute r SET r.RouteDefaults = 'Access=111111;CompanyLevel=4;StrongPassword=Y;SearchCode=UserMaster'
-WHERE r.RouteName = 'UserMaster';

@@ -210,18 +210,10 @@ BEGIN
   END IF;
 END$$
 
--- The business units for the report: the ones chosen (ids joined by ',' or '@'), else those the search finds.
+-- The business units for the report: the ones chosen (ids joined by ',' or '@'), else those the search
+-- finds; Department_Search on level 2.
 DROP PROCEDURE IF EXISTS CommGroup_Search$$
 CREATE PROCEDURE CommGroup_Search(PageIndex INT, PageSize BIGINT, SearchText VARCHAR(50), CompanyLevel TINYINT, SelectedRecord VARCHAR(4000))
-BEGIN
-  DECLARE v_Take BIGINT DEFAULT IFNULL(NULLIF(PageSize, 0), 100000);
-  DECLARE v_Skip BIGINT DEFAULT (GREATEST(IFNULL(PageIndex, 1), 1) - 1) * v_Take;
-  SELECT c.BranchId, c.CompanyName, c.CompanyCode
-  FROM App_Company c
-  WHERE c.CompanyLevel = IFNULL(CompanyLevel, 2)
-    AND (IF(IFNULL(SelectedRecord, '') = '', IFNULL(SearchText, '') = '' OR c.CompanyName LIKE CONCAT('%', SearchText, '%')
-         OR c.CompanyCode LIKE CONCAT('%', SearchText, '%'), FIND_IN_SET(c.BranchId, REPLACE(SelectedRecord, '@', ','))))
-  ORDER BY c.CompanyName LIMIT v_Skip, v_Take;
-END$$
+  CALL Department_Search(PageIndex, PageSize, SearchText, IFNULL(CompanyLevel, 2), SelectedRecord)$$
 
 DELIMITER ;

@@ -25,12 +25,6 @@ INSERT IGNORE INTO App_ProjectSearch (SearchCode, SearchQuery, SearchColumns, Se
   ('DoorAccessUsers', 'EquipmentMaster_Search#BranchId|sssBranchId|BigInt|0|I,EquipmentStatus|2|TinyInt|0|I,DoorAccessType|PB|NVarChar|5|I',
    'Id@0@L,Total@0@L,Equipment Name@35@L,IP Address@20@L,Log Interval@15@C,Channels@12@C,Status@16@C', '');
 
--- The two pages with a search grid whose routes lack their search code.
-INSERT INTO App_ProjectRoute (RouteName, RouteUrl, PhysicalFile, RouteDefaults) VALUES
-  ('ComponentSetHours', 'ComponentSetHours', '~/ICDAS_3_0/Configuration/ComponentSetHours.aspx', 'Access=111111;SearchCode=ComponentSetHours'),
-  ('DoorAccessUsers', 'DoorAccessUsers', '~/WELRANO_3_0/Configuration/DoorAccessUsers.aspx', 'Access=111111;SearchCode=DoorAccessUsers')
-  ON DUPLICATE KEY UPDATE RouteDefaults = VALUES(RouteDefaults);
-
 DELIMITER $$
 
 -- The password check of a change (encrypted login name and password): ReturnId the user's id, or 0.

@@ -1,7 +1,6 @@
--- The archive database (DataArchive.aspx, Database_Sync) and the report builder's archive route.
--- stubs/db.sh loads every schema file into ICDAS_3_0, ICDAS_3_0_Archive and ICDAS_3_0_History
--- alike, so the archive holds the main database's tables, procedures and seed rows; this file
--- loads after ICDAS_3_0_Site.sql (its menu). MariaDB's dialect; safe to load more than once.
+-- The archive database (DataArchive.aspx, Database_Sync). stubs/db.sh loads every schema file into
+-- ICDAS_3_0, ICDAS_3_0_Archive and ICDAS_3_0_History alike, so the archive holds the main
+-- database's tables, procedures and seed rows. MariaDB's dialect; safe to load more than once.
 USE ICDAS_3_0;
 
 DELIMITER $$
@@ -46,10 +45,3 @@ END$$
 
 DELIMITER ;
 
--- The alarm audit trail of the archive database: the report builder with DBType 1.
-INSERT IGNORE INTO App_ProjectMenu (MenuCode, MenuGroup, MenuName, MenuPageName, MenuImagePath, MenuLevel, MenuLevelType, MenuType, MenuOrder) VALUES
-  ('RP09', 'RP', 'Archive Alarm Audit Trail', 'ArchiveAlarmAuditTrail', '', 2, 'C', 'VP', 309);
-INSERT IGNORE INTO App_UserGroupAccess (CompanyId, UserGroupId, MenuCode, ViewAccess, AddAccess, EditAccess, SaveAccess, DeleteAccess, PrintAccess)
-  SELECT 1, 1, m.MenuCode, 1, 1, 1, 1, 1, 1 FROM App_ProjectMenu m WHERE m.MenuCode = 'RP09';
-INSERT IGNORE INTO App_ProjectRoute (RouteName, RouteUrl, PhysicalFile, RouteDefaults) VALUES
-  ('ArchiveAlarmAuditTrail', 'ArchiveAlarmAuditTrail', '~/ICDAS_3_0/App_Reports/ReportBuilder.aspx', 'Access=100001;BookType=AAT;DBType=1');
