@@ -10,5 +10,14 @@ bash stubs/db.sh start
 make -s -C stubs/ptymodem
 export MONO_IOMAP=all
 # The local service pumps window messages (Application.DoEvents): it needs a display.
-LD_PRELOAD=$PWD/stubs/ptymodem/ptymodem.so xvfb-run -a mono "${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe" \
-    */tests/bin/Debug/*.Tests.dll -noshadow
+# Each test assembly runs in a process of its own, in the runner's first domain, with the assembly's
+# settings (the runner beside it, named by them): Mono can hang unloading a test domain.
+RUNNER=${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net472
+status=0
+for dll in */tests/bin/Debug/*.Tests.dll; do
+    dir=$(dirname "$dll")
+    cp "$RUNNER"/xunit.console.exe "$RUNNER"/xunit.runner.*.dll "$dir"/
+    if [ -f "$dll.config" ]; then cp "$dll.config" "$dir/xunit.console.exe.config"; else cp "$RUNNER/xunit.console.exe.config" "$dir"/; fi
+    LD_PRELOAD=$PWD/stubs/ptymodem/ptymodem.so xvfb-run -a mono "$dir/xunit.console.exe" "$dll" -noappdomain || status=1
+done
+exit $status
