@@ -70,16 +70,7 @@ namespace TalveNor.Tests
                 request.ContentType = "multipart/form-data; boundary=" + boundary;
                 using (Stream stream = request.GetRequestStream()) ms.WriteTo(stream);
             }
-            else if (form != null)
-            {
-                byte[] data = Encoding.UTF8.GetBytes(string.Join("&", form.Select(f => WebUtility.UrlEncode(f.Key) + "=" + WebUtility.UrlEncode(f.Value))));
-                request.Method = "POST";
-                request.ContentType = "application/x-www-form-urlencoded";
-                using (Stream stream = request.GetRequestStream()) stream.Write(data, 0, data.Length);
-            }
-            HttpWebResponse response;
-            try { response = (HttpWebResponse)request.GetResponse(); }
-            catch (WebException ex) when (ex.Response != null) { response = (HttpWebResponse)ex.Response; }
+            HttpWebResponse response = SiteFixture.Respond(request, file == null ? form : null);
             ContentType = response.ContentType;
             using (response)
             using (StreamReader reader = new StreamReader(response.GetResponseStream(), Encoding.UTF8))

@@ -43,17 +43,7 @@ namespace TalveNor.Tests
             HttpWebRequest request = (HttpWebRequest)WebRequest.Create(SiteFixture.BaseUrl + path);
             request.CookieContainer = cookies;
             request.Timeout = 180000;
-            if (form != null)
-            {
-                byte[] data = Encoding.UTF8.GetBytes(string.Join("&", form.Select(f => f.Key + "=" + Uri.EscapeDataString(f.Value))));
-                request.Method = "POST";
-                request.ContentType = "application/x-www-form-urlencoded";
-                using (Stream stream = request.GetRequestStream()) stream.Write(data, 0, data.Length);
-            }
-            HttpWebResponse response;
-            try { response = (HttpWebResponse)request.GetResponse(); }
-            catch (WebException ex) when (ex.Response != null) { response = (HttpWebResponse)ex.Response; }
-            using (response)
+            using (HttpWebResponse response = SiteFixture.Respond(request, form))
             using (MemoryStream memory = new MemoryStream())
             {
                 response.GetResponseStream().CopyTo(memory);
@@ -66,12 +56,7 @@ namespace TalveNor.Tests
         /// <summary>A postback of the page (its hidden fields, the event target, the fields given).</summary>
         public string PostBack(string path, string page, string target, params string[] fields)
         {
-            Dictionary<string, string> form = Regex.Matches(page, "<input type=\"hidden\" name=\"(__\\w+)\" id=\"__\\w+\" value=\"([^\"]*)\"")
-                .Cast<Match>().ToDictionary(m => m.Groups[1].Value, m => WebUtility.HtmlDecode(m.Groups[2].Value));
-            form["__EVENTTARGET"] = target;
-            form["__EVENTARGUMENT"] = string.Empty;
-            for (int i = 0; i < fields.Length; i += 2) form[fields[i]] = fields[i + 1];
-            return Get(path, form);
+            return Get(path, SiteFixture.PostBackForm(page, target, fields));
         }
 
         /// <summary>A report page as its markup opens it: the page, then its display button posted back.</summary>

@@ -40,23 +40,7 @@ namespace TalveNor.Tests
             request.AllowAutoRedirect = false;
             request.CookieContainer = cookies;
             request.Timeout = 120000;
-            if (form != null)
-            {
-                byte[] data = Encoding.UTF8.GetBytes(string.Join("&", form.Select(f => f.Key + "=" + Uri.EscapeDataString(f.Value))));
-                request.Method = "POST";
-                request.ContentType = "application/x-www-form-urlencoded";
-                using (Stream stream = request.GetRequestStream()) stream.Write(data, 0, data.Length);
-            }
-            HttpWebResponse response;
-            try
-            {
-                response = (HttpWebResponse)request.GetResponse();
-            }
-            catch (WebException ex) when (ex.Response != null)
-            {
-                response = (HttpWebResponse)ex.Response;
-            }
-            using (response)
+            using (HttpWebResponse response = SiteFixture.Respond(request, form))
             using (StreamReader reader = new StreamReader(response.GetResponseStream()))
                 return new Reply { Status = response.StatusCode, Location = response.Headers["Location"], Body = reader.ReadToEnd() };
         }
@@ -64,12 +48,7 @@ namespace TalveNor.Tests
         /// <summary>A postback of the page: its hidden fields (view state, event validation), the event target and the fields.</summary>
         private Reply PostBack(string path, Reply page, string target, params string[] fields)
         {
-            Dictionary<string, string> form = Regex.Matches(page.Body, "<input type=\"hidden\" name=\"(__\\w+)\" id=\"__\\w+\" value=\"([^\"]*)\"")
-                .Cast<Match>().ToDictionary(m => m.Groups[1].Value, m => WebUtility.HtmlDecode(m.Groups[2].Value));
-            form["__EVENTTARGET"] = target;
-            form["__EVENTARGUMENT"] = string.Empty;
-            for (int i = 0; i < fields.Length; i += 2) form[fields[i]] = fields[i + 1];
-            return Send(path, form);
+            return Send(path, SiteFixture.PostBackForm(page.Body, target, fields));
         }
 
         private Reply SignIn(string strLoginName, string strPassword)

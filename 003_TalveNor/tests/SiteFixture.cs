@@ -1,9 +1,12 @@
 using System;
+using System.Collections.Generic;
 using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Net;
 using System.Net.Sockets;
+using System.Text;
+using System.Text.RegularExpressions;
 using System.Threading;
 
 // Each test class starts its own site on the one port: the classes run one after the other.
@@ -63,6 +66,19 @@ namespace TalveNor.Tests
             HttpWebRequest request = (HttpWebRequest)WebRequest.Create(BaseUrl + path);
             request.AllowAutoRedirect = false;
             request.Timeout = 120000;
+            return Respond(request);
+        }
+
+        /// <summary>Sends the request (a POST of the form's fields when there is a form) and gives its response, an error status too.</summary>
+        public static HttpWebResponse Respond(HttpWebRequest request, IDictionary<string, string> form = null)
+        {
+            if (form != null)
+            {
+                byte[] data = Encoding.UTF8.GetBytes(string.Join("&", form.Select(f => WebUtility.UrlEncode(f.Key) + "=" + WebUtility.UrlEncode(f.Value))));
+                request.Method = "POST";
+                request.ContentType = "application/x-www-form-urlencoded";
+                using (Stream stream = request.GetRequestStream()) stream.Write(data, 0, data.Length);
+            }
             try
             {
                 return (HttpWebResponse)request.GetResponse();
@@ -71,6 +87,17 @@ namespace TalveNor.Tests
             {
                 return (HttpWebResponse)ex.Response;
             }
+        }
+
+        /// <summary>The form of a postback of the page: its hidden fields (view state, event validation), the event target and the fields given.</summary>
+        public static Dictionary<string, string> PostBackForm(string page, string target, string[] fields)
+        {
+            Dictionary<string, string> form = Regex.Matches(page, "<input type=\"hidden\" name=\"(__\\w+)\" id=\"__\\w+\" value=\"([^\"]*)\"")
+                .Cast<Match>().ToDictionary(m => m.Groups[1].Value, m => WebUtility.HtmlDecode(m.Groups[2].Value));
+            form["__EVENTTARGET"] = target;
+            form["__EVENTARGUMENT"] = string.Empty;
+            for (int i = 0; i < fields.Length; i += 2) form[fields[i]] = fields[i + 1];
+            return form;
         }
 
         public void Dispose()
