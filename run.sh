@@ -2,6 +2,7 @@
 # Starts (or stops) the whole system on this machine: the database, the site, the stand-ins for
 # the devices and outside servers, the server service (002) and the local service (001).
 #   bash run.sh start | stop        (build first: dotnet build ICDAS.slnx)
+#   bash run.sh restart server|local  (what the services' restart scripts run)
 # Process ids and logs are kept in $ICDAS_RUN (default /tmp/icdas-run).
 set -euo pipefail
 cd "$(dirname "$0")"
@@ -17,6 +18,20 @@ background() {   # name, command...: runs the command in the background, its pid
     "$@" >"$RUN/$name.log" 2>&1 &
     echo $! >"$RUN/$name.pid"
 }
+start_server() {
+    (cd "$SERVER" && LD_PRELOAD=$ROOT/stubs/ptymodem/ptymodem.so mono-service -l:"$RUN/server.pid" ICDAS3ServerService.exe)
+}
+start_local() {   # in the foreground of xvfb-run, which keeps the display as long as 001 runs
+    (cd "$LOCAL" && exec setsid xvfb-run -a mono-service --no-daemon -l:"$RUN/local.pid" WelmeNo.exe) >"$RUN/local.log" 2>&1 &
+}
+stop_one() {   # name: ends the process in $RUN/name.pid and waits for it
+    local pid
+    pid=$(cat "$RUN/$1.pid" 2>/dev/null) || return 0
+    kill "$pid" 2>/dev/null || true
+    for _ in $(seq 1 100); do ps -o stat= -p "$pid" | grep -qv Z || break; sleep 0.2; done
+    kill -9 "$pid" 2>/dev/null || true
+    rm -f "$RUN/$1.pid"
+}
 
 case "${1:-}" in
 start)
@@ -30,16 +45,16 @@ start)
     background modem /usr/bin/python3 stubs/gsm_modem.py --link "$SERVER/COM1" --store "$RUN/sms.jsonl"
     ln -sfn "$ROOT/003_TalveNor/src/XMLData" "$SERVER/XMLDATA"      # the code names it both ways
     ln -sfn "$ROOT/003_TalveNor/src/XMLData" "$SERVER/XMLData"
-    (cd "$SERVER" && LD_PRELOAD=$ROOT/stubs/ptymodem/ptymodem.so mono-service -l:"$RUN/server.pid" ICDAS3ServerService.exe)
-    (cd "$LOCAL" && xvfb-run -a mono-service -l:"$RUN/local.pid" WelmeNo.exe >"$RUN/local.log" 2>&1 &)
+    start_server
+    start_local
     echo "started; logs and process ids in $RUN"
     ;;
+restart)
+    case "${2:-}" in server|local) stop_one "$2"; "start_$2" ;; *) echo "usage: $0 restart server|local" >&2; exit 2 ;; esac
+    ;;
 stop)
-    for name in local server modem smtp terminal controller site; do
-        [ -f "$RUN/$name.pid" ] && kill "$(cat "$RUN/$name.pid")" 2>/dev/null || true
-        rm -f "$RUN/$name.pid"
-    done
+    for name in local server modem smtp terminal controller site; do stop_one "$name"; done
     bash stubs/db.sh stop
     ;;
-*) echo "usage: $0 start|stop" >&2; exit 2 ;;
+*) echo "usage: $0 start|stop|restart server|local" >&2; exit 2 ;;
 esac

@@ -245,6 +245,9 @@ Public Class clsPollEmail
                         t = dt.Rows(i).Item("EmailMessage").ToString
 
                         mymsg.IsBodyHtml = True
+                        ' UTF-8 bodies go out in base64, whose lines keep within the mail server's
+                        ' line limit (the HTML is built on one long line).
+                        mymsg.BodyEncoding = System.Text.Encoding.UTF8
                         mymsg.Body = mymsg.Body & t
                         ' A setting of "0" turns SSL on. Any other value leaves the client's
                         ' default.
@@ -345,6 +348,7 @@ Public Class clsPollEmail
                         'First Email Template end
 
                         mymsg.IsBodyHtml = True
+                        mymsg.BodyEncoding = System.Text.Encoding.UTF8
                         mymsg.Body = mymsg.Body & str1
                         If strSMTPSSL = "0" Then
                             str.EnableSsl = True

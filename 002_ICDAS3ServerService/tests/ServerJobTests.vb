@@ -22,25 +22,41 @@ Public Class ServerJobTests
         Return GetDATATable("Select * From EmailLog").Select("EmailSubject='" & strSubject & "'").Single()
     End Function
 
-    Private Shared Sub SendQueuedEmail(ByVal intPort As Integer, ByVal strSubject As String)
-        Execute("UPDATE App_ApplicationSetup SET SMTPAddress = @Address, SMTPEmailPort = @Port, SMTPAuthentication = 1, SMTPEmailSSL = 1",
-                New SqlParameter("@Address", "127.0.0.1"), New SqlParameter("@Port", intPort))
+    Private Shared Sub UseSmtpServer(ByVal intPort As Integer)
+        Execute("UPDATE App_ApplicationSetup SET SMTPAddress = @Address, SMTPEmailPort = @Port, SMTPAuthentication = 1, SMTPEmailSSL = 1, SMTPEmail = @From",
+                New SqlParameter("@Address", "127.0.0.1"), New SqlParameter("@Port", intPort), New SqlParameter("@From", "icdas@example.org"))
         Call New Service1().CheckApplicationSetup()
+    End Sub
+
+    Private Shared Sub Run(ByVal strMethod As String)
+        GetType(clsPollEmail).GetMethod(strMethod, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(New clsPollEmail, Nothing)
+    End Sub
+
+    Private Shared Sub SendQueuedEmail(ByVal intPort As Integer, ByVal strSubject As String)
+        UseSmtpServer(intPort)
         UpdateTableQuery("Execute EmailLog_ManageTestMail 0,'" & TranslateDateTime(Now) & "','icdas@example.org','operator@example.org','<b>reading</b>',0,'" & strSubject & "'", "TEST")
-        GetType(clsPollEmail).GetMethod("SendEmail", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(New clsPollEmail, Nothing)
+        Run("SendEmail")
     End Sub
 
     <Fact>
-    Public Sub SendEmail_DeliversQueuedMailToTheSmtpServer_AndMarksItSent()
+    Public Sub SupervisorDigest_ReachesEachSupervisorThroughTheSmtpServer_AndIsMarkedSent()
         Dim strMail As String = Path.Combine(Path.GetTempPath(), "icdas-test-mail-" & Guid.NewGuid().ToString("N"))
         Dim smtp As Process = StartProcess("/usr/bin/python3", "-m aiosmtpd -n -l 127.0.0.1:2526 -c aiosmtpd.handlers.Mailbox " & strMail, 2526)
         Try
-            Dim strSubject As String = "mail " & Guid.NewGuid().ToString("N")
-            SendQueuedEmail(2526, strSubject)
-            Assert.Equal(1, CInt(EmailRow(strSubject)("EmailStatus")))
-            Dim strDelivered As String = String.Join("", Directory.GetFiles(Path.Combine(strMail, "new")).Select(Function(f) File.ReadAllText(f)))
-            Assert.Contains(strSubject, strDelivered)
-            Assert.Contains("operator@example.org", strDelivered)
+            ' An alarm of the seeded chamber waits for acknowledgement; its department's digest is a day old.
+            Execute("UPDATE App_Company SET SupervisorEmailAdd = @Addresses, EmailTime = NOW() - INTERVAL 2 DAY WHERE BranchId = (SELECT BranchId FROM EquipmentMaster WHERE EquipmentMasterId = 1)",
+                    New SqlParameter("@Addresses", "sup1@example.org,sup2@example.org"))
+            Execute("INSERT INTO EquipmentMasterAlarmAuditTrail (EquipmentMasterId, EquipmentName, AlarmLogDateTime, AlarmEvent) VALUES (1, 'HUMIDITY CHAMBER 1', NOW(), @Event)",
+                    New SqlParameter("@Event", "TEMPERATURE HIGH"))
+            UseSmtpServer(2526)
+            Run("GenerateSupervisorEmail")
+            Run("SendEmail")
+            Dim digests = GetDATATable("Select * From EmailLog").Select("EmailSubject='SuperVisor Email'")
+            Assert.Equal({"sup1@example.org", "sup2@example.org"}, digests.Select(Function(r) r("EmailToAddress").ToString()).OrderBy(Function(a) a))
+            Assert.All(digests, Sub(r) Assert.Equal(1, CInt(r("EmailStatus"))))
+            Dim delivered = Directory.GetFiles(Path.Combine(strMail, "new")).Select(Function(f) File.ReadAllText(f)).Where(Function(m) m.Contains("Subject: SuperVisor Email")).ToList()
+            Assert.Equal(2, delivered.Count)
+            Assert.All(delivered, Sub(m) Assert.Contains("TEMPERATURE HIGH", Text.Encoding.UTF8.GetString(Convert.FromBase64String(m.Substring(m.IndexOf(vbLf & vbLf)).Trim()))))
         Finally
             smtp.Kill()
         End Try

@@ -72,6 +72,34 @@ Public Class ServerSiteJobTests
     End Sub
 
     <Fact>
+    Public Sub RestartRequest_RunsTheServiceRestartScript_WhichStartsTheServiceAgain()
+        ' The service as run.sh starts it, with its process id and queues in a folder of the test's.
+        Dim strRun As String = Path.Combine(Path.GetTempPath(), "icdas-test-run-" & Guid.NewGuid().ToString("N"))
+        Dim strPidFile As String = Path.Combine(strRun, "server.pid")
+        Directory.CreateDirectory(strRun)
+        Dim info As New ProcessStartInfo("mono-service", "--no-daemon -l:" & strPidFile & " ICDAS3ServerService.exe") With {.UseShellExecute = False, .WorkingDirectory = Path.Combine(RepositoryRoot, "002_ICDAS3ServerService", "src", "bin", "Debug")}
+        info.EnvironmentVariables("ICDAS_RUN") = strRun
+        info.EnvironmentVariables("ICDAS_MSMQ_ROOT") = Path.Combine(strRun, "msmq")
+        AddRequest("0", "SSR")
+        Dim service As Process = Process.Start(info)
+        Dim strRestarted As String = ""
+        Try
+            Dim deadline As Date = Now.AddSeconds(120)
+            Do Until (service.HasExited AndAlso strRestarted <> "" AndAlso strRestarted <> service.Id.ToString()) OrElse Now > deadline
+                Thread.Sleep(500)
+                If File.Exists(strPidFile) Then strRestarted = File.ReadAllText(strPidFile).Trim()
+            Loop
+            Assert.True(service.HasExited)
+            Assert.NotEqual(service.Id.ToString(), strRestarted)
+            Assert.False(Process.GetProcessById(CInt(strRestarted)).HasExited)
+            Assert.Empty(Requests("SettingParameterType = 'SSR' AND Status = 'PENDING'"))
+        Finally
+            [Stop](service)
+            If strRestarted <> "" AndAlso strRestarted <> service.Id.ToString() Then Process.Start("kill", strRestarted).WaitForExit()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub DirectorySignIn_MarksAKnownUserDone_AndAWrongPasswordFailed()
         Environment.SetEnvironmentVariable("ICDAS_DIRECTORY_USERS", Path.Combine(RepositoryRoot, "stubs", "directory_users.txt"))
         strDomainName = "ICDAS"
