@@ -78,12 +78,13 @@ public class GeneralFunction
         }
     }
 
-    /// <summary>Empties the text boxes and clears the selections under the control.</summary>
+    /// <summary>Empties the text boxes and clears the selections under the control; a radio list stands on its first item.</summary>
     public void ClearControl(Control parent)
     {
         foreach (Control control in parent.Controls)
         {
             if (control is TextBox) ((TextBox)control).Text = string.Empty;
+            else if (control is RadioButtonList && ((RadioButtonList)control).Items.Count > 0) ((RadioButtonList)control).SelectedIndex = 0;
             else if (control is ListControl) ((ListControl)control).ClearSelection();
             else if (control is CheckBox) ((CheckBox)control).Checked = false;
             ClearControl(control);

@@ -185,8 +185,8 @@ namespace TalveNor.Tests
         public void Currency_AddFindEditDelete()
         {
             string strCode = AdminBrowser.Unique("C").Substring(0, 8);
-            AddFindEditDelete("Currency", strCode, new[] { W + "txtCurrencyCode", strCode, W + "txtCurrencyName", "Name" + strCode, W + "txtCurrencyValue", "2.5",
-                W + "optBaseCurrency", "No", W + "optRecordStatus", "Active" }, W + "txtCurrencyName", "Renamed" + strCode, "App_Currency", "CurrencyName");
+            AddFindEditDelete("Currency", strCode, new[] { W + "txtCurrencyCode", strCode, W + "txtCurrencyName", "Name" + strCode, W + "txtCurrencyValue", "2.5" },
+                W + "txtCurrencyName", "Renamed" + strCode, "App_Currency", "CurrencyName");
         }
 
         [Fact]
@@ -197,7 +197,7 @@ namespace TalveNor.Tests
             b.Open("UserMaster");
             b.Post("UserMaster", T + "btnAdd");
             string[] fields = { W + "txtUserName", "User " + strLogin, W + "txtLoginName", strLogin, W + "txtLoginPassword", "Secret123",
-                W + "optRecordStatus", "Active", W + "ddlCompanyGroup$ddl", "1" };
+                W + "ddlCompanyGroup$ddl", "1" };
             b.Post("UserMaster", T + "btnSave", fields);
             Assert.Equal("PLEASE SELECT ACCESS GROUP", b.Alerts);
             b.Post("UserMaster", T + "btnSave", fields.Concat(new[] { W + "ddlUserGroup$ddl", "1" }).ToArray());
@@ -210,7 +210,7 @@ namespace TalveNor.Tests
         {
             string strName = AdminBrowser.Unique("Co");
             AddFindEditDelete("CompanyMaster", strName, new[] { W + "txtCompanyName", strName, W + "txtCompanyCode", "K" + strName.Substring(2, 6),
-                W + "ddlGeographicalGroup$ddl", "2", W + "optRecordStatus", "Active" }, W + "txtCompanyCode", "R" + strName.Substring(2, 6), "App_Company", "CompanyCode");
+                W + "ddlGeographicalGroup$ddl", "2" }, W + "txtCompanyCode", "R" + strName.Substring(2, 6), "App_Company", "CompanyCode");
         }
 
         [Fact]
@@ -220,7 +220,7 @@ namespace TalveNor.Tests
             AdminBrowser b = new AdminBrowser();
             b.Open(path);
             b.Post(path, T + "btnAdd");
-            string[] fields = { W + "txtCompanyName", strName, W + "ddlGeographicalGroup$ddl", "1", W + "optRecordStatus", "Active" };
+            string[] fields = { W + "txtCompanyName", strName, W + "ddlGeographicalGroup$ddl", "1" };
             b.Post(path, T + "btnSave", fields);
             Assert.Equal("PLEASE SELECT COMPANY GROUP INFO", b.Alerts);
             b.Post(path, T + "btnSave", fields.Concat(new[] { W + "ddlCompanyGroup$ddl", "1" }).ToArray());

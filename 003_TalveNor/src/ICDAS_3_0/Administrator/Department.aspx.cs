@@ -443,7 +443,7 @@ namespace TalveNor.ICDAS_3_0.Administrator
         void Tool_BarAdd(object sender, User_Controls.ucToolBar.ToolBarAddArg e)
         {
             // Sets the defaults for a new department: no group, no archive month, first time
-            // entries, and a 10 for each delay.
+            // entries, e-mail and SMS off, and a 10 for each delay.
             txtDepartmentName.Focus();
             ddlCommGroup.SelectDropDown("0");
             ddlArchiveMonth.SelectedValue = "0";
@@ -451,6 +451,8 @@ namespace TalveNor.ICDAS_3_0.Administrator
             ddlEmailMins.SelectedIndex = 0;
             txtEmailAlertDelay.Text = "10";
             txtSMSAlertDelay.Text = "10";
+            optEmailStatus.SelectedValue = "1";
+            optSMSSystem.SelectedValue = "1";
 
             // Passing nulls works because both handlers read only the radio lists, so the panels
             // match the current status choice.
