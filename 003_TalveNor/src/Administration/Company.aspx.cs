@@ -406,8 +406,7 @@ namespace TalveNor.Administration
 
         /// <summary>
         /// Loads one record by id for the current level into the step 1 fields. If several rows
-        /// come back, the last one read wins. Telephone, fax, email and web are not filled from the
-        /// result.
+        /// come back, the last one read wins.
         /// </summary>
         private void DisplayOperation(string strRecordId)
         {
@@ -430,6 +429,10 @@ namespace TalveNor.Administration
                     txtCompanyAddress.Text = dr["CompanyAddress"].ToString();
                     ddlGeographicalGroup.SelectDropDown(dr["GeographicalId"].ToString());
                     txtPincode.Text = dr["Pincode"].ToString();
+                    txtTelephone.Text = dr["Telephone"].ToString();
+                    txtFax.Text = dr["Fax"].ToString();
+                    txtEmail.Text = dr["Email"].ToString();
+                    txtWeb.Text = dr["Web"].ToString();
                     txtDetails1.Text = dr["Details1"].ToString();
                     txtDetails2.Text = dr["Details2"].ToString();
                     txtDetails3.Text = dr["Details3"].ToString();
