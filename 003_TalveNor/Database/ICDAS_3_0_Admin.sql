@@ -370,9 +370,22 @@ BEGIN
   ORDER BY u.UserName LIMIT v_Skip, v_Take;
 END$$
 
+-- The user list PDF: the users the search finds, with their branch (level 3, the department) and its
+-- business unit (level 2, the communication group), or the business unit the user belongs to.
 DROP PROCEDURE IF EXISTS App_Users_Rpt$$
 CREATE PROCEDURE App_Users_Rpt(PageIndex INT, PageSize BIGINT, SearchText VARCHAR(50), SelectedRecord VARCHAR(4000))
-  CALL App_Users_Search(PageIndex, PageSize, SearchText, SelectedRecord)$$
+BEGIN
+  DECLARE v_Skip INT DEFAULT (GREATEST(IFNULL(PageIndex, 1), 1) - 1) * IFNULL(PageSize, 10);
+  DECLARE v_Take INT DEFAULT GREATEST(IFNULL(PageSize, 10), 1);
+  SELECT u.UserId, u.UserName, IFNULL(g.UserGroupName, '') AS UserGroupName,
+         IFNULL(b.CompanyName, '') AS `Comm. Group`, IFNULL(d.CompanyName, '') AS `Department Name`
+  FROM App_UserMaster u LEFT JOIN App_UserGroup g ON g.UserGroupId = u.UserGroupId
+  LEFT JOIN App_Company d ON d.BranchId = u.CompanyId AND d.CompanyLevel = 3
+  LEFT JOIN App_Company b ON b.BranchId = IFNULL(d.GroupId, u.CompanyId) AND b.CompanyLevel = 2
+  WHERE (IFNULL(SearchText, '') = '' OR u.UserName LIKE CONCAT('%', SearchText, '%') OR g.UserGroupName LIKE CONCAT('%', SearchText, '%'))
+    AND (IFNULL(SelectedRecord, '') = '' OR FIND_IN_SET(u.UserId, SelectedRecord))
+  ORDER BY u.UserName LIMIT v_Skip, v_Take;
+END$$
 
 DROP PROCEDURE IF EXISTS App_Users_Delete$$
 CREATE PROCEDURE App_Users_Delete(RecordIds VARCHAR(4000), UserName VARCHAR(100), OUT ReturnMessage VARCHAR(500))
