@@ -270,14 +270,16 @@ CREATE PROCEDURE App_ApplicationSetup_List(RecordKeyId BIGINT)
   SELECT s.* FROM App_ApplicationSetup s
   WHERE IFNULL(RecordKeyId, 0) = 0 OR s.ApplicationSetupId = RecordKeyId$$
 
--- The menu entries a user group may view, with its rights on each as MenuAccess.
+-- The menu entries a user group may view, with its rights on each as MenuAccess; a heading (MenuLevelType
+-- P) also when one of its pages is viewable to the group.
 DROP PROCEDURE IF EXISTS App_ProjectMenu_List$$
 CREATE PROCEDURE App_ProjectMenu_List(UserGroupId BIGINT, MenuLock TINYINT)
   SELECT m.MenuCode, m.MenuGroup, m.MenuName, m.MenuPageName, m.MenuImagePath, m.MenuLevel, m.MenuLevelType,
          CONCAT(a.ViewAccess, a.AddAccess, a.EditAccess, a.SaveAccess, a.DeleteAccess, a.PrintAccess) AS MenuAccess
   FROM App_ProjectMenu m
-  JOIN App_UserGroupAccess a ON a.MenuCode = m.MenuCode AND a.UserGroupId = UserGroupId
-  WHERE a.ViewAccess = 1 AND m.MenuLock = IFNULL(MenuLock, 0)
+  LEFT JOIN App_UserGroupAccess a ON a.MenuCode = m.MenuCode AND a.UserGroupId = UserGroupId
+  WHERE m.MenuLock = IFNULL(MenuLock, 0) AND (a.ViewAccess = 1 OR m.MenuLevelType = 'P' AND EXISTS (SELECT 1 FROM App_ProjectMenu p
+    JOIN App_UserGroupAccess pa ON pa.MenuCode = p.MenuCode AND pa.UserGroupId = UserGroupId WHERE p.MenuGroup = m.MenuCode AND pa.ViewAccess = 1))
   ORDER BY m.MenuOrder, m.ProjectMenuId$$
 
 -- The branches of a comma list of BranchIds, with their business units and companies.

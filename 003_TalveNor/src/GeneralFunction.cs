@@ -20,8 +20,11 @@ public class GeneralFunction
     /// <summary>The rows of the signed-in user (App_Users_Login).</summary>
     public static DataSet DSUSerLogin;
 
-    /// <summary>Menu page name to access rights, filled from the menu.</summary>
-    public static Dictionary<string, string> UserRighs = new Dictionary<string, string>();
+    /// <summary>Menu page name to access rights of the signed-in session, filled from the menu.</summary>
+    public static Dictionary<string, string> UserRighs
+    {
+        get { return (Dictionary<string, string>)(HttpContext.Current.Session["UserRighs"] ?? (HttpContext.Current.Session["UserRighs"] = new Dictionary<string, string>())); }
+    }
 
     /// <summary>IDs of the Wizard's navigation template containers.</summary>
     public enum WizardNavigationTempContainer

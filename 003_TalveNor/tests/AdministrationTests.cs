@@ -14,7 +14,7 @@ namespace TalveNor.Tests
     /// <summary>
     /// A browser of the master pages: every field of the form is posted back as rendered (text
     /// boxes, hidden fields, checked boxes, selected options), with the changes a user makes.
-    /// Each browser signs in as a new user of the administrator group.
+    /// Each browser signs in as a new user of the administrator group, or of the group given.
     /// </summary>
     public class AdminBrowser
     {
@@ -35,17 +35,18 @@ namespace TalveNor.Tests
 
         public static string Unique(string strPrefix) { return strPrefix + Guid.NewGuid().ToString("N").Substring(0, 8); }
 
-        public AdminBrowser(string strLoginName = null, string strPassword = "Passw0rd1")
+        public AdminBrowser(string strLoginName = null, string strPassword = "Passw0rd1", string strUserGroupId = "1")
         {
             if (strLoginName == null)
             {
                 strLoginName = Unique("a");
                 Sql("INSERT INTO App_UserMaster (CompanyId, UserGroupId, UserName, LoginName, LoginPassword, AccessibleCompanyId, LastPasswordChange) " +
-                    "VALUES (1, 1, @p0, @p1, @p2, '1', NOW())", "Admin " + strLoginName, clsCryptography.Encrypt(strLoginName), clsCryptography.Encrypt(strPassword));
+                    "VALUES (1, @p3, @p0, @p1, @p2, '1', NOW())", "Admin " + strLoginName, clsCryptography.Encrypt(strLoginName), clsCryptography.Encrypt(strPassword), strUserGroupId);
             }
             Open("Login");
             Post("Login", "", "ucLogin$txtLoginName", strLoginName, "ucLogin$txtPassword", strPassword, "ucLogin$btnLogin", "Log in");
             SignedIn = Post("Login", "ucLogin$tmrLogin", "ucLogin$txtLoginName", strLoginName, "ucLogin$txtPassword", strPassword) == "/Main";
+            if (SignedIn) Open("Main");   // as a browser follows the sign-in: the menu drawn there gives the next pages their rights
         }
 
         public bool SignedIn;
@@ -117,6 +118,14 @@ namespace TalveNor.Tests
 
         /// <summary>The alerts the page raised (BootBoxAlert).</summary>
         public string Alerts { get { return string.Join("|", Regex.Matches(Body, "bootbox.alert\\('([^']*)'\\)").Cast<Match>().Select(m => m.Groups[1].Value)); } }
+
+        /// <summary>The menu's headings and pages as drawn.</summary>
+        public string[] Menu { get { return Regex.Matches(Regex.Match(Body, "id=\"ctl00_ucMneu_lblMenu\">(.*?)</span>\\s*</div>", RegexOptions.Singleline).Groups[1].Value,
+            "<a[^>]*>(?:<i[^>]*></i>)?([^<]+)").Cast<Match>().Select(m => m.Groups[1].Value).ToArray(); } }
+
+        /// <summary>The toolbar's Add, Edit, Save, Save As, Delete and Print as 1 (enabled) or 0.</summary>
+        public string Toolbar { get { return string.Concat(Regex.Matches(Body, "<a id=\"ctl00_ContentPlaceHolder1_ucToolBar_btn\\w+\"([^>]*)>").Cast<Match>()
+            .Select(m => m.Groups[1].Value.Contains("aspNetDisabled") ? "0" : "1")); } }
 
         public string Value(string id) { return WebUtility.HtmlDecode(Regex.Match(Body, "value=\"([^\"]*)\"[^>]*name=\"" + Regex.Escape(id) + "\"").Groups[1].Value); }
 
@@ -241,21 +250,28 @@ namespace TalveNor.Tests
             finally { File.Delete(strLogo); AdminBrowser.Sql("DELETE FROM App_Company WHERE BranchId = @p0", strId); }
         }
 
+        /// <summary>A new group with rights on Unit Master: its user's menu holds the Administration heading and Unit Master, with
+        /// the buttons granted; an administrator's pages, opened in between, keep the full menu and rights.</summary>
         [Fact]
-        public void UserGroup_AddWithRights()
+        public void UserGroup_AddWithRights_GivesItsUsersTheirMenu()
         {
             string strName = AdminBrowser.Unique("Grp");
             AdminBrowser b = new AdminBrowser();
             b.Open("UserGroup");
             b.Post("UserGroup", T + "btnAdd");
-            b.Post("UserGroup", T + "btnSave", W + "txtGroupName", strName, W + "txtUserGroupDetails", "d", W + "optRecordStatus", "Active");
+            b.Post("UserGroup", T + "btnSave", W + "txtGroupName", strName, W + "txtUserGroupDetails", "d");
             Assert.Contains("RECORDS ADDED / UPDATED SUCCESSFULLY", b.Alerts);
-            Match row = Regex.Match(b.Body, ">UM02</td>.*?name=\"([^\"]*chkViewAccess)\"", RegexOptions.Singleline);
+            Match row = Regex.Match(b.Body, ">AD10</td>.*?name=\"([^\"]*)chkViewAccess\"", RegexOptions.Singleline);
             Assert.True(row.Success);
-            b.Post("UserGroup", T + "btnSave", row.Groups[1].Value, "on");
+            b.Post("UserGroup", T + "btnSave", row.Groups[1].Value + "chkViewAccess", "on", row.Groups[1].Value + "chkAddAccess", "on");
             Assert.Contains("RECORDS ADDED / UPDATED SUCCESSFULLY", b.Alerts);
-            Assert.Equal("UM02", Convert.ToString(AdminBrowser.Sql("SELECT GROUP_CONCAT(a.MenuCode) FROM App_UserGroupAccess a JOIN App_UserGroup g ON g.UserGroupId = a.UserGroupId " +
-                "WHERE g.UserGroupName = @p0 AND a.ViewAccess = 1", strName)));
+            AdminBrowser u = new AdminBrowser(null, "Passw0rd1", Convert.ToString(AdminBrowser.Sql("SELECT UserGroupId FROM App_UserGroup WHERE UserGroupName = @p0", strName)));
+            Assert.Equal(new[] { "Administration", "Unit Master" }, u.Menu);
+            b.Open("UnitMaster");
+            Assert.Equal("110011", b.Toolbar);
+            Assert.Equal(Convert.ToInt64(AdminBrowser.Sql("SELECT COUNT(*) FROM App_ProjectMenu WHERE MenuLock = 0")), b.Menu.Length);
+            u.Open("UnitMaster");
+            Assert.Equal("100000", u.Toolbar);
             AdminBrowser.Sql("DELETE FROM App_UserGroup WHERE UserGroupName = @p0", strName);
         }
 
