@@ -355,6 +355,8 @@ CREATE PROCEDURE App_Users_List(RecordKeyId BIGINT)
          u.RecordStatus, u.AccessibleCompanyId, '' AS LastModifed
   FROM App_UserMaster u WHERE u.UserId = RecordKeyId$$
 
+-- The search grid's list and the user list PDF's: each user's communication group (level 2) and department
+-- (a level 3 branch) come after Status, past the grid's columns.
 DROP PROCEDURE IF EXISTS App_Users_Search$$
 CREATE PROCEDURE App_Users_Search(PageIndex INT, PageSize BIGINT, SearchText VARCHAR(50), SelectedRecord VARCHAR(4000))
 BEGIN
@@ -362,30 +364,19 @@ BEGIN
   DECLARE v_Take INT DEFAULT GREATEST(IFNULL(PageSize, 10), 1);
   SELECT u.UserId, COUNT(*) OVER () AS TotalRecords, u.UserName, IFNULL(g.UserGroupName, '') AS UserGroupName,
          IFNULL(c.CompanyName, '') AS CompanyName,
-         CASE u.RecordStatus WHEN 0 THEN 'Active' WHEN 1 THEN 'Inactive' ELSE 'Locked' END AS Status
+         CASE u.RecordStatus WHEN 0 THEN 'Active' WHEN 1 THEN 'Inactive' ELSE 'Locked' END AS Status,
+         IFNULL(b.CompanyName, '') AS `Comm. Group`, IF(c.CompanyLevel = 3, c.CompanyName, '') AS `Department Name`
   FROM App_UserMaster u LEFT JOIN App_UserGroup g ON g.UserGroupId = u.UserGroupId
   LEFT JOIN App_Company c ON c.BranchId = u.CompanyId
+  LEFT JOIN App_Company b ON b.BranchId = IF(c.CompanyLevel = 3, c.GroupId, c.BranchId) AND b.CompanyLevel = 2
   WHERE (IFNULL(SearchText, '') = '' OR u.UserName LIKE CONCAT('%', SearchText, '%') OR g.UserGroupName LIKE CONCAT('%', SearchText, '%'))
     AND (IFNULL(SelectedRecord, '') = '' OR FIND_IN_SET(u.UserId, SelectedRecord))
   ORDER BY u.UserName LIMIT v_Skip, v_Take;
 END$$
 
--- The user list PDF: the users the search finds, with their branch (level 3, the department) and its
--- business unit (level 2, the communication group), or the business unit the user belongs to.
 DROP PROCEDURE IF EXISTS App_Users_Rpt$$
 CREATE PROCEDURE App_Users_Rpt(PageIndex INT, PageSize BIGINT, SearchText VARCHAR(50), SelectedRecord VARCHAR(4000))
-BEGIN
-  DECLARE v_Skip INT DEFAULT (GREATEST(IFNULL(PageIndex, 1), 1) - 1) * IFNULL(PageSize, 10);
-  DECLARE v_Take INT DEFAULT GREATEST(IFNULL(PageSize, 10), 1);
-  SELECT u.UserId, u.UserName, IFNULL(g.UserGroupName, '') AS UserGroupName,
-         IFNULL(b.CompanyName, '') AS `Comm. Group`, IFNULL(d.CompanyName, '') AS `Department Name`
-  FROM App_UserMaster u LEFT JOIN App_UserGroup g ON g.UserGroupId = u.UserGroupId
-  LEFT JOIN App_Company d ON d.BranchId = u.CompanyId AND d.CompanyLevel = 3
-  LEFT JOIN App_Company b ON b.BranchId = IFNULL(d.GroupId, u.CompanyId) AND b.CompanyLevel = 2
-  WHERE (IFNULL(SearchText, '') = '' OR u.UserName LIKE CONCAT('%', SearchText, '%') OR g.UserGroupName LIKE CONCAT('%', SearchText, '%'))
-    AND (IFNULL(SelectedRecord, '') = '' OR FIND_IN_SET(u.UserId, SelectedRecord))
-  ORDER BY u.UserName LIMIT v_Skip, v_Take;
-END$$
+  CALL App_Users_Search(PageIndex, PageSize, SearchText, SelectedRecord)$$
 
 DROP PROCEDURE IF EXISTS App_Users_Delete$$
 CREATE PROCEDURE App_Users_Delete(RecordIds VARCHAR(4000), UserName VARCHAR(100), OUT ReturnMessage VARCHAR(500))
