@@ -20,8 +20,11 @@ public class GeneralFunction
     /// <summary>The rows of the signed-in user (App_Users_Login).</summary>
     public static DataSet DSUSerLogin;
 
-    /// <summary>Menu page name to access rights, filled from the menu.</summary>
-    public static Dictionary<string, string> UserRighs = new Dictionary<string, string>();
+    /// <summary>Menu page name to access rights of the signed-in session, filled from the menu.</summary>
+    public static Dictionary<string, string> UserRighs
+    {
+        get { return (Dictionary<string, string>)(HttpContext.Current.Session["UserRighs"] ?? (HttpContext.Current.Session["UserRighs"] = new Dictionary<string, string>())); }
+    }
 
     /// <summary>IDs of the Wizard's navigation template containers.</summary>
     public enum WizardNavigationTempContainer
@@ -78,12 +81,13 @@ public class GeneralFunction
         }
     }
 
-    /// <summary>Empties the text boxes and clears the selections under the control.</summary>
+    /// <summary>Empties the text boxes and clears the selections under the control; a radio list stands on its first item.</summary>
     public void ClearControl(Control parent)
     {
         foreach (Control control in parent.Controls)
         {
             if (control is TextBox) ((TextBox)control).Text = string.Empty;
+            else if (control is RadioButtonList && ((RadioButtonList)control).Items.Count > 0) ((RadioButtonList)control).SelectedIndex = 0;
             else if (control is ListControl) ((ListControl)control).ClearSelection();
             else if (control is CheckBox) ((CheckBox)control).Checked = false;
             ClearControl(control);
