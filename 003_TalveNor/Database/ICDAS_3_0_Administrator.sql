@@ -1,4 +1,4 @@
--- Administrator pages (ICDAS_3_0/Administrator): application setup. MariaDB dialect, loads twice.
+-- Administrator pages (ICDAS_3_0/Administrator): application setup, company. MariaDB dialect, loads twice.
 USE ICDAS_3_0;
 
 DELIMITER $$
@@ -41,6 +41,17 @@ BEGIN
   WHERE IFNULL(hdnRecordKeyId, 0) = 0 OR s.ApplicationSetupId = hdnRecordKeyId;
   SET ReturnId = IFNULL(NULLIF(hdnRecordKeyId, 0), (SELECT MIN(a.ApplicationSetupId) FROM App_ApplicationSetup a)),
       ReturnMessage = 'RECORDS ADDED / UPDATED SUCCESSFULLY';
+END$$
+
+-- The company's name and address (Company.aspx: the record shown, company 1); its logo is a file in ~/CompanyLogo.
+DROP PROCEDURE IF EXISTS Company_Manage$$
+CREATE PROCEDURE Company_Manage(hdnRecordKeyId BIGINT, CompanyId BIGINT, CompanyName VARCHAR(100), CompanyAddress VARCHAR(255),
+  RecordStatus TINYINT, LoginName VARCHAR(100), OUT ReturnMessage VARCHAR(500), OUT ReturnId BIGINT)
+BEGIN
+  UPDATE App_Company c SET c.CompanyName = CompanyName, c.CompanyAddress = IFNULL(CompanyAddress, ''),
+    c.ModifiedBy = IFNULL(LoginName, ''), c.ModifiedOn = NOW()
+  WHERE c.BranchId = hdnRecordKeyId;
+  SET ReturnId = hdnRecordKeyId, ReturnMessage = 'RECORD UPDATED SUCCESSFULLY';
 END$$
 
 DELIMITER ;

@@ -283,6 +283,34 @@ namespace TalveNor.Tests
             }
         }
 
+        /// <summary>The company's new name and address are saved and shown again, and its uploaded small logo is shown.</summary>
+        [Fact]
+        public void Company_SavesNameAddressAndLogo()
+        {
+            string strName = AdminBrowser.Unique("Co"), strLogo = SiteFixture.SitePath("CompanyLogo", "1_Logo_Small.png");
+            object[] saved = { AdminBrowser.Sql("SELECT CompanyName FROM App_Company WHERE BranchId = 1"), AdminBrowser.Sql("SELECT CompanyAddress FROM App_Company WHERE BranchId = 1") };
+            byte[] logo = System.IO.File.ReadAllBytes(strLogo);
+            try
+            {
+                AdminBrowser b = new AdminBrowser();
+                b.Open("Company");
+                b.Post("Company", "", C + "txtCompanyName", strName, C + "txtAddress", "1 Mill Road, Pune", C + "btnSave", "Save");
+                Assert.Contains("RECORD UPDATED SUCCESSFULLY", b.Alerts);
+                b.Open("Company");
+                Assert.Equal(strName, b.Value(C + "txtCompanyName"));
+                Assert.Contains(">1 Mill Road, Pune</textarea>", b.Body);
+                b.PostFile("Company", "", C + "fuplLogosmall", Convert.FromBase64String("iVBORw0KGgoAAAANSUhEUgAAAAEAAAABCAYAAAAfFcSJAAAADUlEQVR42mNk+M9QDwADhgGAWjR9awAAAABJRU5ErkJggg=="));
+                b.Post("Company", C + "btnLogoRefresh");
+                Assert.Equal(new byte[] { 0, 0, 0, 100, 0, 0, 0, 70 }, System.IO.File.ReadAllBytes(strLogo).Skip(16).Take(8).ToArray());   // PNG's IHDR width and height
+                Assert.Contains("src=\"CompanyLogo/1_Logo_Small.png?", b.Body);
+            }
+            finally
+            {
+                System.IO.File.WriteAllBytes(strLogo, logo);
+                AdminBrowser.Sql("UPDATE App_Company SET CompanyName = @p0, CompanyAddress = @p1 WHERE BranchId = 1", saved);
+            }
+        }
+
         /// <summary>Company information names the application's edition.</summary>
         [Fact]
         public void CompanyInformation_ShowsVersion()
