@@ -86,8 +86,8 @@ CREATE PROCEDURE EquipmentMasterAlarmLog_LastLogDateTime(EquipmentMasterId BIGIN
 
 DELIMITER ;
 
--- Departments (Department.aspx): App_Company rows of CompanyLevel 3 under a company (GroupId),
--- each with the alarm events it is told of and their type (A alarm, E event).
+-- Departments (Department.aspx): App_Company rows of CompanyLevel 3 under a business unit or company
+-- (GroupId), each with the alarm events it is told of and their type (A alarm, E event).
 CREATE TABLE IF NOT EXISTS App_Company_AlarmEvent (
   AlarmEventId BIGINT AUTO_INCREMENT PRIMARY KEY,
   CompanyId BIGINT NOT NULL,

@@ -201,7 +201,7 @@ INSERT IGNORE INTO App_ProjectRoute (RouteName, RouteUrl, PhysicalFile, RouteDef
   ('ApplicationSetup', 'ApplicationSetup', '~/ICDAS_3_0/Administrator/ApplicationSetup.aspx', 'Access=111111'),
   ('Company', 'Company', '~/ICDAS_3_0/Administrator/Company.aspx', 'Access=111111'),
   ('BusinessUnitMaster', 'BusinessUnitMaster', '~/ICDAS_3_0/Administrator/BusinessUnitMaster.aspx', 'Access=111111;CompanyLevel=2;GroupId=1;SearchCode=BusinessUnitMaster'),
-  ('Department', 'Department', '~/ICDAS_3_0/Administrator/Department.aspx', 'Access=111111;CompanyLevel=2;SearchCode=Department'),
+  ('Department', 'Department', '~/ICDAS_3_0/Administrator/Department.aspx', 'Access=111111;CompanyLevel=3;SearchCode=Department'),
   ('Backup', 'Backup', '~/ICDAS_3_0/Administrator/Backup.aspx', 'Access=111111'),
   ('DataArchive', 'DataArchive', '~/ICDAS_3_0/Administrator/DataArchive.aspx', 'Access=111111'),
   ('Restore_History_Database', 'Restore_History_Database', '~/ICDAS_3_0/Administrator/Restore_History_Database.aspx', 'Access=111111'),

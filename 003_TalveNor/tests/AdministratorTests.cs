@@ -123,24 +123,28 @@ namespace TalveNor.Tests
             }
         }
 
-        /// <summary>A department is saved with one of its alarm events as an event, found again with it, and printed.</summary>
+        /// <summary>A department is saved under a business unit with one of its alarm events as an event, found again with them, and printed.</summary>
         [Fact]
         public void Department_SavesAlarmEventsAndPrints()
         {
-            string W = AdminBrowser.W, T = AdminBrowser.T, strName = AdminBrowser.Unique("Dept");
+            string W = AdminBrowser.W, T = AdminBrowser.T, strName = AdminBrowser.Unique("Dept"), strUnit = AdminBrowser.Unique("BU");
+            AdminBrowser.Sql("INSERT INTO App_Company (CompanyLevel, GroupId, CompanyCode, CompanyName) VALUES (2, 1, @p0, @p0)", strUnit);
+            string strUnitId = Convert.ToString(AdminBrowser.Sql("SELECT BranchId FROM App_Company WHERE CompanyName = @p0", strUnit));
             try
             {
                 AdminBrowser b = new AdminBrowser();
                 b.Open("Department");
                 b.Post("Department", T + "btnAdd");
-                b.Post("Department", T + "btnSave", W + "txtDepartmentName", strName, W + "ddlCommGroup$ddl", "1", W + "ddlArchiveMonth", "6");
+                Assert.Contains("<option value=\"" + strUnitId + "\">" + strUnit + "</option>", b.Body);
+                b.Post("Department", T + "btnSave", W + "txtDepartmentName", strName, W + "ddlCommGroup$ddl", strUnitId, W + "ddlArchiveMonth", "6");
                 Assert.Contains("RECORDS ADDED / UPDATED SUCCESSFULLY", b.Alerts);
                 b.Post("Department", T + "btnSave", W + "grdAlarmEvent$ctl02$chkAlarmEventId", "on", W + "grdAlarmEvent$ctl02$AlarmType", "E");
                 Assert.Contains("RECORDS ADDED / UPDATED SUCCESSFULLY", b.Alerts);
                 Assert.Equal(1L, Convert.ToInt64(AdminBrowser.Sql("SELECT COUNT(*) FROM App_Company_AlarmEvent e JOIN App_Company c ON c.BranchId = e.CompanyId " +
-                    "WHERE c.CompanyName = @p0 AND c.CompanyLevel = 3 AND c.AchiveMonth = 6 AND e.AlarmType = 'E'", strName)));
+                    "WHERE c.CompanyName = @p0 AND c.CompanyLevel = 3 AND c.GroupId = @p1 AND c.AchiveMonth = 6 AND e.AlarmType = 'E'", strName, strUnitId)));
                 b.OpenFound("Department", strName);
                 Assert.Equal(strName, b.Value(W + "txtDepartmentName"));
+                Assert.Equal(strUnitId, Selected(b.Body, W + "ddlCommGroup$ddl"));
                 b.Post("Department", "", W + "StepNavigationTemplateContainerID$btnStepNext", "Next");
                 Assert.Matches("checked=\"checked\"[^>]*name=\"" + Regex.Escape(W + "grdAlarmEvent$ctl02$chkAlarmEventId") + "\"|name=\"" + Regex.Escape(W + "grdAlarmEvent$ctl02$chkAlarmEventId") + "\"[^>]*checked=\"checked\"", b.Body);
                 Assert.Equal("E", Selected(b.Body, W + "grdAlarmEvent$ctl02$AlarmType"));
@@ -153,7 +157,7 @@ namespace TalveNor.Tests
             finally
             {
                 AdminBrowser.Sql("DELETE e FROM App_Company_AlarmEvent e JOIN App_Company c ON c.BranchId = e.CompanyId WHERE c.CompanyName = @p0", strName);
-                AdminBrowser.Sql("DELETE FROM App_Company WHERE CompanyName = @p0 AND CompanyLevel = 3", strName);
+                AdminBrowser.Sql("DELETE FROM App_Company WHERE CompanyName IN (@p0, @p1)", strName, strUnit);
             }
         }
 
