@@ -119,7 +119,7 @@ BEGIN
   DECLARE v_Id BIGINT DEFAULT IFNULL(hdnRecordKeyId, 0);
   IF EXISTS (SELECT 1 FROM App_Company d WHERE d.CompanyLevel = 3 AND d.GroupId = GroupId AND d.CompanyName = CompanyName
              AND d.BranchId <> v_Id) THEN
-    SET ReturnMessage = 'DEPARTMENT ALREADY EXISTS', ReturnId = 0;
+    SET ReturnMessage = 'DEPARTMENT ALREADY EXISTS', ReturnId = v_Id;
   ELSE
     IF v_Id = 0 THEN
       INSERT INTO App_Company (CompanyLevel, GroupId, CompanyCode, CompanyName)
@@ -206,7 +206,7 @@ CREATE PROCEDURE CommGroup_Manage(hdnRecordKeyId BIGINT, CompanyId BIGINT, Compa
 BEGIN
   DECLARE v_Id BIGINT DEFAULT IFNULL(hdnRecordKeyId, 0);
   IF EXISTS (SELECT 1 FROM App_Company d WHERE d.CompanyLevel = CompanyLevel AND d.CompanyName = CompanyName AND d.BranchId <> v_Id) THEN
-    SET ReturnMessage = 'BUSINESS UNIT ALREADY EXISTS', ReturnId = 0;
+    SET ReturnMessage = 'BUSINESS UNIT ALREADY EXISTS', ReturnId = v_Id;
   ELSE
     IF v_Id = 0 THEN
       INSERT INTO App_Company (CompanyLevel, GroupId, CompanyName) VALUES (CompanyLevel, IFNULL(GroupId, 0), CompanyName);
