@@ -32,13 +32,13 @@
             <asp:Label ID="lblEmail" runat="server" Text="E-mail" />
             <asp:RadioButtonList ID="optEmailStatus" runat="server" RepeatDirection="Horizontal" AutoPostBack="true" OnSelectedIndexChanged="optEmailStatus_SelectedIndexChanged"><asp:ListItem Value="0">Enable</asp:ListItem><asp:ListItem Value="1" Selected="True">Disable</asp:ListItem></asp:RadioButtonList>
             <asp:Panel ID="PnlEmail" runat="server">
-                <asp:RadioButtonList ID="rblSMTPAuthentication" runat="server" RepeatDirection="Horizontal"><asp:ListItem Value="0">No</asp:ListItem><asp:ListItem Value="1" Selected="True">Yes</asp:ListItem></asp:RadioButtonList>
+                <asp:RadioButtonList ID="rblSMTPAuthentication" runat="server" RepeatDirection="Horizontal"><asp:ListItem Value="0">Yes</asp:ListItem><asp:ListItem Value="1" Selected="True">No</asp:ListItem></asp:RadioButtonList>
                 <asp:TextBox ID="txtSMTPEmail" runat="server" MaxLength="250" placeholder="SMTP E-mail" />
                 <asp:TextBox ID="txtSMTPAddress" runat="server" MaxLength="250" placeholder="SMTP Address" />
                 <asp:TextBox ID="txtSMTPUserName" runat="server" MaxLength="100" placeholder="SMTP User Name" />
                 <asp:TextBox ID="txtSMTPPassword" runat="server" TextMode="Password" MaxLength="100" placeholder="SMTP Password" />
                 <asp:TextBox ID="txtEmailSMTPPort" runat="server" MaxLength="5" placeholder="SMTP Port" />
-                <asp:RadioButtonList ID="optEmailSMTPSSL" runat="server" RepeatDirection="Horizontal"><asp:ListItem Value="0">No SSL</asp:ListItem><asp:ListItem Value="1" Selected="True">SSL</asp:ListItem></asp:RadioButtonList>
+                <asp:RadioButtonList ID="optEmailSMTPSSL" runat="server" RepeatDirection="Horizontal"><asp:ListItem Value="0">SSL</asp:ListItem><asp:ListItem Value="1" Selected="True">No SSL</asp:ListItem></asp:RadioButtonList>
                 <textarea id="txtEmailSignature" runat="server" rows="3" placeholder="E-mail Signature"></textarea>
                 <asp:TextBox ID="txtTestEmail" runat="server" MaxLength="100" placeholder="Test E-mail" />
                 <asp:ImageButton ID="imgbtnSendEmail" runat="server" AlternateText="Send Test E-mail" OnClick="imgbtnSendEmail_Click" />
