@@ -1,4 +1,4 @@
--- Administrator pages (ICDAS_3_0/Administrator): application setup. MariaDB dialect, loads twice.
+-- Administrator pages (ICDAS_3_0/Administrator): application setup, company. MariaDB dialect, loads twice.
 USE ICDAS_3_0;
 
 DELIMITER $$
@@ -43,6 +43,17 @@ BEGIN
       ReturnMessage = 'RECORDS ADDED / UPDATED SUCCESSFULLY';
 END$$
 
+-- The company's name and address (Company.aspx: the record shown, company 1); its logo is a file in ~/CompanyLogo.
+DROP PROCEDURE IF EXISTS Company_Manage$$
+CREATE PROCEDURE Company_Manage(hdnRecordKeyId BIGINT, CompanyId BIGINT, CompanyName VARCHAR(100), CompanyAddress VARCHAR(255),
+  RecordStatus TINYINT, LoginName VARCHAR(100), OUT ReturnMessage VARCHAR(500), OUT ReturnId BIGINT)
+BEGIN
+  UPDATE App_Company c SET c.CompanyName = CompanyName, c.CompanyAddress = IFNULL(CompanyAddress, ''),
+    c.ModifiedBy = IFNULL(LoginName, ''), c.ModifiedOn = NOW()
+  WHERE c.BranchId = hdnRecordKeyId;
+  SET ReturnId = hdnRecordKeyId, ReturnMessage = 'RECORD UPDATED SUCCESSFULLY';
+END$$
+
 DELIMITER ;
 
 -- System diagnosis (SystemDiagnosis.aspx). The communication groups and the equipment lists are
@@ -75,8 +86,8 @@ CREATE PROCEDURE EquipmentMasterAlarmLog_LastLogDateTime(EquipmentMasterId BIGIN
 
 DELIMITER ;
 
--- Departments (Department.aspx): App_Company rows of CompanyLevel 3 under a company (GroupId),
--- each with the alarm events it is told of and their type (A alarm, E event).
+-- Departments (Department.aspx): App_Company rows of CompanyLevel 3 under a business unit or company
+-- (GroupId), each with the alarm events it is told of and their type (A alarm, E event).
 CREATE TABLE IF NOT EXISTS App_Company_AlarmEvent (
   AlarmEventId BIGINT AUTO_INCREMENT PRIMARY KEY,
   CompanyId BIGINT NOT NULL,
@@ -108,7 +119,7 @@ BEGIN
   DECLARE v_Id BIGINT DEFAULT IFNULL(hdnRecordKeyId, 0);
   IF EXISTS (SELECT 1 FROM App_Company d WHERE d.CompanyLevel = 3 AND d.GroupId = GroupId AND d.CompanyName = CompanyName
              AND d.BranchId <> v_Id) THEN
-    SET ReturnMessage = 'DEPARTMENT ALREADY EXISTS', ReturnId = 0;
+    SET ReturnMessage = 'DEPARTMENT ALREADY EXISTS', ReturnId = v_Id;
   ELSE
     IF v_Id = 0 THEN
       INSERT INTO App_Company (CompanyLevel, GroupId, CompanyCode, CompanyName)
@@ -195,7 +206,7 @@ CREATE PROCEDURE CommGroup_Manage(hdnRecordKeyId BIGINT, CompanyId BIGINT, Compa
 BEGIN
   DECLARE v_Id BIGINT DEFAULT IFNULL(hdnRecordKeyId, 0);
   IF EXISTS (SELECT 1 FROM App_Company d WHERE d.CompanyLevel = CompanyLevel AND d.CompanyName = CompanyName AND d.BranchId <> v_Id) THEN
-    SET ReturnMessage = 'BUSINESS UNIT ALREADY EXISTS', ReturnId = 0;
+    SET ReturnMessage = 'BUSINESS UNIT ALREADY EXISTS', ReturnId = v_Id;
   ELSE
     IF v_Id = 0 THEN
       INSERT INTO App_Company (CompanyLevel, GroupId, CompanyName) VALUES (CompanyLevel, IFNULL(GroupId, 0), CompanyName);

@@ -123,24 +123,28 @@ namespace TalveNor.Tests
             }
         }
 
-        /// <summary>A department is saved with one of its alarm events as an event, found again with it, and printed.</summary>
+        /// <summary>A department is saved under a business unit with one of its alarm events as an event, found again with them, and printed.</summary>
         [Fact]
         public void Department_SavesAlarmEventsAndPrints()
         {
-            string W = AdminBrowser.W, T = AdminBrowser.T, strName = AdminBrowser.Unique("Dept");
+            string W = AdminBrowser.W, T = AdminBrowser.T, strName = AdminBrowser.Unique("Dept"), strUnit = AdminBrowser.Unique("BU");
+            AdminBrowser.Sql("INSERT INTO App_Company (CompanyLevel, GroupId, CompanyCode, CompanyName) VALUES (2, 1, @p0, @p0)", strUnit);
+            string strUnitId = Convert.ToString(AdminBrowser.Sql("SELECT BranchId FROM App_Company WHERE CompanyName = @p0", strUnit));
             try
             {
                 AdminBrowser b = new AdminBrowser();
                 b.Open("Department");
                 b.Post("Department", T + "btnAdd");
-                b.Post("Department", T + "btnSave", W + "txtDepartmentName", strName, W + "ddlCommGroup$ddl", "1", W + "ddlArchiveMonth", "6");
+                Assert.Contains("<option value=\"" + strUnitId + "\">" + strUnit + "</option>", b.Body);
+                b.Post("Department", T + "btnSave", W + "txtDepartmentName", strName, W + "ddlCommGroup$ddl", strUnitId, W + "ddlArchiveMonth", "6");
                 Assert.Contains("RECORDS ADDED / UPDATED SUCCESSFULLY", b.Alerts);
                 b.Post("Department", T + "btnSave", W + "grdAlarmEvent$ctl02$chkAlarmEventId", "on", W + "grdAlarmEvent$ctl02$AlarmType", "E");
                 Assert.Contains("RECORDS ADDED / UPDATED SUCCESSFULLY", b.Alerts);
                 Assert.Equal(1L, Convert.ToInt64(AdminBrowser.Sql("SELECT COUNT(*) FROM App_Company_AlarmEvent e JOIN App_Company c ON c.BranchId = e.CompanyId " +
-                    "WHERE c.CompanyName = @p0 AND c.CompanyLevel = 3 AND c.AchiveMonth = 6 AND e.AlarmType = 'E'", strName)));
+                    "WHERE c.CompanyName = @p0 AND c.CompanyLevel = 3 AND c.GroupId = @p1 AND c.AchiveMonth = 6 AND e.AlarmType = 'E'", strName, strUnitId)));
                 b.OpenFound("Department", strName);
                 Assert.Equal(strName, b.Value(W + "txtDepartmentName"));
+                Assert.Equal(strUnitId, Selected(b.Body, W + "ddlCommGroup$ddl"));
                 b.Post("Department", "", W + "StepNavigationTemplateContainerID$btnStepNext", "Next");
                 Assert.Matches("checked=\"checked\"[^>]*name=\"" + Regex.Escape(W + "grdAlarmEvent$ctl02$chkAlarmEventId") + "\"|name=\"" + Regex.Escape(W + "grdAlarmEvent$ctl02$chkAlarmEventId") + "\"[^>]*checked=\"checked\"", b.Body);
                 Assert.Equal("E", Selected(b.Body, W + "grdAlarmEvent$ctl02$AlarmType"));
@@ -153,7 +157,7 @@ namespace TalveNor.Tests
             finally
             {
                 AdminBrowser.Sql("DELETE e FROM App_Company_AlarmEvent e JOIN App_Company c ON c.BranchId = e.CompanyId WHERE c.CompanyName = @p0", strName);
-                AdminBrowser.Sql("DELETE FROM App_Company WHERE CompanyName = @p0 AND CompanyLevel = 3", strName);
+                AdminBrowser.Sql("DELETE FROM App_Company WHERE CompanyName IN (@p0, @p1)", strName, strUnit);
             }
         }
 
@@ -280,6 +284,34 @@ namespace TalveNor.Tests
             finally
             {
                 Browser.Sql("DELETE FROM ICDAS_3_0_Archive.EquipmentMasterAlarmAuditTrail WHERE AlarmEvent = @m", "@m", mark);
+            }
+        }
+
+        /// <summary>The company's new name and address are saved and shown again, and its uploaded small logo is shown.</summary>
+        [Fact]
+        public void Company_SavesNameAddressAndLogo()
+        {
+            string strName = AdminBrowser.Unique("Co"), strLogo = SiteFixture.SitePath("CompanyLogo", "1_Logo_Small.png");
+            object[] saved = { AdminBrowser.Sql("SELECT CompanyName FROM App_Company WHERE BranchId = 1"), AdminBrowser.Sql("SELECT CompanyAddress FROM App_Company WHERE BranchId = 1") };
+            byte[] logo = System.IO.File.ReadAllBytes(strLogo);
+            try
+            {
+                AdminBrowser b = new AdminBrowser();
+                b.Open("Company");
+                b.Post("Company", "", C + "txtCompanyName", strName, C + "txtAddress", "1 Mill Road, Pune", C + "btnSave", "Save");
+                Assert.Contains("RECORD UPDATED SUCCESSFULLY", b.Alerts);
+                b.Open("Company");
+                Assert.Equal(strName, b.Value(C + "txtCompanyName"));
+                Assert.Contains(">1 Mill Road, Pune</textarea>", b.Body);
+                b.PostFile("Company", "", C + "fuplLogosmall", Convert.FromBase64String("iVBORw0KGgoAAAANSUhEUgAAAAEAAAABCAYAAAAfFcSJAAAADUlEQVR42mNk+M9QDwADhgGAWjR9awAAAABJRU5ErkJggg=="));
+                b.Post("Company", C + "btnLogoRefresh");
+                Assert.Equal(new byte[] { 0, 0, 0, 100, 0, 0, 0, 70 }, System.IO.File.ReadAllBytes(strLogo).Skip(16).Take(8).ToArray());   // PNG's IHDR width and height
+                Assert.Contains("src=\"CompanyLogo/1_Logo_Small.png?", b.Body);
+            }
+            finally
+            {
+                System.IO.File.WriteAllBytes(strLogo, logo);
+                AdminBrowser.Sql("UPDATE App_Company SET CompanyName = @p0, CompanyAddress = @p1 WHERE BranchId = 1", saved);
             }
         }
 
