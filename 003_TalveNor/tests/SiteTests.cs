@@ -1,4 +1,5 @@
 using System.Data;
+using System.IO;
 using System.Net;
 using Xunit;
 
@@ -20,6 +21,17 @@ namespace TalveNor.Tests
             {
                 Assert.Equal(HttpStatusCode.Found, response.StatusCode);
                 Assert.EndsWith("/Login", response.Headers["Location"]);
+            }
+        }
+
+        [Fact]
+        public void AMissingPage_ShowsPageNotFound()
+        {
+            using (HttpWebResponse response = SiteFixture.Respond((HttpWebRequest)WebRequest.Create(SiteFixture.BaseUrl + "NoSuchPage")))
+            using (StreamReader reader = new StreamReader(response.GetResponseStream()))
+            {
+                Assert.Equal("/PageNotFound", response.ResponseUri.AbsolutePath);
+                Assert.Contains("<h1>PAGE NOT FOUND</h1>", reader.ReadToEnd());
             }
         }
 
