@@ -191,18 +191,21 @@ namespace TalveNor.Tests
             }
         }
 
-        [Fact]
-        public void EquipmentListPdfs_ComeBack()
+        /// <summary>Print on the search step opens the PDF of the equipment the grid lists (the seeded chamber not found by the search).</summary>
+        [Theory]
+        [InlineData("ComponentSetHours")]
+        [InlineData("EmailSmsAlert")]
+        public void Print_OpensThePdfOfTheListedEquipment(string path)
         {
             using (Equipment e = new Equipment())
             {
                 Browser browser = new Browser();
-                string strQuery = "?PageSize=" + Uri.EscapeDataString(clsCryptography.Encrypt("25")) + "&Searchtext=" + Uri.EscapeDataString(clsCryptography.Encrypt(e.Name)) +
-                    "&SelectedRecord=" + Uri.EscapeDataString(clsCryptography.Encrypt(""));
-                browser.OpenReport("ICDAS_3_0/App_Reports/EquipConfigPdfReport.aspx" + strQuery);
-                Assert.Contains(e.Name, browser.PdfText());
-                browser.OpenReport("EmailSMSAlertPdfReport");
-                Assert.Contains(e.Name, browser.PdfText());
+                string page = browser.PostBack(path, browser.Get(path), AdminBrowser.G + "btnSearch1", AdminBrowser.G + "txtSearch", e.Name);
+                page = browser.PostBack(path, page, T + "btnPrint", AdminBrowser.G + "txtSearch", e.Name);
+                browser.OpenReport(Regex.Match(page, "window.open\\('([^']*)'").Groups[1].Value);
+                string text = browser.PdfText();
+                Assert.Contains(e.Name, text);
+                Assert.DoesNotContain("HUMIDITY CHAMBER 1", text);
             }
         }
     }

@@ -60,6 +60,7 @@ namespace TalveNor.ICDAS_3_0.Configuration
             ucSearchGrid.GridDoubleClick += new EventHandler<TalveNor.User_Controls.ucSearchGrid.GridDoubleClickArgs>(Grid_DoubleClick);
             ucToolBar.ToolBarEdit += new EventHandler<TalveNor.User_Controls.ucToolBar.ToolBarEditArg>(Tool_BarEdit);
             ucToolBar.ToolBarSave += new EventHandler<TalveNor.User_Controls.ucToolBar.ToolBarSaveArg>(Tool_BarSave);
+            ucToolBar.ToolBarPrint += new EventHandler<TalveNor.User_Controls.ucToolBar.ToolBarPrintArg>(Tool_BarPrint);
 
             ContentPlaceHolder cph = (ContentPlaceHolder)this.Page.Master.FindControl("ContentPlaceHolder1");
 
@@ -106,6 +107,15 @@ namespace TalveNor.ICDAS_3_0.Configuration
         #endregion
 
         #region ToolBar Events
+
+        /// <summary>Print opens the equipment list of the search grid (its count, search text and ticked rows) as a PDF.</summary>
+        private void Tool_BarPrint(object sender, TalveNor.User_Controls.ucToolBar.ToolBarPrintArg e)
+        {
+            string strTotalRecords = ((HiddenField)ucSearchGrid.FindControl("hdnTotalRecords")).Value;
+            string strSearchText = ((TextBox)ucSearchGrid.FindControl("txtSearch")).Text.Trim();
+            string strRecordIds = ((HiddenField)ucSearchGrid.FindControl("hdnDeleteRecordIds")).Value;
+            ScriptManager.RegisterClientScriptBlock(Page, Page.GetType(), "windowKey", "window.open('ICDAS_3_0/App_Reports/EquipConfigPdfReport.aspx?PageSize=" + Server.UrlEncode(clsCryptography.Encrypt(strTotalRecords)) + "&Searchtext=" + Server.UrlEncode(clsCryptography.Encrypt(strSearchText)) + "&SelectedRecord=" + Server.UrlEncode(clsCryptography.Encrypt(strRecordIds)) + "');", true);
+        }
 
         private void Tool_BarSave(object sender, TalveNor.User_Controls.ucToolBar.ToolBarSaveArg e)
         {

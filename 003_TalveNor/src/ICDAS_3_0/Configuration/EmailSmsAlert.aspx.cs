@@ -56,6 +56,7 @@ namespace TalveNor.ICDAS_3_0.Configuration
             ucToolBar.ToolBarEdit += new EventHandler<TalveNor.User_Controls.ucToolBar.ToolBarEditArg>(Tool_BarEdit);
             ucToolBar.ToolBarSave += new EventHandler<TalveNor.User_Controls.ucToolBar.ToolBarSaveArg>(Tool_BarSave);
             ucToolBar.ToolBarSaveAs += new EventHandler<TalveNor.User_Controls.ucToolBar.ToolBarSaveAsArg>(Tool_BarSaveAs);
+            ucToolBar.ToolBarPrint += new EventHandler<TalveNor.User_Controls.ucToolBar.ToolBarPrintArg>(Tool_BarPrint);
 
             CALVIVIO_DataLayer objDataLayer = new CALVIVIO_DataLayer();
             // The session DB state is cleared on every load, not only on the first request.
@@ -428,6 +429,14 @@ namespace TalveNor.ICDAS_3_0.Configuration
         private void Tool_BarDelete(object sender, TalveNor.User_Controls.ucToolBar.ToolBarDeleteArgs e)
         {
 
+        }
+
+        /// <summary>Print opens the equipment list of the search grid (its count and search text, kept in the session for the PDF page).</summary>
+        private void Tool_BarPrint(object sender, TalveNor.User_Controls.ucToolBar.ToolBarPrintArg e)
+        {
+            Session["EquipGridrowscount"] = ((HiddenField)ucSearchGrid.FindControl("hdnTotalRecords")).Value;
+            Session["EquipConfigSearchText"] = ((TextBox)ucSearchGrid.FindControl("txtSearch")).Text.Trim();
+            ScriptManager.RegisterClientScriptBlock(Page, Page.GetType(), "windowKey", "window.open('EmailSMSAlertPdfReport');", true);
         }
 
 
