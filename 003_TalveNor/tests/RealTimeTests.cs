@@ -95,7 +95,7 @@ namespace TalveNor.Tests
                 Assert.Contains("dataStreamURL%3D%27OnlineGraphData%27", b.Body);
                 Assert.Contains("seriesName%3D%27HUMIDITY%27", b.Body);
                 b.Open("OnlineGraphData");
-                Assert.Matches("^&label=\\d\\d:\\d\\d:\\d\\d&value=25.3\\|56.1\\|?<", b.Body.TrimStart());
+                Assert.Matches("^&label=\\d\\d:\\d\\d:\\d\\d&value=25.3\\|56.1\\|\\z", b.Body);
             }
         }
 
