@@ -175,9 +175,11 @@ CREATE PROCEDURE SMSLog_Rpt(BranchId BIGINT, ReportFromDate DATETIME, ReportToDa
 
 -- E-mail log, as SMSLog_Rpt (EmailAuditTrailPdfReport is that page on this procedure): the sender
 -- in the user column, which the system report (IsSystemSMS 1) renames as it does the SMS one.
+-- EmailSubject and EmailToAddress filter as FilterParameter does the message.
 DROP PROCEDURE IF EXISTS EmailLog_Rpt$$
 CREATE PROCEDURE EmailLog_Rpt(BranchId BIGINT, ReportFromDate DATETIME, ReportToDate DATETIME, EquipmentName VARCHAR(4000),
-    FilterParameter VARCHAR(100), SMSStatus INT, IsSystemSMS VARCHAR(100), OrderBy TINYINT)
+    FilterParameter VARCHAR(100), SMSStatus INT, IsSystemSMS VARCHAR(100), OrderBy TINYINT,
+    EmailSubject VARCHAR(4000), EmailToAddress VARCHAR(4000))
   SELECT ROW_NUMBER() OVER (ORDER BY IF(OrderBy = 1, -UNIX_TIMESTAMP(e.EmailDateTime), UNIX_TIMESTAMP(e.EmailDateTime)), e.EmailLogId) AS `Sr No`,
          DATE_FORMAT(e.EmailDateTime, '%d-%m-%Y') AS `Date`, DATE_FORMAT(e.EmailDateTime, '%H:%i:%s') AS `Time`,
          IFNULL(m.EquipmentName, '') AS EquipmentName, e.EmailFromAddress AS `Mobile User Name`, e.EmailToAddress AS `To Address`,
@@ -191,6 +193,8 @@ CREATE PROCEDURE EmailLog_Rpt(BranchId BIGINT, ReportFromDate DATETIME, ReportTo
     AND (IFNULL(EquipmentName, '') = '' OR FIND_IN_SET(e.EquipmentMasterId, EquipmentName) > 0)
     AND (IFNULL(FilterParameter, '') = '' OR e.EmailMessage LIKE CONCAT('%', FilterParameter, '%'))
     AND (IFNULL(SMSStatus, -1) < 0 OR e.EmailStatus = SMSStatus)
+    AND (IFNULL(EmailSubject, '') = '' OR e.EmailSubject LIKE CONCAT('%', EmailSubject, '%'))
+    AND (IFNULL(EmailToAddress, '') = '' OR e.EmailToAddress LIKE CONCAT('%', EmailToAddress, '%'))
   ORDER BY `Sr No`$$
 
 DELIMITER ;

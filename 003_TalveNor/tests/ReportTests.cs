@@ -68,10 +68,16 @@ namespace TalveNor.Tests
         /// <summary>The text drawn on the pages of the PDF just received.</summary>
         public string PdfText()
         {
+            return string.Concat(PdfPages());
+        }
+
+        /// <summary>The text drawn on each page of the PDF just received.</summary>
+        public string[] PdfPages()
+        {
             Assert.Equal("application/pdf", ContentType);
             Assert.Equal("%PDF", Encoding.ASCII.GetString(Bytes, 0, 4));
             PdfReader reader = new PdfReader(Bytes);
-            return string.Concat(Enumerable.Range(1, reader.NumberOfPages).Select(i => Encoding.GetEncoding(1252).GetString(reader.GetPageContent(i))));
+            return Enumerable.Range(1, reader.NumberOfPages).Select(i => Encoding.GetEncoding(1252).GetString(reader.GetPageContent(i))).ToArray();
         }
     }
 
@@ -102,12 +108,17 @@ namespace TalveNor.Tests
         {
             Browser browser = new Browser();
             string mark = "M" + browser.Login, expected = mark;
+            string[] absent = new string[0];
             List<string> fields = new List<string>();
             switch (bookType)
             {
                 case "UAT": case "CAT": fields.AddRange(new[] { Browser.P + "txtUserName", browser.Login }); expected = browser.Login; break;
                 case "EAT": Browser.Sql("INSERT INTO EquipmentMasterAuditTrail (EquipmentMasterId, EquipmentName, Parameter, ParameterOldValue, ParameterNewValue, UserName) VALUES (1, 'HUMIDITY CHAMBER 1', @m, '1', '2', @u)", "@m", mark, "@u", browser.Login); break;
-                case "EMAT": Browser.Sql("INSERT INTO EmailLog (EquipmentMasterId, EmailSubject, EmailMessage, EmailToAddress) VALUES (1, @m, 'test', 'a@b.c')", "@m", mark); break;
+                case "EMAT": // the mail of the subject and the address typed, not those of only one of them
+                    Browser.Sql("INSERT INTO EmailLog (EquipmentMasterId, EmailSubject, EmailMessage, EmailToAddress) VALUES (1, @m, 'A', @a), (1, @n, 'B', @a), (1, @m, 'C', @b)",
+                        "@m", mark, "@n", "N" + browser.Login, "@a", browser.Login + "@a.b", "@b", browser.Login + "@c.d");
+                    fields.AddRange(new[] { Browser.P + "txtEmailSubject", mark, Browser.P + "txtEmailAddress", browser.Login + "@a.b" });
+                    expected = mark + ": A"; absent = new[] { "N" + browser.Login, mark + ": C" }; break;
                 case "SMSAT": Browser.Sql("INSERT INTO SMSLog (EquipmentMasterId, MobileNo, SMSMessage) VALUES (1, '1234', @m)", "@m", mark); break;
                 case "AAT": case "ATR":
                     Browser.Sql("INSERT INTO EquipmentMasterAlarmAuditTrail (EquipmentMasterId, EquipmentName, AlarmLogDateTime, AlarmEvent, AlarmType) VALUES (1, 'HUMIDITY CHAMBER 1', NOW(), @m, 'A')", "@m", mark);
@@ -123,7 +134,26 @@ namespace TalveNor.Tests
             if (bookType == "ATR") // the trend is a chart: its image is drawn into ~/Image
                 Assert.Contains(Directory.GetFiles(SiteFixture.SitePath("Image"), "imgAlarm*.png"), f => File.GetLastWriteTime(f) > DateTime.Now.AddMinutes(-1));
             else
-                Assert.True(text.Contains(expected), text);
+                Assert.True(text.Contains(expected) && !absent.Any(text.Contains), text);
+        }
+
+        [Fact]
+        public void AlarmAuditTrailUserWise_ListsEachAcknowledgedAlarmUnderItsUserAlone()
+        {
+            Browser browser = new Browser();
+            string[] users = { "U1" + browser.Login, "U2" + browser.Login, null }; // the last alarm nobody acknowledged
+            for (int i = 0; i < users.Length; i++)
+                Browser.Sql("INSERT INTO EquipmentMasterAlarmAuditTrail (EquipmentMasterId, EquipmentName, AlarmLogDateTime, AlarmEvent, AlarmType, AcknowledgeStatus, AckUserId) VALUES (1, 'HUMIDITY CHAMBER 1', NOW(), @e, 'A', @u IS NOT NULL, @u)",
+                    "@e", "E" + i + browser.Login, "@u", (object)users[i] ?? DBNull.Value);
+            string page = Print(browser, "AlarmAuditTrail", "U", DateTime.Today.AddDays(-1), DateTime.Today);
+            Assert.Contains("window.open('AlarmAuditTrailPdfReport')", page);
+            browser.OpenReport("AlarmAuditTrailPdfReport");
+            string[] pages = browser.PdfPages();
+            for (int i = 0; i < users.Length; i++)
+            {
+                string alarmPage = Assert.Single(pages, p => p.Contains("E" + i + browser.Login));
+                Assert.True(users.All(u => u == null || alarmPage.Contains("Login Name : " + u) == (u == users[i])), alarmPage);
+            }
         }
 
         [Fact]

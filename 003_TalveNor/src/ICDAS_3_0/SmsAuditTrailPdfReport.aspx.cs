@@ -42,6 +42,9 @@ namespace TalveNor.ICDAS_3_0
         /// <summary>The log the report reads (EmailAuditTrailPdfReport reads the e-mail log).</summary>
         protected virtual string ReportProcedure { get { return "SMSLog_Rpt"; } }
 
+        /// <summary>Filters the report adds to the SMS log's (EmailAuditTrailPdfReport: subject and address).</summary>
+        protected virtual IEnumerable<SqlParameter> ReportParameters { get { return Enumerable.Empty<SqlParameter>(); } }
+
         #region Page Load
         protected void Page_Load(object sender, EventArgs e)
         {
@@ -125,6 +128,8 @@ namespace TalveNor.ICDAS_3_0
                 Parameterlist.Add(objGeneralFunction.GetSqlParameter("@IsSystemSMS", 0, SqlDbType.VarChar, 100, ParameterDirection.Input));
             }
             Parameterlist.Add(objGeneralFunction.GetSqlParameter("@OrderBy", Session["SMSATOrderBy"].ToString(), SqlDbType.TinyInt, 0, ParameterDirection.Input));
+
+            Parameterlist.AddRange(ReportParameters);
 
             myDataset = dlayer.GetDataSet(ReportProcedure, Parameterlist.ToArray(), string.Empty);
 

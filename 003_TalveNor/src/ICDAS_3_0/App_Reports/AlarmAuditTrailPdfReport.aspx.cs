@@ -662,7 +662,7 @@ public class AlarmAuditTrailPdfReport : System.Web.UI.Page
 
             for (int i = 0; i < myEquipNames.Rows.Count; i++)
             {                
-                if (myEquipNames.Rows[i][0].ToString() == "")
+                if (checkEmpty)
                     myNewDs = dvalarmAuditTrailDataList.Select().CopyToDataTable(); 
                 else
                     myNewDs = dvalarmAuditTrailDataList.Select("[" + dvalarmAuditTrailDataList.Columns[groupByColumnNo].ColumnName + "]='" + myEquipNames.Rows[i][0].ToString().Replace("'", "''") + "'").CopyToDataTable();
