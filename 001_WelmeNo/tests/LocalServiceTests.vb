@@ -43,14 +43,6 @@ Public Class LocalServiceTests
         Me.fixture = fixture
     End Sub
 
-    Private Shared Function WaitFor(ByVal condition As Func(Of Boolean), ByVal intSeconds As Integer) As Boolean
-        Dim deadline As Date = Now.AddSeconds(intSeconds)
-        Do Until condition() OrElse Now > deadline
-            Thread.Sleep(500)
-        Loop
-        Return condition()
-    End Function
-
     Private Shared Function OnlineStatus() As Integer
         Using conn As New SqlConnection("Data Source=127.0.0.1,14330;Initial Catalog=ICDAS_3_0;User ID=icdas;Password=Icdas#3")
             conn.Open()

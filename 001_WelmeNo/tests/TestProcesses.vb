@@ -48,6 +48,15 @@ Public Module TestProcesses
         Return StartProcess("/usr/bin/python3", Path.Combine(RepositoryRoot, "stubs", strScript) & " " & strArguments, intPort, strReadyFile)
     End Function
 
+    ''' <summary>Waits until the condition holds or the seconds have passed; whether it holds.</summary>
+    Public Function WaitFor(ByVal condition As Func(Of Boolean), ByVal intSeconds As Integer) As Boolean
+        Dim deadline As Date = Now.AddSeconds(intSeconds)
+        Do Until condition() OrElse Now > deadline
+            Thread.Sleep(500)
+        Loop
+        Return condition()
+    End Function
+
     Public Sub [Stop](ByVal objProcess As Process)
         If objProcess IsNot Nothing AndAlso Not objProcess.HasExited Then objProcess.Kill()
         If objProcess IsNot Nothing Then objProcess.WaitForExit(5000)

@@ -84,11 +84,10 @@ Public Class ServerSiteJobTests
         Dim service As Process = Process.Start(info)
         Dim strRestarted As String = ""
         Try
-            Dim deadline As Date = Now.AddSeconds(120)
-            Do Until (service.HasExited AndAlso strRestarted <> "" AndAlso strRestarted <> service.Id.ToString()) OrElse Now > deadline
-                Thread.Sleep(500)
-                If File.Exists(strPidFile) Then strRestarted = File.ReadAllText(strPidFile).Trim()
-            Loop
+            WaitFor(Function()
+                        If File.Exists(strPidFile) Then strRestarted = File.ReadAllText(strPidFile).Trim()
+                        Return service.HasExited AndAlso strRestarted <> "" AndAlso strRestarted <> service.Id.ToString()
+                    End Function, 120)
             Assert.True(service.HasExited)
             Assert.NotEqual(service.Id.ToString(), strRestarted)
             Assert.False(Process.GetProcessById(CInt(strRestarted)).HasExited)
