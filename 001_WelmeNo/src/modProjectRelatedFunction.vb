@@ -359,17 +359,21 @@ Module modProjectRelatedFunction
     ''' Only an existing appSettings key can change. An unknown key makes Settings(strName) return
     ''' Nothing, the access to Value throws, and the error is swallowed with the file untouched.
     ''' RefreshSection makes the next AppSettings read return the saved value instead of the cached
-    ''' one.
+    ''' one. The data-log and alarm-log push workers save at the same moments: one save at a time, or
+    ''' a read during another's rewrite leaves the file empty.
     ''' </summary>
     Public Sub UpdateAppConfig(ByVal strName As String, ByVal strValue As String)
-        Try
-            Dim xmlDoc As System.Configuration.Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
-            xmlDoc.AppSettings.Settings(strName).Value = strValue
-            xmlDoc.Save(ConfigurationSaveMode.Modified)
-            ConfigurationManager.RefreshSection("appSettings")
-        Catch ex As Exception
-        End Try
+        SyncLock objAppConfigLock
+            Try
+                Dim xmlDoc As System.Configuration.Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
+                xmlDoc.AppSettings.Settings(strName).Value = strValue
+                xmlDoc.Save(ConfigurationSaveMode.Modified)
+                ConfigurationManager.RefreshSection("appSettings")
+            Catch ex As Exception
+            End Try
+        End SyncLock
     End Sub
+    Private ReadOnly objAppConfigLock As New Object
 
 
     ''' <summary>
