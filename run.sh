@@ -50,7 +50,10 @@ start)
     echo "started; logs and process ids in $RUN"
     ;;
 restart)
-    case "${2:-}" in server|local) stop_one "$2"; "start_$2" ;; *) echo "usage: $0 restart server|local" >&2; exit 2 ;; esac
+    case "${2:-}" in server|local) ;; *) echo "usage: $0 restart server|local" >&2; exit 2 ;; esac
+    exec 9>"$RUN/$2.restart.lock"; flock 9   # restarts that come together run one after another,
+    stop_one "$2"; "start_$2" 9>&-           # each until the service it starts holds its pid file
+    for _ in $(seq 1 150); do [ -s "$RUN/$2.pid" ] && break; sleep 0.2; done
     ;;
 stop)
     for name in local server modem smtp terminal controller site; do stop_one "$name"; done
