@@ -227,9 +227,9 @@ namespace TalveNor.Administration
                 paramList.Add(objGeneralFunction.GetSqlParameter("@ReturnMessage", string.Empty, SqlDbType.NVarChar, 255, ParameterDirection.Output));
                 paramList.Add(objGeneralFunction.GetSqlParameter("@ReturnId", 0, SqlDbType.BigInt, 0, ParameterDirection.Output));
                 objData.ExecuteSP("App_UserGroup_Manage", paramList.ToArray(), out strMessage, out lngReturnId);
-                hdnRecordId.Value = lngReturnId.ToString();
                 if (lngReturnId > 0)
                 {
+                    hdnRecordId.Value = lngReturnId.ToString();
                     txtGroupNameDisplay.Text = txtGroupName.Text.Trim().ToString();
                     if (Action == "SaveAs")
                     {
@@ -250,6 +250,7 @@ namespace TalveNor.Administration
             }
             else if (wzMain.ActiveStepIndex == 2)
             {
+                bool blnFailed = false;
                 for (int intLoop = 0; intLoop < grdProjectMenu.Rows.Count; intLoop++)
                 {
                     Label lblmdf = (Label)grdProjectMenu.Rows[intLoop].FindControl("lblModifed");
@@ -280,11 +281,13 @@ namespace TalveNor.Administration
                     if (lngReturnId == 0)
                     {
                         objGeneralFunction.BootBoxAlert(strMessage, this.Page);
+                        blnFailed = true;
                         break;
                     }
                 }
                 BindMenuAccessGrid(hdnRecordId.Value);
-                objGeneralFunction.BootBoxAlert("RECORDS ADDED / UPDATED SUCCESSFULLY", this.Page);
+                if (!blnFailed)
+                    objGeneralFunction.BootBoxAlert("RECORDS ADDED / UPDATED SUCCESSFULLY", this.Page);
             }
         }
         /// <summary>
