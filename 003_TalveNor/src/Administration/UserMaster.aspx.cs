@@ -344,7 +344,10 @@ namespace TalveNor.Administration
                     ucToolBar.SetToolBarAddButtons(true);
                 }
             }
-            catch { }
+            catch (Exception ex)
+            {
+                objGeneralFunction.GenerateError(this.Page, "SaveData", ex.Message);
+            }
            
         }
         private void DisplayOperation(String strRecordId)
