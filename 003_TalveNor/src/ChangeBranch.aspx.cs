@@ -17,9 +17,9 @@ namespace TalveNor
                     
                     List<SqlParameter> ilstSQLParam = new List<SqlParameter>();              
                     oldBranchName = Session["BranchName"].ToString();
-                    Session["BranchId"] = Request.QueryString["BId"];
+                    string newBranchId = Request.QueryString["BId"].ToString();
                     ilstSQLParam.Add(objGeneralFunction.GetSqlParameter("@AccessibleCompanyIds", Request.QueryString["BId"].ToString(), SqlDbType.NVarChar, 1000, ParameterDirection.Input));
-                    ilstSQLParam.Add(objGeneralFunction.GetSqlParameter("@CompanyId", Session["BranchId"].ToString(), SqlDbType.NVarChar, 50, ParameterDirection.Input));
+                    ilstSQLParam.Add(objGeneralFunction.GetSqlParameter("@CompanyId", newBranchId, SqlDbType.NVarChar, 50, ParameterDirection.Input));
 
                     DataSet iDataSet = new DataSet();
                     CALVIVIO_DataLayer objData = new CALVIVIO_DataLayer();
@@ -54,7 +54,7 @@ namespace TalveNor
             }
             catch (Exception ex)
             {
-
+                objGeneralFunction.BootBoxAlert(ex.Message.ToString(), this.Page);
             }
         }
         protected void UserAuditTrail()
