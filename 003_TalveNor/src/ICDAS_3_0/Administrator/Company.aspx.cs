@@ -21,7 +21,9 @@ namespace TalveNor.ICDAS_3_0.Administrator
         string strBeforeCompanyAddress = string.Empty;
         protected void Page_Load(object sender, EventArgs e)
         {
-            Session["LogoRecordId"] = hdnRecordId.Value;
+            long lngLogoRecordId;
+            if (long.TryParse(hdnRecordId.Value, out lngLogoRecordId))
+                Session["LogoRecordId"] = lngLogoRecordId.ToString();
             AccessRights();
             CALVIVIO_DataLayer objDataLayer = new CALVIVIO_DataLayer();
             objDataLayer.ClearSessionDB();
@@ -138,7 +140,10 @@ namespace TalveNor.ICDAS_3_0.Administrator
                     objDataLayer.ExecuteSP("Company_Manage", SQLParameters.ToArray(), out strRecordStatusDescription, out logNewId);
                     objGeneralFunction.BootBoxAlert(strRecordStatusDescription, this.Page);
                 }
-                catch { }
+                catch (Exception)
+                {
+                    objGeneralFunction.BootBoxAlert("ERROR SAVING COMPANY RECORD. PLEASE CONTACT ADMINISTRATOR", this.Page);
+                }
             }
         }
         protected bool IsChange()
