@@ -131,7 +131,10 @@ namespace TalveNor.ICDAS_3_0.Administrator
                 objGeneralFunction.BootBoxAlert(strRecordStatusDescription, this.Page);
 
             }
-            catch { }
+            catch
+            {
+                objGeneralFunction.BootBoxAlert("DATA ARCHIVE COULD NOT BE COMPLETED. PLEASE CHECK THE ARCHIVE DATE AND TRY AGAIN", this.Page);
+            }
         }
     }
 }
