@@ -357,8 +357,9 @@ namespace TalveNor.ICDAS_3_0.Administrator
 
 
             }
-            catch
+            catch (Exception ex)
             {
+                objGeneralFunction.BootBoxAlert(ex.Message.ToString(), Page);
             }
         }
         //To Generate PDF Report
@@ -954,6 +955,7 @@ namespace TalveNor.ICDAS_3_0.Administrator
                     hdnApplicationSetupSMSSystem.Value = objSqlDataReader["SMSOption"].ToString();
                 }
             }
+            objSqlDataReader.Close();
 
             
         }
