@@ -23,13 +23,12 @@ namespace TalveNor.ICDAS_3_0.Administrator
                 response.ContentType = "application/octet-stream";
                 response.AddHeader("Content-Disposition", "attachment; filename=" + strFileName + ";");
                 response.TransmitFile(path);
-                context.Response.Write("<script type='text/javascript'>alert('Backup File Successfully Downloaded!!!');</script>");
                 response.Flush();
                 response.End();
             }
             catch (Exception ex)
             {
-                context.Response.Write("<script type='text/javascript'>alert('" + ex.Message + "');</script>");
+                context.Response.Write("<script type='text/javascript'>alert('" + HttpUtility.JavaScriptStringEncode(ex.Message) + "');</script>");
             }
         }
 
