@@ -379,7 +379,7 @@ namespace TalveNor.ICDAS_3_0.Administrator
                         }
                         else
                         {
-                            dtbl = dsEquipment.Tables[0].Select("EquipmentMasterId in (" + strEquipmentMasterIds + ")").CopyToDataTable();
+                            dtbl = new DataView(dsEquipment.Tables[0], "EquipmentMasterId in (" + strEquipmentMasterIds + ")", string.Empty, DataViewRowState.CurrentRows).ToTable();
                             grdEqiupmentStatus.DataSource = dtbl;
                             grdEqiupmentStatus.DataBind();
                             dvScroll.Visible = true;
