@@ -83,6 +83,8 @@ public class AlarmAuditTrailPdfReport : System.Web.UI.Page
 
     protected void btnDisplayReport_Click(object sender, EventArgs e)
     {
+        if (Session["BranchId"] == null)
+            return;
         GeneratePDF();
     }
 
@@ -188,7 +190,9 @@ public class AlarmAuditTrailPdfReport : System.Web.UI.Page
                 }                
                 
                 pdfDoc.Close();
-                Response.Write(pdfDoc);
+                Response.Flush();
+                Response.SuppressContent = true;
+                HttpContext.Current.ApplicationInstance.CompleteRequest();
                 myDataSet.Dispose();
             }
         }
@@ -337,8 +341,8 @@ public class AlarmAuditTrailPdfReport : System.Web.UI.Page
             // The logo's right edge is aligned with the right margin, and its bottom sits 69
             // points below the top, just above the rule drawn at 70.
             imghead.SetAbsolutePosition((document.PageSize.Width) - imghead.Width - document.RightMargin, document.PageSize.GetTop(69));
-            headerPdfCB.AddImage(imghead);
             headerPdfCB.EndText();
+            headerPdfCB.AddImage(imghead);
             currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
 
             #endregion
@@ -394,7 +398,6 @@ public class AlarmAuditTrailPdfReport : System.Web.UI.Page
             headerPdfCB.SetFontAndSize(bfFonts1, intFontSize);
             headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
             headerPdfCB.ShowText(text);
-            headerPdfCB.AddImage(imghead);
             headerPdfCB.EndText();
             currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
             currentLine_X_Size = currentLine_X_Size + 25;
@@ -404,7 +407,6 @@ public class AlarmAuditTrailPdfReport : System.Web.UI.Page
             headerPdfCB.SetFontAndSize(bfFonts, intFontSize);
             headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
             headerPdfCB.ShowText(text);
-            headerPdfCB.AddImage(imghead);
             headerPdfCB.EndText();
             currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
            
@@ -421,7 +423,6 @@ public class AlarmAuditTrailPdfReport : System.Web.UI.Page
             headerPdfCB.SetFontAndSize(bfFonts1, intFontSize);
             headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
             headerPdfCB.ShowText(text);
-            headerPdfCB.AddImage(imghead);
             headerPdfCB.EndText();
             currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
             currentLine_X_Size = currentLine_X_Size + 38;
@@ -431,7 +432,6 @@ public class AlarmAuditTrailPdfReport : System.Web.UI.Page
             headerPdfCB.SetFontAndSize(bfFonts, intFontSize);
             headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
             headerPdfCB.ShowText(text);
-            headerPdfCB.AddImage(imghead);
             headerPdfCB.EndText();
             currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
             
@@ -449,7 +449,6 @@ public class AlarmAuditTrailPdfReport : System.Web.UI.Page
             headerPdfCB.SetFontAndSize(bfFonts1, intFontSize);
             headerPdfCB.SetTextMatrix(document.LeftMargin, currentLine_Y_Size);
             headerPdfCB.ShowText(text);
-            headerPdfCB.AddImage(imghead);
             headerPdfCB.EndText();
             currentLine_X_Size = document.LeftMargin + bfFonts.GetWidthPoint(text, intFontSize);
             currentLine_X_Size = currentLine_X_Size + 10;
@@ -459,7 +458,6 @@ public class AlarmAuditTrailPdfReport : System.Web.UI.Page
             headerPdfCB.SetFontAndSize(bfFonts, intFontSize);
             headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
             headerPdfCB.ShowText(text);
-            headerPdfCB.AddImage(imghead);
             headerPdfCB.EndText();
             currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
             
@@ -475,7 +473,6 @@ public class AlarmAuditTrailPdfReport : System.Web.UI.Page
             headerPdfCB.SetFontAndSize(bfFonts1, intFontSize);
             headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
             headerPdfCB.ShowText(text);
-            headerPdfCB.AddImage(imghead);
             headerPdfCB.EndText();
             currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
             currentLine_X_Size = currentLine_X_Size + 25;
@@ -485,7 +482,6 @@ public class AlarmAuditTrailPdfReport : System.Web.UI.Page
             headerPdfCB.SetFontAndSize(bfFonts, intFontSize);
             headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
             headerPdfCB.ShowText(text);
-            headerPdfCB.AddImage(imghead);
             headerPdfCB.EndText();
             currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
 
