@@ -114,8 +114,8 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 // Right-aligns the logo against the right margin, with its bottom edge 69 points
                 // below the page top, just above the rule drawn at 70.
                 imghead.SetAbsolutePosition(document.PageSize.Width - imghead.Width - document.RightMargin, document.PageSize.GetTop(69));
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
+                headerPdfCB.AddImage(imghead);
                 // The advance is measured with the regular font although the text was drawn bold,
                 // so this width can differ slightly.
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
@@ -175,7 +175,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
 
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
@@ -190,7 +189,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -205,7 +203,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -218,7 +215,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -238,7 +234,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 // currentLine_X_Size above has no effect on this text.
                 headerPdfCB.SetTextMatrix(document.LeftMargin, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
 
                 currentLine_X_Size = document.LeftMargin + bfFonts.GetWidthPoint(text, intFontSize);
@@ -248,7 +243,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -261,7 +255,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -272,7 +265,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -493,6 +485,8 @@ namespace TalveNor.ICDAS_3_0.App_Reports
 
         protected void btnDisplayReport_Click(object sender, EventArgs e)
         {
+            if (Session["BranchId"] == null)
+                return;
             GeneratePDF();
         }
 
@@ -560,9 +554,11 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 //---------------------------------------      
 
                 pdfDoc.Close();
-                // Response.Write of a Document writes its ToString text after the PDF bytes that
-                // were already streamed.
-                Response.Write(pdfDoc);
+                // The PDF bytes are already streamed; flush them and suppress any further page
+                // output so nothing follows the PDF.
+                Response.Flush();
+                Response.SuppressContent = true;
+                Context.ApplicationInstance.CompleteRequest();
 
                 myDataset.Dispose();
             }
@@ -678,10 +674,10 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 // values overwrite each other's image.
                 strimage = "imgAlarm" + dsXauge.Tables[0].Rows[0][1].ToString() + ".png";
                 strimagePath = Server.MapPath("~/Image/");
-                bool IsExists = System.IO.Directory.Exists(Server.MapPath("Image"));
+                bool IsExists = System.IO.Directory.Exists(strimagePath);
                 if (!IsExists)
                 {
-                    System.IO.Directory.CreateDirectory(Server.MapPath("Image"));
+                    System.IO.Directory.CreateDirectory(strimagePath);
                 }
 
 
@@ -731,7 +727,7 @@ namespace TalveNor.ICDAS_3_0.App_Reports
             }
 
             pdfDoc.Close();
-            Response.Write(pdfDoc);
+            Response.Flush();
 
             myDataset.Dispose();
         }
