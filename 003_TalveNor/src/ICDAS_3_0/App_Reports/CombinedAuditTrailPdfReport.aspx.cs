@@ -134,13 +134,16 @@ namespace TalveNor.ICDAS_3_0.App_Reports
 
                 pdfDoc.Close();
 
-                Response.Write(pdfDoc);
                 Response.Flush();
 
                 dsSQL.Dispose();
+                Response.SuppressContent = true;
+                HttpContext.Current.ApplicationInstance.CompleteRequest();
             }
             catch (Exception ex)
             {
+                Response.ClearHeaders();
+                Response.ClearContent();
                 imgProcess.Visible = false;
                 imgDataSet.Visible = true;
             }
@@ -513,9 +516,9 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 // The logo is right-aligned to the margin. A 100 point wide logo is placed at x =
                 // 842 - 100 - 40 = 702, with its bottom 69 points below the top edge.
                 imghead.SetAbsolutePosition(document.PageSize.Width - imghead.Width - document.RightMargin, document.PageSize.GetTop(69));
+                headerPdfCB.EndText();
                 headerPdfCB.AddImage(imghead);
 
-                headerPdfCB.EndText();
 
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize + 2);
 
@@ -569,7 +572,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
 
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
@@ -580,7 +582,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
 
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
@@ -597,7 +598,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
 
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
@@ -608,7 +608,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
 
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
@@ -626,7 +625,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize);
                 headerPdfCB.SetTextMatrix(document.LeftMargin, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
 
                 // This x is set from the left margin instead of being accumulated, because the
@@ -639,7 +637,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
 
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
@@ -654,7 +651,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
 
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
@@ -665,7 +661,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
 
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
