@@ -86,12 +86,15 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 // and then flushes the PDF to Response.OutputStream.
                 pdfDoc.Close();
 
-                Response.Write(pdfDoc);
                 Response.Flush();
                 myDataset.Dispose();
+                Response.SuppressContent = true;
+                HttpContext.Current.ApplicationInstance.CompleteRequest();
             }
             catch (Exception err)
             {
+                Response.ClearHeaders();
+                Response.ClearContent();
                 imgProcess.Visible = false;
                 imgDataSet.Visible = true;
 
@@ -329,9 +332,9 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 imghead = iTextSharp.text.Image.GetInstance(HttpContext.Current.Server.MapPath(logoURL));
                 imghead.SetAbsolutePosition(document.PageSize.Width - imghead.Width - document.RightMargin, document.PageSize.GetTop(69));
 
+                headerPdfCB.EndText();
                 headerPdfCB.AddImage(imghead);
 
-                headerPdfCB.EndText();
 
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize+2);
 
