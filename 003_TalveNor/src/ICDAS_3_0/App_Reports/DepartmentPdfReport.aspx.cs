@@ -83,13 +83,16 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                     CreateHeaderFooter(pdfDoc, myDataset);
                     ReportContent(pdfDoc, myDataset);
                     pdfDoc.Close();
-                    Response.Write(pdfDoc);
                     Response.Flush();
                     myDataset.Dispose();
+                    Response.SuppressContent = true;
+                    HttpContext.Current.ApplicationInstance.CompleteRequest();
                 }
             }
             catch (Exception)
             {
+                Response.ClearHeaders();
+                Response.ClearContent();
                 imgProcess.Visible = false;
                 imgDataSet.Visible = true;
             }
@@ -211,9 +214,9 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 imghead.SetAbsolutePosition
                     (document.PageSize.Width - imghead.Width - document.RightMargin,
                     document.PageSize.GetTop(69));
+                headerPdfCB.EndText();
                 headerPdfCB.AddImage(imghead);
 
-                headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
 
                 text = headerNote;
