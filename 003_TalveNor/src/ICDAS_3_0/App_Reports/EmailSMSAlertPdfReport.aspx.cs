@@ -101,12 +101,15 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 CreateHeaderFooter(pdfDoc, myDataset);
                 ReportContent(pdfDoc, myDataset);
                 pdfDoc.Close();
-                Response.Write(pdfDoc);
                 Response.Flush();
                 myDataset.Dispose();
+                Response.SuppressContent = true;
+                HttpContext.Current.ApplicationInstance.CompleteRequest();
             }
             catch (Exception)
             {
+                Response.ClearHeaders();
+                Response.ClearContent();
                 imgProcess.Visible = false;
                 imgDataSet.Visible = true;
             }
@@ -357,8 +360,8 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 // Right-aligns the logo inside the right margin. For example, a 100pt-wide image
                 // sits at x = 842 - 100 - 40 = 702, with its bottom 69pt below the top edge.
                 imghead.SetAbsolutePosition((document.PageSize.Width - imghead.Width - document.RightMargin), document.PageSize.GetTop(69));
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
+                headerPdfCB.AddImage(imghead);
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize + 2);
 
 
