@@ -114,11 +114,11 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 // Right-aligns the logo against the right margin. It sits 69 points below the top,
                 // just above the rule drawn at 70.
                 imghead.SetAbsolutePosition(document.PageSize.Width - imghead.Width - document.RightMargin, (float)document.PageSize.GetTop(69));
+                headerPdfCB.EndText();
                 headerPdfCB.AddImage(imghead);
 
 
                
-                headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
 
                 text = headerNote;
@@ -159,7 +159,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
                 currentLine_X_Size = currentLine_X_Size + 25;
@@ -169,7 +168,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -182,7 +180,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
                 currentLine_X_Size = currentLine_X_Size + 38;
@@ -192,7 +189,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
                 currentLine_X_Size = 0;
@@ -204,7 +200,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize);
                 headerPdfCB.SetTextMatrix(document.LeftMargin, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = document.LeftMargin + bfFonts.GetWidthPoint(text, intFontSize);
                 currentLine_X_Size = currentLine_X_Size + 10;
@@ -214,7 +209,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -225,7 +219,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
                 currentLine_X_Size = currentLine_X_Size + 25;
@@ -235,7 +228,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
 
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
@@ -458,12 +450,16 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 }
 
                 pdfDoc.Close();
-                Response.Write(pdfDoc);
                 myDataSet.Dispose();
+                Response.Flush();
+                Response.SuppressContent = true;
+                HttpContext.Current.ApplicationInstance.CompleteRequest();
 
             }
             catch (Exception)
             {
+                Response.ClearHeaders();
+                Response.ClearContent();
                 imgProcess.Visible = false;
                 imgDataSet.Visible = true;
             }
