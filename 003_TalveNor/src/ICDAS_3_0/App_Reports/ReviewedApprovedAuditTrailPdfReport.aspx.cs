@@ -84,11 +84,11 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                     if (Session["RAATReportToDate"] == null)
                         Session["RAATReportToDate"] = string.Empty;
 
-                    // Session["RAATStatus"] must already be set by the calling page. "0" selects
-                    // the reviewed report ("R"); any other value selects the approved report
+                    // Session["RAATStatus"] must already be set by the calling page. "0" or "R"
+                    // selects the reviewed report ("R"); any other value selects the approved report
                     // ("A"). The value is rewritten only on the first load, so postbacks keep "R"
                     // or "A".
-                    if (Session["RAATStatus"].ToString() == "0")
+                    if (Session["RAATStatus"].ToString() == "0" || Session["RAATStatus"].ToString() == "R")
                     {
                         Session["RAATStatus"] = "R";
                         Session["RAATReportName"] = "Equipment Audit Trail Reviewed Report";
@@ -166,12 +166,15 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 // Closing the document fires OnCloseDocument, which fills in the page total. This
                 // must happen before the response is flushed.
                 pdfDoc.Close();
-                Response.Write(pdfDoc);
                 Response.Flush();
                 dsReport.Dispose();
+                Response.SuppressContent = true;
+                HttpContext.Current.ApplicationInstance.CompleteRequest();
             }
             catch (Exception)
             {
+                Response.ClearHeaders();
+                Response.ClearContent();
                 imgProcess.Visible = false;
                 imgDataSet.Visible = true;
             }
@@ -429,10 +432,10 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 // The logo is right-aligned against the right margin, with its bottom edge 69
                 // points from the top (595 - 69 = 526).
                 imghead.SetAbsolutePosition(document.PageSize.Width - imghead.Width - document.RightMargin, document.PageSize.GetTop(69));
+                headerPdfCB.EndText();
                 headerPdfCB.AddImage(imghead);
 
 
-                headerPdfCB.EndText();
                 //Text Part End
 
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize + 2);
@@ -493,7 +496,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize);               
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);              
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -507,7 +509,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize);                
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);                
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -525,7 +526,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize);               
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);               
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
                 currentLine_X_Size += 38;
@@ -537,7 +537,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize);               
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);               
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -554,7 +553,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize);                
                 headerPdfCB.SetTextMatrix(document.LeftMargin, currentLine_Y_Size);              
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = document.LeftMargin + bfFonts.GetWidthPoint(text, intFontSize);
                 
@@ -566,7 +564,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize);               
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);              
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -580,7 +577,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize);                
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);               
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -592,7 +588,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize);                
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);               
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
 
