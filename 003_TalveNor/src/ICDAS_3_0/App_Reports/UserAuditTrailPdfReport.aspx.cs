@@ -147,13 +147,16 @@ namespace TalveNor.ICDAS_3_0.App_Reports
 
                 pdfDoc.Close();
 
-                Response.Write(pdfDoc);
                 Response.Flush();
+                Response.SuppressContent = true;
+                HttpContext.Current.ApplicationInstance.CompleteRequest();
 
                 dsForm.Dispose();
             }
             catch (Exception ex)
             {
+                Response.ClearHeaders();
+                Response.ClearContent();
                 imgProcess.Visible = false;
                 imgDataSet.Visible = true;
             }
@@ -565,9 +568,9 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 // The logo's right edge sits on the right margin, with its bottom edge 69 points
                 // below the top of the page.
                 imghead.SetAbsolutePosition(document.PageSize.Width - imghead.Width - document.RightMargin, document.PageSize.GetTop(70 - 1));
+                this.headerPdfCB.EndText();
                 this.headerPdfCB.AddImage(imghead);
 
-                this.headerPdfCB.EndText();
 
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, this.intFontSize + 2);
 
@@ -615,7 +618,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 this.headerPdfCB.SetFontAndSize(bfFonts1, this.intFontSize);
                 this.headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 this.headerPdfCB.ShowText(text);
-                this.headerPdfCB.AddImage(imghead);
                 this.headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, this.intFontSize);
 
@@ -626,7 +628,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 this.headerPdfCB.SetFontAndSize(bfFonts, this.intFontSize);
                 this.headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 this.headerPdfCB.ShowText(text);
-                this.headerPdfCB.AddImage(imghead);
                 this.headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, this.intFontSize);
 
@@ -639,7 +640,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 this.headerPdfCB.SetFontAndSize(bfFonts1, this.intFontSize);
                 this.headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 this.headerPdfCB.ShowText(text);
-                this.headerPdfCB.AddImage(imghead);
                 this.headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, this.intFontSize);
 
@@ -650,7 +650,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 this.headerPdfCB.SetFontAndSize(bfFonts, this.intFontSize);
                 this.headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 this.headerPdfCB.ShowText(text);
-                this.headerPdfCB.AddImage(imghead);
                 this.headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, this.intFontSize);
 
@@ -664,7 +663,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 this.headerPdfCB.SetFontAndSize(bfFonts1, this.intFontSize);
                 this.headerPdfCB.SetTextMatrix(document.LeftMargin, currentLine_Y_Size);
                 this.headerPdfCB.ShowText(text);
-                this.headerPdfCB.AddImage(imghead);
                 this.headerPdfCB.EndText();
 
                 currentLine_X_Size = document.LeftMargin + bfFonts.GetWidthPoint(text, this.intFontSize);
@@ -676,7 +674,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 this.headerPdfCB.SetFontAndSize(bfFonts, this.intFontSize);
                 this.headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 this.headerPdfCB.ShowText(text);
-                this.headerPdfCB.AddImage(imghead);
                 this.headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, this.intFontSize);
 
@@ -687,7 +684,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 this.headerPdfCB.SetFontAndSize(bfFonts1, this.intFontSize);
                 this.headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 this.headerPdfCB.ShowText(text);
-                this.headerPdfCB.AddImage(imghead);
                 this.headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, this.intFontSize);
                 currentLine_X_Size = currentLine_X_Size + 25;
@@ -697,7 +693,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 this.headerPdfCB.SetFontAndSize(bfFonts, this.intFontSize);
                 this.headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 this.headerPdfCB.ShowText(text);
-                this.headerPdfCB.AddImage(imghead);
                 this.headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, this.intFontSize);
 
