@@ -98,12 +98,15 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 // on every page.
                 pdfDoc.Close();
 
-                Response.Write(pdfDoc);
                 Response.Flush();
+                Response.SuppressContent = true;
+                HttpContext.Current.ApplicationInstance.CompleteRequest();
                 myDataset.Dispose();
             }
             catch (Exception)
             {
+                Response.ClearHeaders();
+                Response.ClearContent();
                 imgProcess.Visible = false;
                 imgDataSet.Visible = true;
                 return;
@@ -278,6 +281,7 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
+                headerPdfCB.EndText();
 
                 // logoURL is resolved through the current HttpContext, so these page events depend
                 // on running inside a web request.
@@ -287,7 +291,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 imghead.SetAbsolutePosition(document.PageSize.Width - imghead.Width - document.RightMargin, document.PageSize.GetTop(69));
                 headerPdfCB.AddImage(imghead);
 
-                headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
 
 
