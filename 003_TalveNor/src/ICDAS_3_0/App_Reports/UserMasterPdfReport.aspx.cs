@@ -75,13 +75,17 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 CreateHeaderFooter(pdfDoc, dt);
                 ReportContent(pdfDoc, dt);
                 pdfDoc.Close();
-                Response.Write(pdfDoc);
                 Response.Flush();
                 dt.Dispose();
+                Response.SuppressContent = true;
+                Context.ApplicationInstance.CompleteRequest();
             }
             catch (Exception exc)
             {
-
+                System.Diagnostics.Trace.TraceError(exc.ToString());
+                Response.Clear();
+                Response.ClearHeaders();
+                Response.ContentType = "text/html";
                 imgProcess.Visible = false;
                 imgDataSet.Visible = true;
             }
@@ -151,8 +155,8 @@ namespace TalveNor.ICDAS_3_0.App_Reports
 
                 imghead = Image.GetInstance(System.Web.HttpContext.Current.Server.MapPath(logoURL));
                 imghead.SetAbsolutePosition(document.PageSize.Width - imghead.Width - document.RightMargin, document.PageSize.GetTop(69));
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
+                headerPdfCB.AddImage(imghead);
 
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize + 2);
                 text = headerNote;
