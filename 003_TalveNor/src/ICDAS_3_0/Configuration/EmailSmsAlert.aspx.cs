@@ -260,8 +260,8 @@ namespace TalveNor.ICDAS_3_0.Configuration
         /// <summary>
         /// Saves the email and SMS choices for the equipment in hdnRecordId. The email check runs
         /// before anything is written, so a blocked save leaves the stored rows untouched. Any
-        /// failure after that point is swallowed by the outer catch, so the success alert is
-        /// skipped and no error is shown.
+        /// failure after that point is caught by the outer catch, so the success alert is
+        /// skipped and the error is shown instead.
         /// </summary>
         protected void Tool_BarSave(object sender, TalveNor.User_Controls.ucToolBar.ToolBarSaveArg e)
         {
@@ -344,7 +344,7 @@ namespace TalveNor.ICDAS_3_0.Configuration
                             aSqlParameters.Add(objGeneralFunction.GetSqlParameter("@AlarmType", "E", SqlDbType.NVarChar, 5, ParameterDirection.Input));
                             aSqlParameters.Add(objGeneralFunction.GetSqlParameter("@hdnLoginComments", hdnLoginComments.Value, SqlDbType.NVarChar, 255, ParameterDirection.Input));
                             // This throws if the session has no LoginName. The exception is
-                            // rethrown and then swallowed by the outer catch in the save.
+                            // rethrown and then reported by the outer catch in the save.
                             aSqlParameters.Add(objGeneralFunction.GetSqlParameter("@UserName", Session["LoginName"].ToString(), SqlDbType.NVarChar, 100, ParameterDirection.Input));
                             aSqlParameters.Add(objGeneralFunction.GetSqlParameter("@ReturnMessage", string.Empty, SqlDbType.NVarChar, 255, ParameterDirection.Output));
                             aSqlParameters.Add(objGeneralFunction.GetSqlParameter("@ReturnId", (object)0, SqlDbType.BigInt, 0, ParameterDirection.Output));
@@ -415,9 +415,9 @@ namespace TalveNor.ICDAS_3_0.Configuration
                 // Boxes the user left ticked stay ticked either way.
                 BindGrid(hdnRecordId.Value);
             }
-            catch
+            catch (Exception ex)
             {
-
+                objGeneralFunction.GenerateError(this.Page, "Tool_BarSave", ex.Message);
             }
         }
 
