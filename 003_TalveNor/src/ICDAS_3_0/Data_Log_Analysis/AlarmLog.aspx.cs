@@ -138,7 +138,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
             if (!this.IsValidDateRange(Convert.ToDateTime(dtFromDate), Convert.ToDateTime(dtToDate)))
             {
                 objGeneralFunction.BootBoxAlert("Invalid Date Range...", this.Page);
-                return;
+                throw new InvalidOperationException("Invalid Date Range...");
             }
             else
             {
@@ -193,7 +193,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     objGeneralFunction.BootBoxAlert("PLEASE FIRST SELECT RECORD TO ACKNOWLEDGE", this.Page);
                     return;
                 }
-                GetReportDates();
                 if (CheckUserPassword())
                 {
 
