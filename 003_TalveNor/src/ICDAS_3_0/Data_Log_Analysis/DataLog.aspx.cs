@@ -453,8 +453,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                 else
                                     ParameterName = "Chamber" + ChamberNo.ToString() + "Temperature" + iseriesIterator.ToString();
 
-                                dchamberMinTemp[ChamberNo - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + ChamberNo.ToString() + "])", ""));
-                                dchamberMaxTemp[ChamberNo - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + ChamberNo.ToString() + "])", ""));
+                                dchamberMinTemp[ChamberNo - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + ChamberNo.ToString() + "])", "").ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + ChamberNo.ToString() + "])", ""));
+                                dchamberMaxTemp[ChamberNo - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + ChamberNo.ToString() + "])", "").ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + ChamberNo.ToString() + "])", ""));
 
                                 myChart.Series.Add(ParameterName);
                                 myChart.Series[ParameterName].BorderWidth = 1;
@@ -486,8 +486,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     {
                         for (int ChamberNo = 1; ChamberNo <= ParameterNo; ChamberNo++)
                         {
-                            dchamberMinTemp[ChamberNo - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + ChamberNo.ToString() + "])", ""));
-                            dchamberMaxTemp[ChamberNo - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + ChamberNo.ToString() + "])", ""));
+                            dchamberMinTemp[ChamberNo - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + ChamberNo.ToString() + "])", "").ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + ChamberNo.ToString() + "])", ""));
+                            dchamberMaxTemp[ChamberNo - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + ChamberNo.ToString() + "])", "").ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + ChamberNo.ToString() + "])", ""));
 
                             myChart.Series.Add("Temperature" + ChamberNo.ToString());
                             myChart.Series["Temperature" + ChamberNo.ToString()].BorderWidth = 1;
@@ -516,8 +516,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 {
                     for (int ChamberNo = 1; ChamberNo <= ParameterNo; ChamberNo++)
                     {
-                        dchamberMinTemp[ChamberNo - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + ChamberNo.ToString() + "])", ""));
-                        dchamberMaxTemp[ChamberNo - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + ChamberNo.ToString() + "])", ""));
+                        dchamberMinTemp[ChamberNo - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + ChamberNo.ToString() + "])", "").ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + ChamberNo.ToString() + "])", ""));
+                        dchamberMaxTemp[ChamberNo - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + ChamberNo.ToString() + "])", "").ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + ChamberNo.ToString() + "])", ""));
 
                         if (ChamberNo % 2 != 0 && (ddlParameterType.SelectedValue == "0" || ddlParameterType.SelectedValue == "2"))
                         {
@@ -1034,7 +1034,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
             }
             catch (Exception ex)
             {
-                return null;
+                return new DataSet();
             }
         }
         #endregion
