@@ -358,6 +358,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     _ParamsDel.Add(objGeneralFunction.GetSqlParameter("@UserName", Session["Loginname"].ToString(), SqlDbType.NVarChar, 50, ParameterDirection.Input));
                     // The delete runs once, before the loop, so only the ranges computed in this
                     // request remain for the user. With no pending rows, nothing is deleted.
+                    dtLayer.strDBDatabaseName = objConnection.strDBDatabaseName;
                     dtLayer.ExecuteSP("EquipmentMasterLogMKT_Delete", _ParamsDel.ToArray());
                     while (dr.Read())
                     {
