@@ -103,8 +103,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 // Right-aligns the logo to the right margin, with its top area about 69 points
                 // below the page top, level with the company name block.
                 imghead.SetAbsolutePosition(document.PageSize.Width - imghead.Width - document.RightMargin, document.PageSize.GetTop(69));
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
+                headerPdfCB.AddImage(imghead);
                 // This running X value is overwritten on the next line. Every label below sets its
                 // own X explicitly.
                 currentLine_X_Size += (bfFonts.GetWidthPoint(text, intFontSize + 2));
@@ -152,7 +152,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
                 currentLine_X_Size += 40;
@@ -163,7 +162,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -175,7 +173,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
                 currentLine_X_Size += 38;
@@ -184,7 +181,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize+2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -200,7 +196,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 // below is a fixed width that keeps the colon in line with the other rows.
                 headerPdfCB.SetTextMatrix(document.LeftMargin, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size += 69;
                 currentLine_X_Size += 12;                
@@ -211,7 +206,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -221,7 +215,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
                 currentLine_X_Size += 27;
@@ -230,7 +223,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -249,7 +241,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -434,6 +425,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
         protected void btnDisplayReport_Click(object sender, EventArgs e)
         {
             hdnPostBack.Value = "1";
+            if (Session["BranchId"] == null)
+                return;
             GeneratePDF();
         }
 
@@ -513,7 +506,9 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 // page count into the footer template.
                 pdfDoc.Close();
 
-                Response.Write(pdfDoc);
+                Response.Flush();
+                Response.SuppressContent = true;
+                Context.ApplicationInstance.CompleteRequest();
                 Dset.Dispose();
 
             }
@@ -1007,7 +1002,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
             {
                 if (8 < Session["MKTParameterName"].ToString().Split(',').Length - 2)
                 {
-                    myTable.HeaderRows = 7;
+                    myTable.HeaderRows = 6;
                 }
                 else
                 {
