@@ -208,6 +208,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     // example, ParameterNo 6 gives k = 1..3 and six series, and both chambers of
                     // pair k read the same SensorValuek column.
                     maxSensor = maxSensor / 2;
+                    sensorValue = new double[maxSensor];
+                    sensorValue2 = new double[maxSensor];
                     for (int k = 1; k <= maxSensor; k++)
                     {
                         for (int l = 1; l <= 2; l++)
@@ -215,8 +217,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                             // The min and max are recomputed for each chamber with the same k, so
                             // the second pass overwrites them with the same values.
-                            sensorValue[k - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + k.ToString() + "])", string.Empty));
-                            sensorValue2[k - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + k.ToString() + "])", string.Empty));
+                            sensorValue[k - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + k.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + k.ToString() + "])", string.Empty));
+                            sensorValue2[k - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + k.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + k.ToString() + "])", string.Empty));
 
                             myChart.Series.Add("Chamber" + l.ToString() + "Temperature" + i.ToString());
                             myChart.Series["Chamber" + l.ToString() + "Temperature" + i.ToString()].BorderWidth = 1;
@@ -252,8 +254,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 {
                     for (int i1 = 1; i1 <= maxSensor; i1++)
                     {
-                        sensorValue[i1 - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i1.ToString() + "])", string.Empty));
-                        sensorValue2[i1 - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i1.ToString() + "])", string.Empty));
+                        sensorValue[i1 - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i1.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i1.ToString() + "])", string.Empty));
+                        sensorValue2[i1 - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i1.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i1.ToString() + "])", string.Empty));
 
                         myChart.Series.Add("Temperature" + i1.ToString());
                         myChart.Series["Temperature" + i1.ToString()].BorderWidth = 1;
@@ -288,8 +290,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
             {
                 for (int i1 = 1; i1 <= maxSensor; i1++)
                 {
-                    sensorValue[i1 - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i1.ToString() + "])", string.Empty));
-                    sensorValue2[i1 - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i1.ToString() + "])", string.Empty));
+                    sensorValue[i1 - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i1.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i1.ToString() + "])", string.Empty));
+                    sensorValue2[i1 - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i1.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i1.ToString() + "])", string.Empty));
 
                     // Odd sensor columns are temperatures on the primary Y axis, and even columns
                     // are humidities on the secondary axis. ParamType "0" draws only temperatures,
@@ -423,9 +425,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     }
                     catch (Exception exc)
                     {
-                        // Min and Max read every slot. A slot never filled, such as one for an
-                        // even column when ParamType is "0", stays 0 and can pull the axis toward
-                        // 0.
+                        // Min and Max read every slot; with ParamType "0" the even (humidity)
+                        // columns are in the arrays too and widen the range.
                         myChartArea.AxisY.Minimum = sensorValue.Min() - 5;
                     }
                     try
