@@ -44,8 +44,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 // The logo is right-aligned to the margin. Its bottom sits at top - 69, 1 pt above
                 // the rule drawn at top - 70.
                 imghead.SetAbsolutePosition(document.PageSize.Width - imghead.Width - document.RightMargin, document.PageSize.GetTop(69));
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
+                headerPdfCB.AddImage(imghead);
 
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize + 2);
 
@@ -92,7 +92,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
 
                 // The value x is the label width measured at intFontSize plus a fixed 25 pt. The
@@ -104,7 +103,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
 
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
@@ -116,7 +114,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
 
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
@@ -126,7 +123,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
 
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
@@ -154,7 +150,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(document.LeftMargin, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
 
                 // Here the offset is measured from LeftMargin and at intFontSize + 2, unlike the
@@ -166,7 +161,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
 
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize + 2);
@@ -176,7 +170,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
 
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize + 2);
@@ -187,7 +180,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
 
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize + 2);
@@ -201,7 +193,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(document.LeftMargin, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
 
                 // Same label-plus-10 pt rule as Records From, so these two colons line up.
@@ -212,7 +203,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
 
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize + 2);
@@ -235,7 +225,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(document.LeftMargin, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
 
                    
@@ -247,7 +236,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
 
                     currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize + 2);
@@ -258,7 +246,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
 
                     currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize + 2);
@@ -277,7 +264,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
 
                         currentLine_X_Size = document.LeftMargin + 405;
@@ -287,7 +273,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
                     }
 
@@ -300,7 +285,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
 
                     currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize + 2);
@@ -312,7 +296,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
 
                     if (Convert.ToInt32(Version) > 400)
@@ -327,7 +310,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
 
                         currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize + 2);
@@ -339,7 +321,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
                     }
                 }
@@ -365,7 +346,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(document.LeftMargin, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
 
                     currentLine_X_Size = document.LeftMargin + bfFonts.GetWidthPoint(text, intFontSize);
@@ -376,7 +356,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
 
                     currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
@@ -386,7 +365,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
 
                     currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
@@ -400,7 +378,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
 
                         currentLine_X_Size = document.LeftMargin + 405;
@@ -410,7 +387,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
                     }
 
@@ -422,7 +398,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
 
                     currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
@@ -446,7 +421,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
 
                         currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize + 2);
@@ -456,7 +430,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
                     }
                 }
@@ -1427,9 +1400,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         // The count is reset so the second group's padding is measured from its
                         // own labels only.
                         cnt = 0;
-                        // The second channel group is labelled using the T sensor count, the same
-                        // count as the first group.
-                        for (int j = 1; j <= inunberTSensorscnt; j++)
+                        // The second channel group is labelled using the H sensor count.
+                        for (int j = 1; j <= inunberHSensorscnt; j++)
                         {
                             text = "Ch-" + j.ToString();
                             headerPdfCB.BeginText();
@@ -1447,9 +1419,9 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         }
                         if (cnt < icountertemperatureset)
                         {
-                            // Starting from inunberTSensorscnt + 1 matches the cnt-based start
+                            // Starting from inunberHSensorscnt + 1 matches the cnt-based start
                             // above, because cnt was just reset and recounted to the same value.
-                            for (int j = inunberTSensorscnt + 1; j < icountertemperatureset; j++)
+                            for (int j = inunberHSensorscnt + 1; j < icountertemperatureset; j++)
                             {
                                 text = string.Empty;
                                 headerPdfCB.BeginText();
