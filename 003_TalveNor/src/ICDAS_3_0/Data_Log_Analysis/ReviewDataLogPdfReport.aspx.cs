@@ -137,13 +137,17 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 CreateSummaryPage(pdfDoc, myDataset);
                 ReportContent(pdfDoc, myDataset);
                 pdfDoc.Close();
-                Response.Write(pdfDoc);
+                Response.Flush();
+                Response.SuppressContent = true;
+                HttpContext.Current.ApplicationInstance.CompleteRequest();
                 myDataset.Dispose();
             }
             catch (Exception)
             {
                 // Any failure while querying or building the PDF ends up here and shows the same
                 // no-data image.
+                Response.ClearHeaders();
+                Response.ClearContent();
                 imgProcess.Visible = false; imgDataSet.Visible = true;
             }
         }
@@ -273,17 +277,17 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             cellparameter.FixedHeight = 22;
                             cellparameter.Border = PdfPCell.NO_BORDER;
                             table1.AddCell(cellparameter);
-                            cellparameter = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), fontText));
+                            cellparameter = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble((myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty)).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), fontText));
                             cellparameter.FixedHeight = 22;
                             cellparameter.HorizontalAlignment = Element.ALIGN_CENTER;
                             cellparameter.Border = PdfPCell.NO_BORDER;
                             table1.AddCell(cellparameter);
-                            cellparameter = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), fontText));
+                            cellparameter = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble((myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty)).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), fontText));
                             cellparameter.FixedHeight = 22;
                             cellparameter.HorizontalAlignment = Element.ALIGN_CENTER;
                             cellparameter.Border = PdfPCell.NO_BORDER;
                             table1.AddCell(cellparameter);
-                            cellparameter = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), fontText));
+                            cellparameter = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble((myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty)).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), fontText));
                             cellparameter.FixedHeight = 22;
                             cellparameter.HorizontalAlignment = Element.ALIGN_CENTER;
                             cellparameter.Border = PdfPCell.NO_BORDER;
@@ -296,17 +300,17 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             cellparameter2.FixedHeight = 22;
                             cellparameter2.Border = PdfPCell.NO_BORDER;
                             table2.AddCell(cellparameter2);
-                            cellparameter2 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), fontText));
+                            cellparameter2 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), fontText));
                             cellparameter2.FixedHeight = 22;
                             cellparameter2.HorizontalAlignment = Element.ALIGN_CENTER;
                             cellparameter2.Border = PdfPCell.NO_BORDER;
                             table2.AddCell(cellparameter2);
-                            cellparameter2 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), fontText));
+                            cellparameter2 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), fontText));
                             cellparameter2.FixedHeight = 22;
                             cellparameter2.HorizontalAlignment = Element.ALIGN_CENTER;
                             cellparameter2.Border = PdfPCell.NO_BORDER;
                             table2.AddCell(cellparameter2);
-                            cellparameter2 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), fontText));
+                            cellparameter2 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), fontText));
                             cellparameter2.FixedHeight = 22;
                             cellparameter2.HorizontalAlignment = Element.ALIGN_CENTER;
                             cellparameter2.Border = PdfPCell.NO_BORDER;
@@ -325,17 +329,17 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         cellparameter.FixedHeight = 22;
                         cellparameter.Border = PdfPCell.NO_BORDER;
                         table1.AddCell(cellparameter);
-                        cellparameter = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + ca.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontText));
+                        cellparameter = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + ca.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + ca.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontText));
                         cellparameter.FixedHeight = 22;
                         cellparameter.HorizontalAlignment = Element.ALIGN_CENTER;
                         cellparameter.Border = PdfPCell.NO_BORDER;
                         table1.AddCell(cellparameter);
-                        cellparameter = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + ca.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontText));
+                        cellparameter = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + ca.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + ca.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontText));
                         cellparameter.FixedHeight = 22;
                         cellparameter.HorizontalAlignment = Element.ALIGN_CENTER;
                         cellparameter.Border = PdfPCell.NO_BORDER;
                         table1.AddCell(cellparameter);
-                        cellparameter = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), fontText));
+                        cellparameter = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), fontText));
                         cellparameter.FixedHeight = 22;
                         cellparameter.HorizontalAlignment = Element.ALIGN_CENTER;
                         cellparameter.Border = PdfPCell.NO_BORDER;
@@ -383,8 +387,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             cellparameter.Border = PdfPCell.NO_BORDER;
                             table1.AddCell(cellparameter);
                             // A DBNull aggregate has an empty ToString(), so it is swapped for
-                            // "0". In this branch a channel with no readings therefore prints 0.0
-                            // instead of aborting the report.
+                            // "0". A channel with no readings therefore prints 0.0 instead of
+                            // aborting the report.
                             cellparameter = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble((myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty)).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), fontText));
                             cellparameter.FixedHeight = 22;
                             cellparameter.HorizontalAlignment = Element.ALIGN_CENTER;
@@ -461,17 +465,17 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             cellparameter2.FixedHeight = 22;
                             cellparameter2.Border = PdfPCell.NO_BORDER;
                             table2.AddCell(cellparameter2);
-                            cellparameter2 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), fontText));
+                            cellparameter2 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble((myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty)).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), fontText));
                             cellparameter2.FixedHeight = 22;
                             cellparameter2.HorizontalAlignment = Element.ALIGN_CENTER;
                             cellparameter2.Border = PdfPCell.NO_BORDER;
                             table2.AddCell(cellparameter2);
-                            cellparameter2 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), fontText));
+                            cellparameter2 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble((myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty)).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), fontText));
                             cellparameter2.FixedHeight = 22;
                             cellparameter2.HorizontalAlignment = Element.ALIGN_CENTER;
                             cellparameter2.Border = PdfPCell.NO_BORDER;
                             table2.AddCell(cellparameter2);
-                            cellparameter2 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), fontText));
+                            cellparameter2 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble((myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty)).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), fontText));
                             cellparameter2.FixedHeight = 22;
                             cellparameter2.HorizontalAlignment = Element.ALIGN_CENTER;
                             cellparameter2.Border = PdfPCell.NO_BORDER;
