@@ -270,8 +270,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 int ch = 1;
                 for (int i = 1; i <= paraNo; i++)
                 {
-                    minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty));
-                    maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty));
+                    minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty));
+                    maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty));
 
                     table1 = new PdfPCell(new Phrase("Ch-" + ch.ToString(), testFont2));
                     table1.FixedHeight = 22F;
@@ -280,17 +280,17 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     // In this branch Min and Max are printed with the default double format,
                     // without rounding, so 23.456 shows as "23.456". Only Avg is rounded to one
                     // decimal.
-                    table1 = new PdfPCell(new Phrase(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty)).ToString(), testFont2));
+                    table1 = new PdfPCell(new Phrase(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty)).ToString(), testFont2));
                     table1.FixedHeight = 22F;
                     table1.HorizontalAlignment = 1;
                     table1.Border = 0;
                     timeTable1.AddCell(table1);
-                    table1 = new PdfPCell(new Phrase(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty)).ToString(), testFont2));
+                    table1 = new PdfPCell(new Phrase(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty)).ToString(), testFont2));
                     table1.FixedHeight = 22F;
                     table1.HorizontalAlignment = 1;
                     table1.Border = 0;
                     timeTable1.AddCell(table1);
-                    table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
+                    table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
                     table1.FixedHeight = 22F;
                     table1.HorizontalAlignment = 1;
                     table1.Border = 0;
@@ -312,9 +312,9 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 // that were last accessed more than two days ago are deleted, which keeps the
                 // folder from growing with every report.
                 strimagePath = Server.MapPath("~/Image/");
-                bool exists = System.IO.Directory.Exists(Server.MapPath("Image"));
+                bool exists = System.IO.Directory.Exists(strimagePath);
                 if (!exists)
-                    System.IO.Directory.CreateDirectory(Server.MapPath("Image"));
+                    System.IO.Directory.CreateDirectory(strimagePath);
 
                 DirectoryInfo di = new DirectoryInfo(strimagePath);
                 foreach (FileInfo file in di.GetFiles())
@@ -410,8 +410,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                     for (int i = 1; i <= paraNo; i++)
                     {
-                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty));
-                        maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty));
+                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty));
+                        maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty));
 
                         // For DC equipment the sensors alternate between chambers. Odd-numbered
                         // sensors belong to the upper chamber, so sensors 1, 3 and 5 print as
@@ -425,17 +425,17 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             // Each figure is rounded to one decimal and formatted "0.0", so 23.456
                             // becomes "23.5" and 20 becomes "20.0". Math.Round rounds exact
                             // midpoints to the even digit by default.
-                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
+                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
                             table1.FixedHeight = 22F;
                             table1.HorizontalAlignment = 1;
                             table1.Border = 0;
                             timeTable1.AddCell(table1);
-                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
+                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
                             table1.FixedHeight = 22F;
                             table1.HorizontalAlignment = 1;
                             table1.Border = 0;
                             timeTable1.AddCell(table1);
-                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
+                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
                             table1.FixedHeight = 22F;
                             table1.HorizontalAlignment = 1;
                             table1.Border = 0;
@@ -452,9 +452,9 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     Chart chartCellDetails = BindGraph(pdfDoc, myDataset, "Chamber1");
 
                     strimagePath = Server.MapPath("~/Image/");
-                    bool exists = System.IO.Directory.Exists(Server.MapPath("Image"));
+                    bool exists = System.IO.Directory.Exists(strimagePath);
                     if (!exists)
-                        System.IO.Directory.CreateDirectory(Server.MapPath("Image"));
+                        System.IO.Directory.CreateDirectory(strimagePath);
 
                     DirectoryInfo di = new DirectoryInfo(strimagePath);
                     foreach (FileInfo file in di.GetFiles())
@@ -533,8 +533,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                     for (int i = 1; i <= paraNo; i++)
                     {
-                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty));
-                        maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty));
+                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty));
+                        maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty));
 
                         // Even-numbered sensors belong to the lower chamber, and ch restarts at 1.
                         // Sensors 2, 4 and 6 print as Ch-1, Ch-2 and Ch-3.
@@ -545,17 +545,17 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             table1.FixedHeight = 22F;
                             table1.Border = 0;
                             timeTable1.AddCell(table1);
-                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
+                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
                             table1.FixedHeight = 22F;
                             table1.HorizontalAlignment = 1;
                             table1.Border = 0;
                             timeTable1.AddCell(table1);
-                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
+                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
                             table1.FixedHeight = 22F;
                             table1.HorizontalAlignment = 1;
                             table1.Border = 0;
                             timeTable1.AddCell(table1);
-                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
+                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
                             table1.FixedHeight = 22F;
                             table1.HorizontalAlignment = 1;
                             table1.Border = 0;
@@ -573,9 +573,9 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     Chart chartCellDetails = BindGraph(pdfDoc, myDataset, "Chamber2");
 
                     strimagePath = Server.MapPath("~/Image/");
-                    bool exists = System.IO.Directory.Exists(Server.MapPath("Image"));
+                    bool exists = System.IO.Directory.Exists(strimagePath);
                     if (!exists)
-                        System.IO.Directory.CreateDirectory(Server.MapPath("Image"));
+                        System.IO.Directory.CreateDirectory(strimagePath);
 
                     DirectoryInfo di = new DirectoryInfo(strimagePath);
                     foreach (FileInfo file in di.GetFiles())
@@ -652,8 +652,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                     for (int i = 1; i <= paraNo; i++)
                     {
-                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty));
-                        maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty));
+                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty));
+                        maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty));
 
                         if (i % 2 != 0)
                         {
@@ -661,17 +661,17 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             table1.FixedHeight = 22F;
                             table1.Border = 0;
                             timeTable1.AddCell(table1);
-                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
+                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
                             table1.FixedHeight = 22F;
                             table1.HorizontalAlignment = 1;
                             table1.Border = 0;
                             timeTable1.AddCell(table1);
-                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
+                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
                             table1.FixedHeight = 22F;
                             table1.HorizontalAlignment = 1;
                             table1.Border = 0;
                             timeTable1.AddCell(table1);
-                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
+                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
                             table1.FixedHeight = 22F;
                             table1.HorizontalAlignment = 1;
                             table1.Border = 0;
@@ -687,9 +687,9 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     MemoryStream mem = new MemoryStream();
                     Chart chartCellDetails = BindGraph(pdfDoc, myDataset, "Chamber1");
                     strimagePath = Server.MapPath("~/Image/");
-                    bool exists = System.IO.Directory.Exists(Server.MapPath("Image"));
+                    bool exists = System.IO.Directory.Exists(strimagePath);
                     if (!exists)
-                        System.IO.Directory.CreateDirectory(Server.MapPath("Image"));
+                        System.IO.Directory.CreateDirectory(strimagePath);
 
                     DirectoryInfo di = new DirectoryInfo(strimagePath);
                     foreach (FileInfo file in di.GetFiles())
@@ -765,8 +765,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                     for (int i = 1; i <= paraNo; i++)
                     {
-                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty));
-                        maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty));
+                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty));
+                        maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty));
 
                         if (i % 2 == 0)
                         {
@@ -775,17 +775,17 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             table1.FixedHeight = 22F;
                             table1.Border = 0;
                             timeTable1.AddCell(table1);
-                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
+                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
                             table1.FixedHeight = 22F;
                             table1.HorizontalAlignment = 1;
                             table1.Border = 0;
                             timeTable1.AddCell(table1);
-                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
+                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
                             table1.FixedHeight = 22F;
                             table1.HorizontalAlignment = 1;
                             table1.Border = 0;
                             timeTable1.AddCell(table1);
-                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
+                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
                             table1.FixedHeight = 22F;
                             table1.HorizontalAlignment = 1;
                             table1.Border = 0;
@@ -877,8 +877,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                     for (int i = 1; i <= paraNo; i++)
                     {
-                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty));
-                        maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty));
+                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty));
+                        maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty));
 
                         // The same odd/even split applies to other equipment: odd sensors are
                         // temperature, even sensors are humidity. Each group is numbered from
@@ -889,17 +889,17 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             table1.FixedHeight = 22F;
                             table1.Border = 0;
                             timeTable1.AddCell(table1);
-                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
+                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
                             table1.FixedHeight = 22F;
                             table1.HorizontalAlignment = 1;
                             table1.Border = 0;
                             timeTable1.AddCell(table1);
-                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
+                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
                             table1.FixedHeight = 22F;
                             table1.HorizontalAlignment = 1;
                             table1.Border = 0;
                             timeTable1.AddCell(table1);
-                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
+                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
                             table1.FixedHeight = 22F;
                             table1.HorizontalAlignment = 1;
                             table1.Border = 0;
@@ -917,9 +917,9 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     Chart chartCellDetails = BindGraph(pdfDoc, myDataset, "Temperature");
 
                     strimagePath = Server.MapPath("~/Image/");
-                    bool exists = System.IO.Directory.Exists(Server.MapPath("Image"));
+                    bool exists = System.IO.Directory.Exists(strimagePath);
                     if (!exists)
-                        System.IO.Directory.CreateDirectory(Server.MapPath("Image"));
+                        System.IO.Directory.CreateDirectory(strimagePath);
 
                     DirectoryInfo di = new DirectoryInfo(strimagePath);
                     foreach (FileInfo file in di.GetFiles())
@@ -994,8 +994,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                     for (int i = 1; i <= paraNo; i++)
                     {
-                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty));
-                        maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty));
+                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty));
+                        maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty));
 
                         // Even-numbered sensors are the humidity channels here, matching the
                         // "Humid(%RH)" heading and the Humidity graph.
@@ -1005,17 +1005,17 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             table1.FixedHeight = 22F;
                             table1.Border = 0;
                             timeTable1.AddCell(table1);
-                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
+                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
                             table1.FixedHeight = 22F;
                             table1.HorizontalAlignment = 1;
                             table1.Border = 0;
                             timeTable1.AddCell(table1);
-                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
+                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
                             table1.FixedHeight = 22F;
                             table1.HorizontalAlignment = 1;
                             table1.Border = 0;
                             timeTable1.AddCell(table1);
-                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
+                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
                             table1.FixedHeight = 22F;
                             table1.HorizontalAlignment = 1;
                             table1.Border = 0;
@@ -1033,9 +1033,9 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     Chart chartCellDetails = BindGraph(pdfDoc, myDataset, "Humidity");
 
                     strimagePath = Server.MapPath("~/Image/");
-                    bool exists = System.IO.Directory.Exists(Server.MapPath("Image"));
+                    bool exists = System.IO.Directory.Exists(strimagePath);
                     if (!exists)
-                        System.IO.Directory.CreateDirectory(Server.MapPath("Image"));
+                        System.IO.Directory.CreateDirectory(strimagePath);
 
                     DirectoryInfo di = new DirectoryInfo(strimagePath);
                     foreach (FileInfo file in di.GetFiles())
@@ -1111,8 +1111,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                     for (int i = 1; i <= paraNo; i++)
                     {
-                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty));
-                        maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty));
+                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty));
+                        maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty));
 
                         if (i % 2 != 0)
                         {
@@ -1120,17 +1120,17 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             table1.FixedHeight = 22F;
                             table1.Border = 0;
                             timeTable1.AddCell(table1);
-                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
+                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
                             table1.FixedHeight = 22F;
                             table1.HorizontalAlignment = 1;
                             table1.Border = 0;
                             timeTable1.AddCell(table1);
-                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
+                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
                             table1.FixedHeight = 22F;
                             table1.HorizontalAlignment = 1;
                             table1.Border = 0;
                             timeTable1.AddCell(table1);
-                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
+                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
                             table1.FixedHeight = 22F;
                             table1.HorizontalAlignment = 1;
                             table1.Border = 0;
@@ -1148,9 +1148,9 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     Chart chartCellDetails = BindGraph(pdfDoc, myDataset, "Temperature");
 
                     strimagePath = Server.MapPath("~/Image/");
-                    bool exists = System.IO.Directory.Exists(Server.MapPath("Image"));
+                    bool exists = System.IO.Directory.Exists(strimagePath);
                     if (!exists)
-                        System.IO.Directory.CreateDirectory(Server.MapPath("Image"));
+                        System.IO.Directory.CreateDirectory(strimagePath);
 
                     DirectoryInfo di = new DirectoryInfo(strimagePath);
                     foreach (FileInfo file in di.GetFiles())
@@ -1224,8 +1224,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                     for (int i = 1; i <= paraNo; i++)
                     {
-                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty));
-                        maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty));
+                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty));
+                        maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty));
 
                         if (i % 2 == 0)
                         {
@@ -1233,17 +1233,17 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             table1.FixedHeight = 22F;
                             table1.Border = 0;
                             timeTable1.AddCell(table1);
-                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
+                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
                             table1.FixedHeight = 22F;
                             table1.HorizontalAlignment = 1;
                             table1.Border = 0;
                             timeTable1.AddCell(table1);
-                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
+                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
                             table1.FixedHeight = 22F;
                             table1.HorizontalAlignment = 1;
                             table1.Border = 0;
                             timeTable1.AddCell(table1);
-                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
+                            table1 = new PdfPCell(new Phrase((Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + i.ToString() + "])", string.Empty)), 1)).ToString("0.0"), testFont2));
                             table1.FixedHeight = 22F;
                             table1.HorizontalAlignment = 1;
                             table1.Border = 0;
@@ -1296,7 +1296,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
             // Closing the document finishes the PDF. Nothing can be added to it after this point.
             pdfDoc.Close();
-            Response.Write(pdfDoc);
             // The dataset is disposed only after all tables and graphs have read from it.
             myDataset.Dispose();
         }
