@@ -191,17 +191,18 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         outerBox.AddCell(cell);
                         // A missing or non-date ReviewOn, or a missing ReviewBy column, throws
                         // here. The catch then writes two blank cells instead, so the row keeps
-                        // its seven columns. If ReviewBy was already added before the failure, the
-                        // row gets an extra cell.
+                        // its seven columns. ReviewOn is read before any cell is added, so a
+                        // failure never leaves an extra cell.
                         try
                         {
+                            string reviewOn = Convert.ToDateTime(myDataset.Tables[1].Rows[l]["ReviewOn"].ToString()).ToString("dd-MM-yyyy HH:mm");
                             cell = new PdfPCell(new Phrase(myDataset.Tables[1].Rows[l]["ReviewBy"].ToString(), arialNormal));
                             cell.Border = Rectangle.BOX;
                             cell.FixedHeight = 22;
                             cell.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             outerBox.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Convert.ToDateTime(myDataset.Tables[1].Rows[l]["ReviewOn"].ToString()).ToString("dd-MM-yyyy HH:mm"), arialNormal));
+                            cell = new PdfPCell(new Phrase(reviewOn, arialNormal));
                             cell.Border = Rectangle.BOX;
                             cell.FixedHeight = 22;
                             cell.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
@@ -350,19 +351,19 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             // show one place. For example, 23.46 prints as "23.5" and 24 prints as
                             // "24.0". The column name is built from f, so SensorValue1 to
                             // SensorValueN must exist for every f up to parameterNo.
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble((Convert.ToString(myDataset.Tables[0].Compute("MIN([SensorValue" + f.ToString() + "])", string.Empty))) == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
                             cell.FixedHeight = 22;
                             cell.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
                             table.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble((Convert.ToString(myDataset.Tables[0].Compute("MAX([SensorValue" + f.ToString() + "])", string.Empty))) == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
                             cell.FixedHeight = 22;
                             cell.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
                             table.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble((Convert.ToString(myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty))) == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
                             cell.FixedHeight = 22;
                             cell.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
@@ -376,19 +377,19 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             cell1.Border = Rectangle.NO_BORDER;
                             table1.AddCell(cell1);
 
-                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
+                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + f.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
                             cell1.FixedHeight = 22;
                             cell1.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             cell1.Border = Rectangle.NO_BORDER;
                             table1.AddCell(cell1);
 
-                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
+                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + f.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
                             cell1.FixedHeight = 22;
                             cell1.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             cell1.Border = Rectangle.NO_BORDER;
                             table1.AddCell(cell1);
 
-                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
+                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
                             cell1.FixedHeight = 22;
                             cell1.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             cell1.Border = Rectangle.NO_BORDER;
@@ -409,19 +410,19 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         cell.Border = Rectangle.NO_BORDER;
                         table.AddCell(cell);
 
-                        cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + ch.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
+                        cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + ch.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + ch.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
                         cell.FixedHeight = 22;
                         cell.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                         cell.Border = Rectangle.NO_BORDER;
                         table.AddCell(cell);
 
-                        cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + ch.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
+                        cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + ch.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + ch.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
                         cell.FixedHeight = 22;
                         cell.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                         cell.Border = Rectangle.NO_BORDER;
                         table.AddCell(cell);
 
-                        cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
+                        cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
                         cell.FixedHeight = 22;
                         cell.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                         cell.Border = Rectangle.NO_BORDER;
@@ -472,19 +473,19 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             cell.Border = Rectangle.NO_BORDER;
                             table.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + f.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
                             cell.FixedHeight = 22;
                             cell.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
                             table.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + f.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
                             cell.FixedHeight = 22;
                             cell.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
                             table.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
                             cell.FixedHeight = 22;
                             cell.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
@@ -556,17 +557,17 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             cell1.FixedHeight = 22;
                             cell1.Border = Rectangle.NO_BORDER;
                             table1.AddCell(cell1);
-                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
+                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + f.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
                             cell1.FixedHeight = 22;
                             cell1.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             cell1.Border = Rectangle.NO_BORDER;
                             table1.AddCell(cell1);
-                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
+                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + f.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
                             cell1.FixedHeight = 22;
                             cell1.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             cell1.Border = Rectangle.NO_BORDER;
                             table1.AddCell(cell1);
-                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
+                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
                             cell1.FixedHeight = 22;
                             cell1.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             cell1.Border = Rectangle.NO_BORDER;
