@@ -53,9 +53,9 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 // Right-aligns the logo against the right margin, with its bottom edge 69 points
                 // below the top. That is just above the rule at 70.
                 imghead.SetAbsolutePosition(document.PageSize.Width - imghead.Width - document.RightMargin, document.PageSize.GetTop(69));
+                headerPdfCB.EndText();
                 headerPdfCB.AddImage(imghead);
 
-                headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + (bfFonts).GetWidthPoint(text, (intFontSize + 2));
 
                 // The header note is centred the same way as the company name, but measured at
@@ -101,7 +101,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts1, (intFontSize + 2));
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, (currentLine_Y_Size));
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -115,7 +114,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, (intFontSize + 2));
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, (currentLine_Y_Size));
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -127,7 +125,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts1, (intFontSize + 2));
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, (currentLine_Y_Size));
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -138,7 +135,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, (intFontSize + 2));
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, (currentLine_Y_Size));
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -164,7 +160,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts1, (intFontSize + 2));
                 headerPdfCB.SetTextMatrix(document.LeftMargin, (currentLine_Y_Size));
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = document.LeftMargin + bfFonts.GetWidthPoint(text, (intFontSize + 2));
 
@@ -175,7 +170,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, (intFontSize + 2));
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, (currentLine_Y_Size));
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, (intFontSize + 2));
 
@@ -185,7 +179,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                  headerPdfCB.SetFontAndSize(bfFonts1, (intFontSize + 2));
                  headerPdfCB.SetTextMatrix(currentLine_X_Size, (currentLine_Y_Size));
                  headerPdfCB.ShowText(text);
-                 headerPdfCB.AddImage(imghead);
                  headerPdfCB.EndText();
                  currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, (intFontSize + 2));
 
@@ -196,7 +189,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, (intFontSize + 2));
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, (currentLine_Y_Size));
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, (intFontSize + 2));
                 
@@ -212,7 +204,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts1, (intFontSize + 2));
                 headerPdfCB.SetTextMatrix(document.LeftMargin, (currentLine_Y_Size));
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = document.LeftMargin + bfFonts.GetWidthPoint(text, (intFontSize + 2));
 
@@ -222,7 +213,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, (intFontSize + 2));
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, (currentLine_Y_Size));
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, (intFontSize + 2));
 
@@ -246,7 +236,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts1, (intFontSize + 2));
                 headerPdfCB.SetTextMatrix(document.LeftMargin, (currentLine_Y_Size));
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = document.LeftMargin + bfFonts.GetWidthPoint(text, (intFontSize + 2));
 
@@ -256,7 +245,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts1, (intFontSize + 2));
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, (currentLine_Y_Size));
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, (intFontSize + 2));
 
@@ -266,7 +254,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, (intFontSize + 2));
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, (currentLine_Y_Size));
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, (intFontSize + 2));
                 // Alert limits are shown only when Version parses to an integer above 400.
@@ -282,7 +269,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts1, (intFontSize + 2));
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, (currentLine_Y_Size));
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
                     currentLine_X_Size = document.LeftMargin + 405;
                     text = ": " + TemperatureLowAlert;
@@ -290,7 +276,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts, (intFontSize + 2));
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, (currentLine_Y_Size));
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
                     
                 }
@@ -304,7 +289,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts1, (intFontSize + 2));
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, (currentLine_Y_Size));
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, (intFontSize + 2));
 
@@ -314,7 +298,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, (intFontSize + 2));
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, (currentLine_Y_Size));
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 if (Convert.ToInt32(Version) > 400)
                 {
@@ -324,7 +307,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts1, (intFontSize + 2));
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, (currentLine_Y_Size));
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
                     currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, (intFontSize + 2));
                     currentLine_X_Size = currentLine_X_Size + 10;
@@ -333,7 +315,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts, (intFontSize + 2));
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, (currentLine_Y_Size));
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
                 }
                
@@ -362,7 +343,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts1, (intFontSize + 2));
                     headerPdfCB.SetTextMatrix(document.LeftMargin, (currentLine_Y_Size));
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
                     currentLine_X_Size = document.LeftMargin + bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -372,7 +352,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts1, (intFontSize + 2));
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, (currentLine_Y_Size));
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
                     currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -382,7 +361,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts, (intFontSize + 2));
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, (currentLine_Y_Size));
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
 
                     currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
@@ -394,7 +372,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts1, (intFontSize + 2));
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, (currentLine_Y_Size));
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
                         currentLine_X_Size = document.LeftMargin + 405;
                         text = ": " + HumidityLowAlert;
@@ -402,7 +379,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts, (intFontSize + 2));
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, (currentLine_Y_Size));
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
                     }
 
@@ -414,7 +390,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts1, (intFontSize + 2));
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, (currentLine_Y_Size));
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
                     currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -433,7 +408,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts1, (intFontSize + 2));
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, (currentLine_Y_Size));
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
                         currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize+2);
                         currentLine_X_Size = currentLine_X_Size + 10;
@@ -442,7 +416,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts, (intFontSize + 2));
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, (currentLine_Y_Size));
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
                     }
                    
@@ -1333,10 +1306,10 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             else
                                 currentLine_X_Size = currentLine_X_Size + 25;
 
-                        // The second group also loops up to dtCount1, so it gets as many captions
-                        // as the first group.
+                        // The second group loops up to dtCount2, so it gets one caption per
+                        // humidity channel.
                         int k1 = 0;
-                        for (int i = 1; i <= dtCount1; i++)
+                        for (int i = 1; i <= dtCount2; i++)
                         {
                             text = "Ch-" + i.ToString();
                             headerPdfCB.BeginText();
@@ -1355,7 +1328,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                         if (k1 < dtCnt)
                         {
-                            for (int i = k + 1; i < dtCnt; i++)
+                            for (int i = k1 + 1; i < dtCnt; i++)
                             {
                                 text = string.Empty;
                                 headerPdfCB.BeginText();
