@@ -181,7 +181,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 iTextSharp.text.Document pdfDoc = new iTextSharp.text.Document(pageSize, marginLeft, marginRight, marginTop, marginBottom);
 
                 // The response is switched to PDF before anything is rendered. An exception after
-                // this point falls into the catch block below with these headers already set.
+                // this point falls into the catch block below, which clears these headers and the
+                // output.
                 Response.ContentType = "application/pdf";
                 Response.AddHeader("content-disposition", "inline;filename=ViewApprovedDataLogReport.pdf");
                 Response.Cache.SetCacheability(HttpCacheability.NoCache);
@@ -204,11 +205,16 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 // The document has to be closed before it is written to the response, so that all
                 // buffered pages are flushed.
                 pdfDoc.Close();
-                Response.Write(pdfDoc);
+                Response.Flush();
+                Response.SuppressContent = true;
+                HttpContext.Current.ApplicationInstance.CompleteRequest();
                 myDataSet.Dispose();
             }
             catch (Exception)
             {
+                Response.ClearHeaders();
+                Response.ClearContent();
+                Response.ContentType = "text/html";
                 imgProcess.Visible = false;
                 imgDataSet.Visible = true;
                 return;
@@ -353,12 +359,10 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
             Chart1.Legends.Add(new Legend("LowerLimit"));
             Chart1.Series["LowerLimit"].Legend = "LowerLimit";
             Chart1.Series["LowerLimit"].IsVisibleInLegend = true;
-            // This wrap test uses 90 and resets to 0, while the series loops use 100 and reset to
-            // 10. The x positions stepped from 10 are never 90, so this branch never fires, and
-            // the limit legends keep moving right past 100.
-            if (xLegendSize == 90)
+            // This wrap test uses 100 and resets to 10, the same as the series loops.
+            if (xLegendSize == 100)
             {
-                xLegendSize = 0;
+                xLegendSize = 10;
                 yLegendSize += 3;
             }
             Chart1.Legends["LowerLimit"].Position = new ElementPosition(xLegendSize, yLegendSize, 19, 3);
@@ -374,9 +378,9 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
             Chart1.Legends.Add(new Legend("UpperLimit"));
             Chart1.Series["UpperLimit"].Legend = "UpperLimit";
             Chart1.Series["UpperLimit"].IsVisibleInLegend = true;
-            if (xLegendSize == 90)
+            if (xLegendSize == 100)
             {
-                xLegendSize = 0;
+                xLegendSize = 10;
                 yLegendSize += 3;
             }
             Chart1.Legends["UpperLimit"].Position = new ElementPosition(xLegendSize, yLegendSize, 19, 3);
@@ -384,18 +388,18 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
             // The axis is widened 5 units past whichever is further out, the data extreme or the
             // first row's limit. For example, with lower limit 2 and data minimum 1.5, the minimum
             // becomes -3.5. The limits come from row 0 only.
-            if (minTemp.Min() < Convert.ToDouble(myDataset.Tables[0].Rows[0]["SensorLowerValue1"].ToString()))
+            if (minTemp.Take(intParameterCount).Min() < Convert.ToDouble(myDataset.Tables[0].Rows[0]["SensorLowerValue1"].ToString()))
             {
-                mainArea.AxisY.Minimum = minTemp.Min() - 5;
+                mainArea.AxisY.Minimum = minTemp.Take(intParameterCount).Min() - 5;
             }
             else
             {
                 mainArea.AxisY.Minimum = Convert.ToDouble(myDataset.Tables[0].Rows[0]["SensorLowerValue1"].ToString()) - 5;
             }
 
-            if (maxTemp.Max() > Convert.ToDouble(myDataset.Tables[0].Rows[0]["SensorUpperValue1"].ToString()))
+            if (maxTemp.Take(intParameterCount).Max() > Convert.ToDouble(myDataset.Tables[0].Rows[0]["SensorUpperValue1"].ToString()))
             {
-                mainArea.AxisY.Maximum = maxTemp.Max() + 5;
+                mainArea.AxisY.Maximum = maxTemp.Take(intParameterCount).Max() + 5;
             }
             else
             {
