@@ -107,8 +107,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 int chno = 1;
                 for (int i = 1; i <= NoOfCh; i++)
                 {
-                    minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty));
-                    maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty));
+                    minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty));
+                    maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty));
                     // In this layout every channel is listed, so chno always equals i.
                     cell = new PdfPCell(new Phrase("Ch-" + (chno).ToString(), light1));
                     cell.FixedHeight = 22f;
@@ -118,13 +118,13 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     // In this layout Min and Max are printed unrounded, using the default double
                     // format of the current culture, so 23.456 prints as "23.456". The chamber and
                     // temperature/humidity layouts round them like Avg.
-                    cell = new PdfPCell(new Phrase(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty)).ToString(), light1));
+                    cell = new PdfPCell(new Phrase(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty)).ToString(), light1));
                     cell.FixedHeight = 22f;
                     cell.HorizontalAlignment = Element.ALIGN_CENTER;
                     cell.Border = Rectangle.NO_BORDER;
                     T1.AddCell(cell);
 
-                    cell = new PdfPCell(new Phrase(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty)).ToString(), light1));
+                    cell = new PdfPCell(new Phrase(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty)).ToString(), light1));
                     cell.FixedHeight = 22f;
                     cell.HorizontalAlignment = Element.ALIGN_CENTER;
                     cell.Border = Rectangle.NO_BORDER;
@@ -134,7 +134,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     // separator: 23.456 becomes "23.5" and 20 becomes "20.0". Math.Round rounds
                     // halves to even, so 2.25 becomes "2.2", not "2.3". The decimal separator
                     // follows the current culture.
-                    cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
+                    cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
                     cell.FixedHeight = 22f;
                     cell.HorizontalAlignment = Element.ALIGN_CENTER;
                     cell.Border = Rectangle.NO_BORDER;
@@ -154,10 +154,10 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 // more than two days is deleted, whatever created it. GetFiles lists only the top
                 // level, so subfolders and their contents are left alone.
                 strimagePath = Server.MapPath("~/Image/");
-                bool folderExists = Directory.Exists(Server.MapPath("Image"));
+                bool folderExists = Directory.Exists(strimagePath);
                 if (!folderExists)
                 {
-                    System.IO.Directory.CreateDirectory(Server.MapPath("Image"));
+                    System.IO.Directory.CreateDirectory(strimagePath);
                 }
                 DirectoryInfo info = new DirectoryInfo(strimagePath);
                 foreach (var fileInfo in info.GetFiles())
@@ -252,8 +252,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         // Every channel fills minTemp and maxTemp, even those the parity test
                         // below leaves out of the table. Both arrays therefore cover all channels
                         // whichever chamber is shown.
-                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty));
-                        maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty));
+                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty));
+                        maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty));
                         // Chamber 1 takes the odd SensorValue columns. chno counts only listed
                         // rows, so labels are renumbered: with NoOfCh = 4, SensorValue1 and
                         // SensorValue3 appear as Ch-1 and Ch-2.
@@ -266,19 +266,19 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                             // In the chamber layouts Min, Max and Avg are all rounded to one
                             // decimal and shown as "0.0", so 18 prints as "18.0".
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
                             cell.FixedHeight = 22f;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
                             T1.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
                             cell.FixedHeight = 22f;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
                             T1.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
                             cell.FixedHeight = 22f;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
@@ -299,10 +299,10 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     // same file name as the temperature charts of the other layouts.
                     Chart chart1 = BindGraph(pdfDoc, myDataset, "Chamber1");
                     strimagePath = Server.MapPath("~/Image/");
-                    bool folderExists = Directory.Exists(Server.MapPath("Image"));
+                    bool folderExists = Directory.Exists(strimagePath);
                     if (!folderExists)
                     {
-                        System.IO.Directory.CreateDirectory(Server.MapPath("Image"));
+                        System.IO.Directory.CreateDirectory(strimagePath);
                     }
                     DirectoryInfo info = new DirectoryInfo(strimagePath);
                     foreach (var fileInfo in info.GetFiles())
@@ -379,8 +379,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     int chno = 1;
                     for (int i = 1; i <= NoOfCh; i++)
                     {
-                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty));
-                        maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty));
+                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty));
+                        maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty));
                         // Chamber 2 takes the even SensorValue columns, renumbered from Ch-1. With
                         // NoOfCh = 4, SensorValue2 and SensorValue4 appear as Ch-1 and Ch-2. With
                         // NoOfCh = 1 the table has only its heading row.
@@ -391,19 +391,19 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             cell.Border = Rectangle.NO_BORDER;
                             T1.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
                             cell.FixedHeight = 22f;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
                             T1.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
                             cell.FixedHeight = 22f;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
                             T1.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
                             cell.FixedHeight = 22f;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
@@ -421,10 +421,10 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     MemoryStream memStream = new MemoryStream();
                     Chart chart1 = BindGraph(pdfDoc, myDataset, "Chamber2");
                     strimagePath = Server.MapPath("~/Image/");
-                    bool folderExists = Directory.Exists(Server.MapPath("Image"));
+                    bool folderExists = Directory.Exists(strimagePath);
                     if (!folderExists)
                     {
-                        System.IO.Directory.CreateDirectory(Server.MapPath("Image"));
+                        System.IO.Directory.CreateDirectory(strimagePath);
                     }
                     DirectoryInfo info = new DirectoryInfo(strimagePath);
                     foreach (var fileInfo in info.GetFiles())
@@ -503,8 +503,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     int chno = 1;
                     for (int i = 1; i <= NoOfCh; i++)
                     {
-                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty));
-                        maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty));
+                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty));
+                        maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty));
                         if (i % 2 != 0)
                         {
                             cell = new PdfPCell(new Phrase("Ch-" + (chno).ToString(), light1));
@@ -512,19 +512,19 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             cell.Border = Rectangle.NO_BORDER;
                             T1.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
                             cell.FixedHeight = 22f;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
                             T1.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
                             cell.FixedHeight = 22f;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
                             T1.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
                             cell.FixedHeight = 22f;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
@@ -543,10 +543,10 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     MemoryStream memStream = new MemoryStream();
                     Chart chart1 = BindGraph(pdfDoc, myDataset, "Chamber1");
                     strimagePath = Server.MapPath("~/Image/");
-                    bool folderExists = Directory.Exists(Server.MapPath("Image"));
+                    bool folderExists = Directory.Exists(strimagePath);
                     if (!folderExists)
                     {
-                        System.IO.Directory.CreateDirectory(Server.MapPath("Image"));
+                        System.IO.Directory.CreateDirectory(strimagePath);
                     }
                     DirectoryInfo info = new DirectoryInfo(strimagePath);
                     foreach (var fileInfo in info.GetFiles())
@@ -626,8 +626,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                      chno = 1;
                     for (int i = 1; i <= NoOfCh; i++)
                     {
-                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty));
-                        maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty));
+                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty));
+                        maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty));
                         if (i % 2 == 0)
                         {
                             cell = new PdfPCell(new Phrase("Ch-" + (chno).ToString(), light1));
@@ -635,19 +635,19 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             cell.Border = Rectangle.NO_BORDER;
                             T1.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
                             cell.FixedHeight = 22f;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
                             T1.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
                             cell.FixedHeight = 22f;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
                             T1.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
                             cell.FixedHeight = 22f;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
@@ -740,8 +740,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     int chno = 1;
                     for (int i = 1; i <= NoOfCh; i++)
                     {
-                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty));
-                        maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty));
+                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty));
+                        maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty));
                         // Odd columns are the temperature channels; SensorValue1 and SensorValue3
                         // become Ch-1 and Ch-2.
                         if (i % 2 != 0)
@@ -751,19 +751,19 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             cell.Border = Rectangle.NO_BORDER;
                             T1.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
                             cell.FixedHeight = 22f;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
                             T1.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
                             cell.FixedHeight = 22f;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
                             T1.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
                             cell.FixedHeight = 22f;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
@@ -781,10 +781,10 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     MemoryStream memStream = new MemoryStream();
                     Chart chart1 = BindGraph(pdfDoc, myDataset, "Temperature");
                     strimagePath = Server.MapPath("~/Image/");
-                    bool folderExists = Directory.Exists(Server.MapPath("Image"));
+                    bool folderExists = Directory.Exists(strimagePath);
                     if (!folderExists)
                     {
-                        System.IO.Directory.CreateDirectory(Server.MapPath("Image"));
+                        System.IO.Directory.CreateDirectory(strimagePath);
                     }
                     DirectoryInfo info = new DirectoryInfo(strimagePath);
                     foreach (var fileInfo in info.GetFiles())
@@ -860,8 +860,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         int chno = 1;
                         for (int i = 1; i <= NoOfCh; i++)
                         {
-                            minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty));
-                            maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty));
+                            minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty));
+                            maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty));
                             // Even columns are the humidity channels, numbered from Ch-1
                             // independently of the temperature channels.
                             if (i % 2 == 0)
@@ -871,19 +871,19 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                 cell.Border = Rectangle.NO_BORDER;
                                 T1.AddCell(cell);
 
-                                cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
+                                cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
                                 cell.FixedHeight = 22f;
                                 cell.HorizontalAlignment = Element.ALIGN_CENTER;
                                 cell.Border = Rectangle.NO_BORDER;
                                 T1.AddCell(cell);
 
-                                cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
+                                cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
                                 cell.FixedHeight = 22f;
                                 cell.HorizontalAlignment = Element.ALIGN_CENTER;
                                 cell.Border = Rectangle.NO_BORDER;
                                 T1.AddCell(cell);
 
-                                cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
+                                cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
                                 cell.FixedHeight = 22f;
                                 cell.HorizontalAlignment = Element.ALIGN_CENTER;
                                 cell.Border = Rectangle.NO_BORDER;
@@ -901,10 +901,10 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         MemoryStream memStream = new MemoryStream();
                         Chart chart1 = BindGraph(pdfDoc, myDataset, "Humidity");
                         strimagePath = Server.MapPath("~/Image/");
-                        bool folderExists = Directory.Exists(Server.MapPath("Image"));
+                        bool folderExists = Directory.Exists(strimagePath);
                         if (!folderExists)
                         {
-                            System.IO.Directory.CreateDirectory(Server.MapPath("Image"));
+                            System.IO.Directory.CreateDirectory(strimagePath);
                         }
                         DirectoryInfo info = new DirectoryInfo(strimagePath);
                         foreach (var fileInfo in info.GetFiles())
@@ -988,8 +988,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     int chno = 1;
                     for (int i = 1; i <= NoOfCh; i++)
                     {
-                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty));
-                        maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty));
+                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty));
+                        maxTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty));
                         if (i % 2 != 0)
                         {
                             cell = new PdfPCell(new Phrase("Ch-" + (chno).ToString(), light1));
@@ -997,19 +997,19 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             cell.Border = Rectangle.NO_BORDER;
                             T1.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
                             cell.FixedHeight = 22f;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
                             T1.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
                             cell.FixedHeight = 22f;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
                             T1.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
                             cell.FixedHeight = 22f;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
@@ -1027,10 +1027,10 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     MemoryStream memStream = new MemoryStream();
                     Chart chart1 = BindGraph(pdfDoc, myDataset, "Temperature");
                     strimagePath = Server.MapPath("~/Image/");
-                    bool folderExists = Directory.Exists(Server.MapPath("Image"));
+                    bool folderExists = Directory.Exists(strimagePath);
                     if (!folderExists)
                     {
-                        System.IO.Directory.CreateDirectory(Server.MapPath("Image"));
+                        System.IO.Directory.CreateDirectory(strimagePath);
                     }
                     DirectoryInfo info = new DirectoryInfo(strimagePath);
                     foreach (var fileInfo in info.GetFiles())
@@ -1111,8 +1111,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     chno = 1;
                     for (int i = 1; i <= NoOfCh; i++)
                     {
-                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty));
-                        maxTemp[i - 1]= Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty));
+                        minTemp[i - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty));
+                        maxTemp[i - 1]= Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty));
                         if (i % 2 == 0)
                         {
                             cell = new PdfPCell(new Phrase("Ch-" + (chno).ToString(), light1));
@@ -1120,19 +1120,19 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             cell.Border = Rectangle.NO_BORDER;
                             T1.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
                             cell.FixedHeight = 22f;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
                             T1.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
                             cell.FixedHeight = 22f;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
                             T1.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + i + "])", string.Empty)), 1).ToString("0.0"), light1));
                             cell.FixedHeight = 22f;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
@@ -1190,7 +1190,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
             // Closing ends the document, and any later Add on it throws. All content must
             // therefore be added before this point.
             pdfDoc.Close();
-            Response.Write(pdfDoc);
             // The dataset is disposed here, so callers must not use it after this method returns.
             myDataset.Dispose();
         }
