@@ -157,17 +157,17 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             // The result is rounded to one decimal place and always shown with one
                             // digit after the point, so 23.456 prints as "23.5" and 20 prints as
                             // "20.0".
-                            mycellSummary = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + Supplycounttemp.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontBlack1));
+                            mycellSummary = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + Supplycounttemp.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + Supplycounttemp.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontBlack1));
                             mycellSummary.FixedHeight = 22;
                             mycellSummary.HorizontalAlignment = Element.ALIGN_CENTER;
                             mycellSummary.Border = 0;
                             mytableSummary.AddCell(mycellSummary);
-                            mycellSummary = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + Supplycounttemp.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontBlack1));
+                            mycellSummary = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + Supplycounttemp.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + Supplycounttemp.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontBlack1));
                             mycellSummary.FixedHeight = 22;
                             mycellSummary.HorizontalAlignment = Element.ALIGN_CENTER;
                             mycellSummary.Border = 0;
                             mytableSummary.AddCell(mycellSummary);
-                            mycellSummary = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + Supplycounttemp.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontBlack1));
+                            mycellSummary = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + Supplycounttemp.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + Supplycounttemp.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontBlack1));
                             mycellSummary.FixedHeight = 22;
                             mycellSummary.HorizontalAlignment = Element.ALIGN_CENTER;
                             mycellSummary.Border = 0;
@@ -184,17 +184,17 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             // The even column that belongs to the same physical channel is
                             // aggregated here, so its row lines up with the odd column's row in
                             // the other table.
-                            mycellSummary1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + Supplycounttemp.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontBlack1));
+                            mycellSummary1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + Supplycounttemp.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + Supplycounttemp.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontBlack1));
                             mycellSummary1.FixedHeight = 22;
                             mycellSummary1.HorizontalAlignment = Element.ALIGN_CENTER;
                             mycellSummary1.Border = 0;
                             mytableSummary1.AddCell(mycellSummary1);
-                            mycellSummary1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + Supplycounttemp.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontBlack1));
+                            mycellSummary1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + Supplycounttemp.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + Supplycounttemp.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontBlack1));
                             mycellSummary1.FixedHeight = 22;
                             mycellSummary1.HorizontalAlignment = Element.ALIGN_CENTER;
                             mycellSummary1.Border = 0;
                             mytableSummary1.AddCell(mycellSummary1);
-                            mycellSummary1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + Supplycounttemp.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontBlack1));
+                            mycellSummary1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + Supplycounttemp.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + Supplycounttemp.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontBlack1));
                             mycellSummary1.FixedHeight = 22;
                             mycellSummary1.HorizontalAlignment = Element.ALIGN_CENTER;
                             mycellSummary1.Border = 0;
@@ -214,17 +214,17 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         mycellSummary.Border = 0;
                         mytableSummary.AddCell(mycellSummary);
 
-                        mycellSummary = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + Supplycounttemp.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontBlack1));
+                        mycellSummary = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + Supplycounttemp.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + Supplycounttemp.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontBlack1));
                         mycellSummary.FixedHeight = 22;
                         mycellSummary.HorizontalAlignment = Element.ALIGN_CENTER;
                         mycellSummary.Border = 0;
                         mytableSummary.AddCell(mycellSummary);
-                        mycellSummary = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + Supplycounttemp.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontBlack1));
+                        mycellSummary = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + Supplycounttemp.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + Supplycounttemp.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontBlack1));
                         mycellSummary.FixedHeight = 22;
                         mycellSummary.HorizontalAlignment = Element.ALIGN_CENTER;
                         mycellSummary.Border = 0;
                         mytableSummary.AddCell(mycellSummary);
-                        mycellSummary = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + Supplycounttemp.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontBlack1));
+                        mycellSummary = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + Supplycounttemp.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + Supplycounttemp.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontBlack1));
                         mycellSummary.FixedHeight = 22;
                         mycellSummary.HorizontalAlignment = Element.ALIGN_CENTER;
                         mycellSummary.Border = 0;
