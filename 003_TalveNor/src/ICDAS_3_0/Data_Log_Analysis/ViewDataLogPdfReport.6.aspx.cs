@@ -48,8 +48,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 // Right-aligns the logo against the right margin. Its lower edge sits 69 points
                 // below the top, just above the rule drawn at 70.
                 imghead.SetAbsolutePosition(document.PageSize.Width - imghead.Width - document.RightMargin, document.PageSize.GetTop(69f));
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
+                headerPdfCB.AddImage(imghead);
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize + 2);
                 // Replaces the value from the line above. The header note is centred on its own
                 // measured width at intFontSize + 1, the size used to draw it.
@@ -97,7 +97,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 // Gap after the label is measured at intFontSize but drawn at intFontSize + 2. The
                 // fixed 25 points added next are what keep the colon clear of the label text.
@@ -109,7 +108,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size += (bfFonts.GetWidthPoint(text, intFontSize));
 
@@ -123,7 +121,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size += (bfFonts.GetWidthPoint(text, intFontSize));
                
@@ -135,7 +132,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size += (bfFonts.GetWidthPoint(text, intFontSize));
                 currentLine_X_Size = document.LeftMargin; 
@@ -159,7 +155,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(document.LeftMargin, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = document.LeftMargin + bfFonts.GetWidthPoint(text, intFontSize + 2);
                 currentLine_X_Size = currentLine_X_Size + 10f;
@@ -168,7 +163,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
                 currentLine_X_Size = document.LeftMargin + 240f;
@@ -177,7 +171,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
                 currentLine_X_Size = currentLine_X_Size + 25f;
@@ -186,7 +179,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
                 currentLine_X_Size = 0f;
@@ -198,7 +190,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(document.LeftMargin, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = document.LeftMargin + bfFonts.GetWidthPoint(text, intFontSize + 2);
                 currentLine_X_Size = currentLine_X_Size + 10f;
@@ -207,7 +198,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
                 // Temperature limits row. ParameterType "0" and "2" both include this row; "1"
@@ -226,7 +216,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(document.LeftMargin, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
                     currentLine_X_Size = document.LeftMargin + bfFonts.GetWidthPoint(text, intFontSize + 2);
                     // Replaces the measured label end with the fixed +240 column so Low Alarm
@@ -237,7 +226,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
                     currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
                     currentLine_X_Size = currentLine_X_Size + 10f;
@@ -247,7 +235,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
 
                     currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
@@ -265,7 +252,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
                         currentLine_X_Size = document.LeftMargin + 405f;
 
@@ -275,7 +261,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
 
                     }
@@ -290,7 +275,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
                     currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
                     currentLine_X_Size = currentLine_X_Size + 10f;
@@ -302,7 +286,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     // size of an A4 page inset by 36 points on each side.
                     headerPdfCB.Rectangle(new iTextSharp.text.Rectangle(36f, 36f, 559f, 806f));
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
                     if (Convert.ToInt32(Version) > 400)
                     {
@@ -314,7 +297,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
                         currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
                         currentLine_X_Size = currentLine_X_Size + 10f;
@@ -323,7 +305,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
                     }
                 }
@@ -350,7 +331,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(document.LeftMargin, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
                     currentLine_X_Size = document.LeftMargin + bfFonts.GetWidthPoint(text, intFontSize);
                     currentLine_X_Size = document.LeftMargin + 240f;
@@ -359,7 +339,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
                     // This row measures labels at intFontSize, not the drawn intFontSize + 2, and
                     // adds 19 points instead of 10. The extra fixed gap makes up for the narrower
@@ -371,7 +350,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
                     currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -384,7 +362,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
                         currentLine_X_Size = document.LeftMargin + 405f;
                         text = ": " + HumidityLowAlert;
@@ -392,7 +369,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
                     }
                     // With alerts shown, x is left margin + 405 here, so High Alarm lands at left
@@ -403,7 +379,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
                     currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
                     currentLine_X_Size = currentLine_X_Size + 20f;
@@ -421,7 +396,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
                         currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
                         currentLine_X_Size = currentLine_X_Size + 10f;
@@ -431,7 +405,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
                     }
                 }
@@ -1236,9 +1209,9 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         else
                             currentLine_X_Size = currentLine_X_Size + 28f;
                         int intCount1 = 0;
-                        // The second group loops over intTempCount, not intHumidityCount, so it
-                        // shows as many channel headings as the first group.
-                        for (int i = 1; i <= intTempCount; i++)
+                        // The second group loops over intHumidityCount, one heading per humidity
+                        // (DC: lower chamber) channel.
+                        for (int i = 1; i <= intHumidityCount; i++)
                         {
                             text = "Ch-" + i.ToString();
                             headerPdfCB.BeginText();
@@ -1254,10 +1227,10 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         }
                         if (intCount1 < intCount7value)
                         {
-                            // Padding here starts from intCount, the first group's count, and
+                            // Padding here starts from intCount1, this group's count, and
                             // always steps 28 points. In the wide layout, this padding is narrower
                             // than the 43 point channel spacing used just above.
-                            for (int i = intCount + 1; i <= intCount7value - 1; i++)
+                            for (int i = intCount1 + 1; i <= intCount7value - 1; i++)
                             {
                                 text = string.Empty;
                                 headerPdfCB.BeginText();
