@@ -141,11 +141,17 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 }
                 // Close finalises the document and must come before the response is written.
                 pdfDoc.Close();
-                Response.Write(pdfDoc);
+                Response.Flush();
+                Response.SuppressContent = true;
+                HttpContext.Current.ApplicationInstance.CompleteRequest();
                 dsLogData.Dispose();
             }
-            catch (Exception)
+            catch (Exception ex)
             {
+                System.Diagnostics.Trace.TraceError(ex.ToString());
+                Response.ClearHeaders();
+                Response.ClearContent();
+                Response.ContentType = "text/html";
                 imgProcess.Visible = false;
                 imgDataSet.Visible = true;
             }
@@ -395,15 +401,15 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
             // The Y axis reaches 5 units below whichever is lower: the smallest value in minTemp
             // or the first row's lower limit. For example, min 2 and limit 4 give a minimum of -3.
             // Only row 0's limit is compared.
-            if (minTemp.Min() < Convert.ToDouble(myDataset.Tables[0].Rows[0]["SensorLowerValue1"].ToString()))
-                mainChartArea.AxisY.Minimum = minTemp.Min() -5 ;
+            if (minTemp.Take(totalSensors).Min() < Convert.ToDouble(myDataset.Tables[0].Rows[0]["SensorLowerValue1"].ToString()))
+                mainChartArea.AxisY.Minimum = minTemp.Take(totalSensors).Min() -5 ;
             else
                 mainChartArea.AxisY.Minimum = Convert.ToDouble(myDataset.Tables[0].Rows[0]["SensorLowerValue1"].ToString()) - 5;
 
             // In the same way, the axis top is 5 units above the larger of maxTemp's maximum and
             // row 0's upper limit. For example, max 30 and limit 25 give 35.
-            if (maxTemp.Max() > Convert.ToDouble(myDataset.Tables[0].Rows[0]["SensorUpperValue1"].ToString()))
-                mainChartArea.AxisY.Maximum = maxTemp.Max() + 5;
+            if (maxTemp.Take(totalSensors).Max() > Convert.ToDouble(myDataset.Tables[0].Rows[0]["SensorUpperValue1"].ToString()))
+                mainChartArea.AxisY.Maximum = maxTemp.Take(totalSensors).Max() + 5;
             else
                 mainChartArea.AxisY.Maximum = Convert.ToDouble(myDataset.Tables[0].Rows[0]["SensorUpperValue1"].ToString()) + 5;
 
