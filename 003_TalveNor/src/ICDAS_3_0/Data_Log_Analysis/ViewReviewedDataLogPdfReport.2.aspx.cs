@@ -235,8 +235,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 for (int tmp = 1; tmp <= numberOfChannel; tmp++)
                 {
 
-                    minTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty));
-                    maxTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty));
+                    minTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty));
+                    maxTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty));
 
                     cellHT = new PdfPCell(new Phrase("Ch-" + ctemp, font2));
                     cellHT.FixedHeight = 22f;
@@ -245,13 +245,13 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                     // Here Min and Max are printed with the default double formatting. Only Avg is
                     // fixed to one decimal.
-                    cellHT = new PdfPCell(new Phrase(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty)).ToString(), font2));
+                    cellHT = new PdfPCell(new Phrase(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty)).ToString(), font2));
                     cellHT.FixedHeight = 22f;
                     cellHT.HorizontalAlignment = 1;
                     cellHT.Border = 0;
                     tableHeader.AddCell(cellHT);
 
-                    cellHT = new PdfPCell(new Phrase(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty)).ToString(), font2));
+                    cellHT = new PdfPCell(new Phrase(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty)).ToString(), font2));
                     cellHT.FixedHeight = 22f;
                     cellHT.HorizontalAlignment = 1;
                     cellHT.Border = 0;
@@ -260,7 +260,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     // Math.Round to one decimal uses round-half-to-even. For example, an average
                     // of exactly 21.25 prints as "21.2". "0.0" keeps a trailing zero, so 21 prints
                     // as "21.0".
-                    cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
+                    cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
                     cellHT.FixedHeight = 22f;
                     cellHT.HorizontalAlignment = 1;
                     cellHT.Border = 0;
@@ -282,11 +282,11 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 strimagePath = Server.MapPath("~/Image/");
                 // The folder is created when missing so that SaveImage below has somewhere to
                 // write.
-                bool exists = System.IO.Directory.Exists(Server.MapPath("Image"));
+                bool exists = System.IO.Directory.Exists(strimagePath);
 
                 if (!exists)
                 {
-                    System.IO.Directory.CreateDirectory(Server.MapPath("Image"));
+                    System.IO.Directory.CreateDirectory(strimagePath);
                 }
 
                 var webDir = new System.IO.DirectoryInfo(strimagePath);
@@ -394,8 +394,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     {
                         // minTemp and maxTemp are filled for every channel, not only the ones
                         // printed, so the arrays are complete whichever chamber is shown.
-                        minTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty));
-                        maxTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty));
+                        minTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty));
+                        maxTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty));
 
                         // Only odd channels are printed in this table.
                         if ((tmp % 2) != 0)
@@ -408,19 +408,19 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                             // Unlike the temperature-only layout, chamber Min and Max are also
                             // rounded and fixed to one decimal.
-                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
+                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
                             cellHT.FixedHeight = 22f;
                             cellHT.HorizontalAlignment = 1;
                             cellHT.Border = 0;
                             tableHeader.AddCell(cellHT);
 
-                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
+                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
                             cellHT.FixedHeight = 22f;
                             cellHT.HorizontalAlignment = 1;
                             cellHT.Border = 0;
                             tableHeader.AddCell(cellHT);
 
-                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
+                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
                             cellHT.FixedHeight = 22f;
                             cellHT.HorizontalAlignment = 1;
                             cellHT.Border = 0;
@@ -441,11 +441,11 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     System.Web.UI.DataVisualization.Charting.Chart chtReport = BindGraph(pdfDoc, myDataset, "Chamber1");
 
                     strimagePath = Server.MapPath("~/Image/");
-                    bool exists = System.IO.Directory.Exists(Server.MapPath("Image"));
+                    bool exists = System.IO.Directory.Exists(strimagePath);
 
                     if (!exists)
                     {
-                        System.IO.Directory.CreateDirectory(Server.MapPath("Image"));
+                        System.IO.Directory.CreateDirectory(strimagePath);
                     }
 
                     var webDir = new System.IO.DirectoryInfo(strimagePath);
@@ -530,8 +530,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                     for (int tmp = 1; tmp <= numberOfChannel; tmp++)
                     {
-                        minTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty));
-                        maxTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty));
+                        minTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty));
+                        maxTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty));
 
                         // Only even channels are printed in this table.
                         if ((tmp % 2) == 0)
@@ -542,19 +542,19 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             cellHT.Border = 0;
                             tableHeader.AddCell(cellHT);
 
-                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
+                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
                             cellHT.FixedHeight = 22f;
                             cellHT.HorizontalAlignment = 1;
                             cellHT.Border = 0;
                             tableHeader.AddCell(cellHT);
 
-                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
+                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
                             cellHT.FixedHeight = 22f;
                             cellHT.HorizontalAlignment = 1;
                             cellHT.Border = 0;
                             tableHeader.AddCell(cellHT);
 
-                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
+                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
                             cellHT.FixedHeight = 22f;
                             cellHT.HorizontalAlignment = 1;
                             cellHT.Border = 0;
@@ -574,11 +574,11 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     System.Web.UI.DataVisualization.Charting.Chart chtReport = BindGraph(pdfDoc, myDataset, "Chamber2");
 
                     strimagePath = Server.MapPath("~/Image/");
-                    bool exists = System.IO.Directory.Exists(Server.MapPath("Image"));
+                    bool exists = System.IO.Directory.Exists(strimagePath);
 
                     if (!exists)
                     {
-                        System.IO.Directory.CreateDirectory(Server.MapPath("Image"));
+                        System.IO.Directory.CreateDirectory(strimagePath);
                     }
 
                     var webDir = new System.IO.DirectoryInfo(strimagePath);
@@ -664,8 +664,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                     for (int tmp = 1; tmp <= numberOfChannel; tmp++)
                     {
-                        minTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty));
-                        maxTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty));
+                        minTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty));
+                        maxTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty));
 
                         if ((tmp % 2) != 0)
                         {
@@ -675,19 +675,19 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             cellHT.Border = 0;
                             tableHeader.AddCell(cellHT);
 
-                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
+                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
                             cellHT.FixedHeight = 22f;
                             cellHT.Border = 0;
                             cellHT.HorizontalAlignment = 1;
                             tableHeader.AddCell(cellHT);
 
-                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
+                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
                             cellHT.FixedHeight = 22f;
                             cellHT.Border = 0;
                             cellHT.HorizontalAlignment = 1;
                             tableHeader.AddCell(cellHT);
 
-                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
+                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
                             cellHT.FixedHeight = 22f;
                             cellHT.Border = 0;
                             cellHT.HorizontalAlignment = 1;
@@ -706,11 +706,11 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     System.Web.UI.DataVisualization.Charting.Chart chtReport = BindGraph(pdfDoc, myDataset, "Chamber1");
 
                     strimagePath = Server.MapPath("~/Image/");
-                    bool exists = System.IO.Directory.Exists(Server.MapPath("Image"));
+                    bool exists = System.IO.Directory.Exists(strimagePath);
 
                     if (!exists)
                     {
-                        System.IO.Directory.CreateDirectory(Server.MapPath("Image"));
+                        System.IO.Directory.CreateDirectory(strimagePath);
                     }
 
                     var webDir = new System.IO.DirectoryInfo(strimagePath);
@@ -791,8 +791,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                     for (int tmp = 1; tmp <= numberOfChannel; tmp++)
                     {
-                        minTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty));
-                        maxTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty));
+                        minTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty));
+                        maxTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty));
 
                         if ((tmp % 2) == 0)
                         {
@@ -801,19 +801,19 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             cellHT.Border = 0;
                             tableHeader.AddCell(cellHT);
 
-                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
+                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
                             cellHT.FixedHeight = 22f;
                             cellHT.HorizontalAlignment = 1;
                             cellHT.Border = 0;
                             tableHeader.AddCell(cellHT);
 
-                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
+                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
                             cellHT.FixedHeight = 22f;
                             cellHT.HorizontalAlignment = 1;
                             cellHT.Border = 0;
                             tableHeader.AddCell(cellHT);
 
-                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
+                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
                             cellHT.FixedHeight = 22f;
                             cellHT.HorizontalAlignment = 1;
                             cellHT.Border = 0;
@@ -911,8 +911,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     for (int tmp = 1; tmp <= numberOfChannel; tmp++)
                     {
 
-                        minTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty));
-                        maxTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty));
+                        minTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty));
+                        maxTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty));
 
                         // Only odd channels are printed here. They are renumbered from Ch-1 the
                         // same way as the chambers.
@@ -924,19 +924,19 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             cellHT.Border = 0;
                             tableHeader.AddCell(cellHT);
 
-                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
+                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
                             cellHT.FixedHeight = 22f;
                             cellHT.HorizontalAlignment = 1;
                             cellHT.Border = 0;
                             tableHeader.AddCell(cellHT);
 
-                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
+                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
                             cellHT.FixedHeight = 22f;
                             cellHT.HorizontalAlignment = 1;
                             cellHT.Border = 0;
                             tableHeader.AddCell(cellHT);
 
-                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
+                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
                             cellHT.FixedHeight = 22f;
                             cellHT.HorizontalAlignment = 1;
                             cellHT.Border = 0;
@@ -957,11 +957,11 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     System.Web.UI.DataVisualization.Charting.Chart chtReport = BindGraph(pdfDoc, myDataset, "Temperature");
                     strimagePath = Server.MapPath("~/Image/");
 
-                    bool exists = System.IO.Directory.Exists(Server.MapPath("Image"));
+                    bool exists = System.IO.Directory.Exists(strimagePath);
 
                     if (!exists)
                     {
-                        System.IO.Directory.CreateDirectory(Server.MapPath("Image"));
+                        System.IO.Directory.CreateDirectory(strimagePath);
                     }
 
                     var webDir = new System.IO.DirectoryInfo(strimagePath);
@@ -1044,8 +1044,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                     for (int tmp = 1; tmp <= numberOfChannel; tmp++)
                     {
-                        minTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty));
-                        maxTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty));
+                        minTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty));
+                        maxTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty));
 
                         // Only even channels are printed here. For example, channels 2 and 4 show
                         // as Ch-1 and Ch-2 under Humid(%RH).
@@ -1056,19 +1056,19 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             cellHT.Border = 0;
                             tableHeader.AddCell(cellHT);
 
-                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
+                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
                             cellHT.FixedHeight = 22f;
                             cellHT.HorizontalAlignment = 1;
                             cellHT.Border = 0;
                             tableHeader.AddCell(cellHT);
 
-                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
+                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
                             cellHT.FixedHeight = 22f;
                             cellHT.HorizontalAlignment = 1;
                             cellHT.Border = 0;
                             tableHeader.AddCell(cellHT);
 
-                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
+                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
                             cellHT.FixedHeight = 22f;
                             cellHT.HorizontalAlignment = 1;
                             cellHT.Border = 0;
@@ -1088,11 +1088,11 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     System.Web.UI.DataVisualization.Charting.Chart chtReport = BindGraph(pdfDoc, myDataset, "Humidity");
 
                     strimagePath = Server.MapPath("~/Image/");
-                    bool exists = System.IO.Directory.Exists(Server.MapPath("Image"));
+                    bool exists = System.IO.Directory.Exists(strimagePath);
 
                     if (!exists)
                     {
-                        System.IO.Directory.CreateDirectory(Server.MapPath("Image"));
+                        System.IO.Directory.CreateDirectory(strimagePath);
                     }
 
                     var webDir = new System.IO.DirectoryInfo(strimagePath);
@@ -1184,8 +1184,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                     for (int tmp = 1; tmp <= numberOfChannel; tmp++)
                     {
-                        minTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty));
-                        maxTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty));
+                        minTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty));
+                        maxTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty));
 
                         if ((tmp % 2) != 0)
                         {
@@ -1194,19 +1194,19 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             cellHT.Border = 0;
                             tableHeader.AddCell(cellHT);
 
-                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
+                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
                             cellHT.FixedHeight = 22f;
                             cellHT.Border = 0;
                             cellHT.HorizontalAlignment = 1;
                             tableHeader.AddCell(cellHT);
 
-                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
+                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
                             cellHT.FixedHeight = 22f;
                             cellHT.Border = 0;
                             cellHT.HorizontalAlignment = 1;
                             tableHeader.AddCell(cellHT);
 
-                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
+                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
                             cellHT.FixedHeight = 22f;
                             cellHT.Border = 0;
                             cellHT.HorizontalAlignment = 1;
@@ -1225,11 +1225,11 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     System.Web.UI.DataVisualization.Charting.Chart chtReport = BindGraph(pdfDoc, myDataset, "Temperature");
                     strimagePath = Server.MapPath("~/Image/");
 
-                    bool exists = System.IO.Directory.Exists(Server.MapPath("Image"));
+                    bool exists = System.IO.Directory.Exists(strimagePath);
 
                     if (!exists)
                     {
-                        System.IO.Directory.CreateDirectory(Server.MapPath("Image"));
+                        System.IO.Directory.CreateDirectory(strimagePath);
                     }
 
                     var webDir = new System.IO.DirectoryInfo(strimagePath);
@@ -1312,8 +1312,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                     for (int tmp = 1; tmp <= numberOfChannel; tmp++)
                     {
-                        minTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty));
-                        maxTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty));
+                        minTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty));
+                        maxTemp[tmp - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty));
 
                         if ((tmp % 2) == 0)
                         {
@@ -1322,19 +1322,19 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             cellHT.Border = 0;
                             tableHeader.AddCell(cellHT);
 
-                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
+                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
                             cellHT.FixedHeight = 22f;
                             cellHT.HorizontalAlignment = 1;
                             cellHT.Border = 0;
                             tableHeader.AddCell(cellHT);
 
-                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
+                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
                             cellHT.FixedHeight = 22f;
                             cellHT.HorizontalAlignment = 1;
                             cellHT.Border = 0;
                             tableHeader.AddCell(cellHT);
 
-                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
+                            cellHT = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + tmp + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + tmp + "])", string.Empty)), 1).ToString("0.0"), font2));
                             cellHT.FixedHeight = 22f;
                             cellHT.HorizontalAlignment = 1;
                             cellHT.Border = 0;
@@ -1389,7 +1389,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
             }
             // Close finishes the PDF. Nothing can be added to the document after this line.
             pdfDoc.Close();
-            Response.Write(pdfDoc);
             // The dataset is disposed here, so the caller must not use it after this method
             // returns.
             myDataset.Dispose();
