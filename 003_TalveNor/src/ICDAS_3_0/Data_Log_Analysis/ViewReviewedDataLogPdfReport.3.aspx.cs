@@ -14,6 +14,11 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 {
     public partial class ViewReviewedDataLogPdfReport : System.Web.UI.Page
     {
+        private static double ToDoubleOrZero(object value)
+        {
+            return value == null || value == DBNull.Value ? 0 : Convert.ToDouble(value);
+        }
+
         private void CreateSummaryPage(Document pdfDoc, DataSet myDataset)
         {
             Font font_12Bold = new Font(bfFonts, 12, Font.UNDERLINE, Color.BLACK);
@@ -254,17 +259,17 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             // single decimal, so 23.46 shows as "23.5" and 23 shows as "23.0". The
                             // aggregate reads the whole first table of the dataset, with no row
                             // filter.
-                            Sen_cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" +
+                            Sen_cell = new PdfPCell(new Phrase(Math.Round(ToDoubleOrZero(myDataset.Tables[0].Compute("MIN([SensorValue" +
                                 i.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontNor_12Normal));
                             Sen_cell.FixedHeight = 22f; Sen_cell.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             Sen_cell.Border = PdfPCell.NO_BORDER; Sen_table.AddCell(Sen_cell); 
 
-                            Sen_cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" +
+                            Sen_cell = new PdfPCell(new Phrase(Math.Round(ToDoubleOrZero(myDataset.Tables[0].Compute("MAX([SensorValue" +
                                 i.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontNor_12Normal));
                             Sen_cell.FixedHeight = 22f; Sen_cell.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             Sen_cell.Border = PdfPCell.NO_BORDER; Sen_table.AddCell(Sen_cell); 
 
-                            Sen_cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" +
+                            Sen_cell = new PdfPCell(new Phrase(Math.Round(ToDoubleOrZero(myDataset.Tables[0].Compute("AVG([SensorValue" +
                               i.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontNor_12Normal));
                             Sen_cell.FixedHeight = 22f;Sen_cell.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             Sen_cell.Border = PdfPCell.NO_BORDER; Sen_table.AddCell(Sen_cell);
@@ -276,17 +281,17 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             Sen_cell1 = new PdfPCell(new Phrase("Ch-" + ch2.ToString(), fontNor_12Normal));
                             Sen_cell1.FixedHeight = 22f; Sen_cell1.Border = PdfPCell.NO_BORDER; Sen_table1.AddCell(Sen_cell1);
 
-                            Sen_cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" +
+                            Sen_cell1 = new PdfPCell(new Phrase(Math.Round(ToDoubleOrZero(myDataset.Tables[0].Compute("MIN([SensorValue" +
                                i.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontNor_12Normal));
                             Sen_cell1.FixedHeight = 22f; Sen_cell1.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             Sen_cell1.Border = PdfPCell.NO_BORDER; Sen_table1.AddCell(Sen_cell1); 
 
-                            Sen_cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" +
+                            Sen_cell1 = new PdfPCell(new Phrase(Math.Round(ToDoubleOrZero(myDataset.Tables[0].Compute("MAX([SensorValue" +
                                 i.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontNor_12Normal));
                             Sen_cell1.FixedHeight = 22f; Sen_cell1.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             Sen_cell1.Border = PdfPCell.NO_BORDER; Sen_table1.AddCell(Sen_cell1); 
 
-                            Sen_cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" +
+                            Sen_cell1 = new PdfPCell(new Phrase(Math.Round(ToDoubleOrZero(myDataset.Tables[0].Compute("AVG([SensorValue" +
                               i.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontNor_12Normal));
                             Sen_cell1.FixedHeight = 22f; Sen_cell1.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             Sen_cell1.Border = PdfPCell.NO_BORDER; Sen_table1.AddCell(Sen_cell1);
@@ -304,19 +309,19 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         Sen_cell = new PdfPCell(new Phrase("Ch-" + ch1.ToString(), fontNor_12Normal));
                         Sen_cell.FixedHeight = 22f; Sen_cell.Border = PdfPCell.NO_BORDER; Sen_table.AddCell(Sen_cell);
 
-                        Sen_cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" +
+                        Sen_cell = new PdfPCell(new Phrase(Math.Round(ToDoubleOrZero(myDataset.Tables[0].Compute("MIN([SensorValue" +
                                 ch1.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontNor_12Normal));
                         Sen_cell.FixedHeight = 22f; Sen_cell.HorizontalAlignment = PdfPCell.ALIGN_CENTER; 
                         Sen_cell.Border = PdfPCell.NO_BORDER; Sen_table.AddCell(Sen_cell); 
 
-                        Sen_cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" +
+                        Sen_cell = new PdfPCell(new Phrase(Math.Round(ToDoubleOrZero(myDataset.Tables[0].Compute("MAX([SensorValue" +
                                 ch1.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontNor_12Normal));
                         Sen_cell.FixedHeight = 22f; Sen_cell.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                         Sen_cell.Border = PdfPCell.NO_BORDER; Sen_table.AddCell(Sen_cell); 
 
                         // i and ch1 start at 1 and advance together in this loop, so the average
                         // reads the same SensorValue column as the minimum and maximum above.
-                        Sen_cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" +
+                        Sen_cell = new PdfPCell(new Phrase(Math.Round(ToDoubleOrZero(myDataset.Tables[0].Compute("AVG([SensorValue" +
                               i.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontNor_12Normal));
                         Sen_cell.FixedHeight = 22f; Sen_cell.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                         Sen_cell.Border = PdfPCell.NO_BORDER; Sen_table.AddCell(Sen_cell);
@@ -363,17 +368,17 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             Sen_cell = new PdfPCell(new Phrase("Ch-" + ch1.ToString(), fontNor_12Normal));
                             Sen_cell.FixedHeight = 22f; Sen_cell.Border = PdfPCell.NO_BORDER; Sen_table.AddCell(Sen_cell);
 
-                            Sen_cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" +
+                            Sen_cell = new PdfPCell(new Phrase(Math.Round(ToDoubleOrZero(myDataset.Tables[0].Compute("MIN([SensorValue" +
                                 i.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontNor_12Normal));
                             Sen_cell.FixedHeight = 22f; Sen_cell.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             Sen_cell.Border = PdfPCell.NO_BORDER; Sen_table.AddCell(Sen_cell); 
 
-                            Sen_cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" +
+                            Sen_cell = new PdfPCell(new Phrase(Math.Round(ToDoubleOrZero(myDataset.Tables[0].Compute("MAX([SensorValue" +
                                 i.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontNor_12Normal));
                             Sen_cell.FixedHeight = 22f; Sen_cell.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             Sen_cell.Border = PdfPCell.NO_BORDER; Sen_table.AddCell(Sen_cell); 
 
-                            Sen_cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" +
+                            Sen_cell = new PdfPCell(new Phrase(Math.Round(ToDoubleOrZero(myDataset.Tables[0].Compute("AVG([SensorValue" +
                               i.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontNor_12Normal));
                             Sen_cell.FixedHeight = 22f; Sen_cell.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             Sen_cell.Border = PdfPCell.NO_BORDER; Sen_table.AddCell(Sen_cell);
@@ -437,17 +442,17 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             Sen_cell1 = new PdfPCell(new Phrase("Ch-" + ch2.ToString(), fontNor_12Normal));
                             Sen_cell1.FixedHeight = 22f; Sen_cell1.Border = PdfPCell.NO_BORDER; Sen_table1.AddCell(Sen_cell1);
 
-                            Sen_cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" +
+                            Sen_cell1 = new PdfPCell(new Phrase(Math.Round(ToDoubleOrZero(myDataset.Tables[0].Compute("MIN([SensorValue" +
                                 i.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontNor_12Normal));
                             Sen_cell1.FixedHeight = 22f; Sen_cell1.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             Sen_cell1.Border = PdfPCell.NO_BORDER; Sen_table1.AddCell(Sen_cell1); 
 
-                            Sen_cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" +
+                            Sen_cell1 = new PdfPCell(new Phrase(Math.Round(ToDoubleOrZero(myDataset.Tables[0].Compute("MAX([SensorValue" +
                                 i.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontNor_12Normal));
                             Sen_cell1.FixedHeight = 22f; Sen_cell1.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             Sen_cell1.Border = PdfPCell.NO_BORDER; Sen_table1.AddCell(Sen_cell1); 
 
-                            Sen_cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" +
+                            Sen_cell1 = new PdfPCell(new Phrase(Math.Round(ToDoubleOrZero(myDataset.Tables[0].Compute("AVG([SensorValue" +
                               i.ToString() + "])", string.Empty)), 1).ToString("0.0"), fontNor_12Normal));
                             Sen_cell1.FixedHeight = 22f; Sen_cell1.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             Sen_cell1.Border = PdfPCell.NO_BORDER; Sen_table1.AddCell(Sen_cell1);
