@@ -174,11 +174,15 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 // The document must be closed before the response ends, so that the PDF is
                 // complete.
                 pdfDoc.Close();
-                Response.Write(pdfDoc);
                 myDataset.Dispose();
+                Response.Flush();
+                Response.SuppressContent = true;
+                HttpContext.Current.ApplicationInstance.CompleteRequest();
             }
             catch (Exception)
             {
+                Response.ClearHeaders();
+                Response.ClearContent();
                 imgProcess.Visible = false;
                 imgDataSet.Visible = true;
             }
@@ -347,9 +351,9 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
             CreatedChart.Series["LowerLimit"].IsVisibleInLegend = true;
 
             // Set legend in chart footer
-            if (Left == 90)
+            if (Left == 100)
             {
-                Left = 0;
+                Left = 10;
                 Top = Top + 3.0f;
             }
 
@@ -369,9 +373,9 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
             CreatedChart.Series["UpperLimit"].IsVisibleInLegend = true;
 
             // Set legend in chart footer
-            if (Left == 90)
+            if (Left == 100)
             {
-                Left = 0;
+                Left = 10;
                 Top = Top + 3.0f;
             }
 
@@ -379,18 +383,18 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
             Left = Left + 18.0f;
             
             // Set Minimum and Maximum Limit
-            if (minTemp.Min() < Convert.ToDouble(myDataset.Tables[0].Rows[0]["SensorLowerValue1"].ToString()))
+            if (minTemp.Take(intTotalParameterNo).Min() < Convert.ToDouble(myDataset.Tables[0].Rows[0]["SensorLowerValue1"].ToString()))
             {
-                ChartArea1.AxisY.Minimum = minTemp.Min() - 5;
+                ChartArea1.AxisY.Minimum = minTemp.Take(intTotalParameterNo).Min() - 5;
             }
             else
             {
                 ChartArea1.AxisY.Minimum = Convert.ToDouble(myDataset.Tables[0].Rows[0]["SensorLowerValue1"].ToString()) - 5;
             }
 
-            if (maxTemp.Max() > Convert.ToDouble(myDataset.Tables[0].Rows[0]["SensorUpperValue1"].ToString()))
+            if (maxTemp.Take(intTotalParameterNo).Max() > Convert.ToDouble(myDataset.Tables[0].Rows[0]["SensorUpperValue1"].ToString()))
             {
-                ChartArea1.AxisY.Maximum = maxTemp.Max() + 5;
+                ChartArea1.AxisY.Maximum = maxTemp.Take(intTotalParameterNo).Max() + 5;
             }
             else
             {
@@ -398,9 +402,9 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
             }
 
             CreatedChart.ChartAreas.Add(ChartArea1);
-            // In .NET format strings, "MM" in the time part means month, not minutes, so the time
-            // shown is the hour followed by the month number.
-            CreatedChart.ChartAreas["MainArea"].AxisX.LabelStyle.Format = "dd-MM-yyyy HH:MM";
+            // In .NET format strings, "MM" means month and "mm" means minutes, so the time part
+            // uses "mm".
+            CreatedChart.ChartAreas["MainArea"].AxisX.LabelStyle.Format = "dd-MM-yyyy HH:mm";
             CreatedChart.ChartAreas["MainArea"].AxisX.MajorGrid.LineWidth = 0;
             CreatedChart.ChartAreas["MainArea"].AxisY.MajorGrid.LineWidth = 1;
             CreatedChart.ChartAreas["MainArea"].AxisX.LabelStyle.Angle = -30;
