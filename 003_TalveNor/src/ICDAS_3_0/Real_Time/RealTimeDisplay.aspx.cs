@@ -121,9 +121,10 @@ namespace TalveNor.ICDAS_3_0.Real_Time
                 DataSet dbDataSet = new DataSet();
                 dbDataSet = objDataLayer.GetDataSet("Get_IOStatus_RealTime", prmSqlParameter.ToArray(), "");
 
-                // The colour list is cleared so each selection starts fresh. A comma is added only
-                // between entries, never at the front.
+                // The colour and type lists are cleared so each selection starts fresh. A comma is
+                // added only between entries, never at the front.
                 hdnParameterColorCode.Value = string.Empty;
+                hdnParameterType.Value = string.Empty;
                 for (int il = 0; il < dbDataSet.Tables[1].Rows.Count; il++)
                 {
 
