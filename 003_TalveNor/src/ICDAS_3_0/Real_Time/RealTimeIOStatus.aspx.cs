@@ -197,7 +197,7 @@ namespace TalveNor.ICDAS_3_0.Real_Time
 
         /// <summary>
         /// Sets the default row layout for the selected equipment. BindRealTimeValues runs
-        /// afterwards and hides the thaw, humidity, shaker and photo-stability rows again,
+        /// afterwards and hides the thaw and humidity rows again,
         /// re-showing only those it finds a reason for, so the layout that ends up on the page is
         /// the one left by that method.
         /// </summary>
@@ -216,11 +216,12 @@ namespace TalveNor.ICDAS_3_0.Real_Time
                 List<SqlParameter> objparam = new List<SqlParameter>();
                 DataSet myDataset = (DataSet)ViewState["IOStatus_RealTime"];
                 // These are substring tests checked in order, so a group code holding several
-                // markers takes the first branch that matches. "PSH" contains "SH", so it takes
-                // the SH branch and never reaches the PS branch.
-                if (hdnEquipTypeGroup.Value.ToString().Contains("SH"))
+                // markers takes the first branch that matches. The shaker test looks for "SHC", so
+                // "PSH" reaches the PS branch.
+                if (hdnEquipTypeGroup.Value.ToString().Contains("SHC"))
                 {
                     trHumidity.Visible = false;
+                    trSCH.Visible = true;
                 }
                 else if (hdnEquipTypeGroup.Value.ToString().Contains("TC"))
                 {
@@ -270,8 +271,6 @@ namespace TalveNor.ICDAS_3_0.Real_Time
         {
             tblRealTime.Visible = true;
 
-            trPhotoStability.Visible = false;
-            trSCH.Visible = false;
             trThaw.Visible = false;
             trHumidity.Visible = false;
 
