@@ -422,7 +422,6 @@ namespace TalveNor.ICDAS_3_0.Real_Time
                 }
                 catch (Exception ex)
                 {
-                    dt.WriteXml(Server.MapPath("~/XMLData/EquipmentWrite.xml"));
                 }
 
                 BindEquipmentWriteGridUsingXML();
@@ -538,9 +537,10 @@ namespace TalveNor.ICDAS_3_0.Real_Time
                 {
                     for (int i = 0; i < dsWriteEventsResult.Tables[0].Rows.Count; i++)
                     {
-                        // The value is formatted as dd/MM/yyyy and parsed again with the current
-                        // culture, so the day and month can swap under a month-first culture.
-                        DateTime logdatetime1 = Convert.ToDateTime(Convert.ToDateTime(dsWriteEventsResult.Tables[0].Rows[i]["LogDateTime"].ToString()).ToString("dd/MM/yyyy HH:mm:ss"));
+                        // The site writes dd-MM-yyyy HH:mm:ss, the server service yyyy-MM-dd HH:mm:ss.
+                        DateTime logdatetime1;
+                        if (!DateTime.TryParseExact(dsWriteEventsResult.Tables[0].Rows[i]["LogDateTime"].ToString(), new[] { "dd-MM-yyyy HH:mm:ss", "yyyy-MM-dd HH:mm:ss" }, System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, out logdatetime1))
+                            continue;
                         // Entries are dropped once they are more than a day older than midnight
                         // today. With Today at 00:00 on day 10, an entry from day 8 at 23:00 is
                         // 1.04 days old and is removed, while one from day 9 at 00:00 is kept.
