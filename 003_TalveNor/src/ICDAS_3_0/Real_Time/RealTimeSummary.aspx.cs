@@ -243,14 +243,13 @@ namespace TalveNor.ICDAS_3_0.Real_Time
                         {
 
                             // Limits are checked only when at least one of them is set. If only
-                            // one is set, converting the empty one throws, and the outer catch
-                            // drops the card's remaining markup. For example, a value of 42.5 with
-                            // limits 20 and 40 is shown in red.
+                            // one is set, only that limit is compared. For example, a value of
+                            // 42.5 with limits 20 and 40 is shown in red.
                             if (ds.Tables[0].Rows[rowCount]["TempratureUpperLimit"].ToString() != string.Empty || ds.Tables[0].Rows[rowCount]["TempratureLowerLimit"].ToString() != string.Empty)
                             {
                                 if (rowsETemp.Length != 0)
                                 {
-                                    if (Convert.ToDouble(rowsETemp[0]["ParameterLastValue"].ToString()) > Convert.ToDouble(ds.Tables[0].Rows[rowCount]["TempratureUpperLimit"].ToString()) || Common.ConvertToDouble(rowsETemp[0]["ParameterLastValue"].ToString()) < Common.ConvertToDouble(ds.Tables[0].Rows[rowCount]["TempratureLowerLimit"].ToString()))
+                                    if ((ds.Tables[0].Rows[rowCount]["TempratureUpperLimit"].ToString() != string.Empty && Convert.ToDouble(rowsETemp[0]["ParameterLastValue"].ToString()) > Convert.ToDouble(ds.Tables[0].Rows[rowCount]["TempratureUpperLimit"].ToString())) || (ds.Tables[0].Rows[rowCount]["TempratureLowerLimit"].ToString() != string.Empty && Common.ConvertToDouble(rowsETemp[0]["ParameterLastValue"].ToString()) < Common.ConvertToDouble(ds.Tables[0].Rows[rowCount]["TempratureLowerLimit"].ToString())))
                                         stringHTMLDesign += "<div class=\"col-lg-3 col-xs-3 \"><p  style=\"background-color:#e63333;color:white;text-align:center\">" + HttpUtility.HtmlEncode(rowsETemp[0]["ParameterLastValue"].ToString()) + "</p></div></div>";
                                     else
                                         stringHTMLDesign += "<div class=\"col-lg-3 col-xs-3 \" ><p style=\"text-align:center\">" + HttpUtility.HtmlEncode(rowsETemp[0]["ParameterLastValue"].ToString()) + "</p></div></div>";
@@ -264,9 +263,8 @@ namespace TalveNor.ICDAS_3_0.Real_Time
                             }
                             else
                             {
-                                // With no limits set and no matching reading, indexing [0] throws
-                                // here.
-                                stringHTMLDesign += "<div class=\"col-lg-3 col-xs-3 \" ><p style=\"text-align:center\">" + HttpUtility.HtmlEncode(rowsETemp[0]["ParameterLastValue"].ToString()) + "</p></div></div>";
+                                // With no limits set and no matching reading, 0.0 is shown.
+                                stringHTMLDesign += "<div class=\"col-lg-3 col-xs-3 \" ><p style=\"text-align:center\">" + (rowsETemp.Length != 0 ? HttpUtility.HtmlEncode(rowsETemp[0]["ParameterLastValue"].ToString()) : "0.0") + "</p></div></div>";
                             }
                         }
                         else
@@ -292,14 +290,12 @@ namespace TalveNor.ICDAS_3_0.Real_Time
                                 stringHTMLDesign += "<div class=\"row\" style=\"border-top: 1px solid #95d6b7;padding-top: 10px;\">";
                                 stringHTMLDesign += "<p class=\"col-lg-6 col-xs-6\">" + HttpUtility.HtmlEncode(ds.Tables[0].Rows[rowCount]["ParameterName2"].ToString()) + "</p>";
                                 stringHTMLDesign += "<p class=\"col-lg-3 col-xs-3\">" + HttpUtility.HtmlEncode(ds.Tables[0].Rows[rowCount]["HumiditySetValue"].ToString()) + "</p>";
-                                if (rowsEhumidity != null)
+                                if (rowsEhumidity != null && rowsEhumidity.Length != 0)
                                 {
-                                    // Unlike the first parameter, there is no empty-array check
-                                    // here. A missing reading throws, and the catch below replaces
-                                    // the row with a blank one.
+                                    // A missing reading shows Fetching, as a missing file does.
                                     if (ds.Tables[0].Rows[rowCount]["HumidityUpperLimit"].ToString() != string.Empty || ds.Tables[0].Rows[rowCount]["HumidityLowerLimit"].ToString() != string.Empty)
                                     {
-                                        if (Convert.ToDouble(rowsEhumidity[0]["ParameterLastValue"].ToString()) > Convert.ToDouble(ds.Tables[0].Rows[rowCount]["HumidityUpperLimit"].ToString()) || Convert.ToDouble(rowsEhumidity[0]["ParameterLastValue"].ToString()) < Convert.ToDouble(ds.Tables[0].Rows[rowCount]["HumidityLowerLimit"].ToString()))
+                                        if ((ds.Tables[0].Rows[rowCount]["HumidityUpperLimit"].ToString() != string.Empty && Convert.ToDouble(rowsEhumidity[0]["ParameterLastValue"].ToString()) > Convert.ToDouble(ds.Tables[0].Rows[rowCount]["HumidityUpperLimit"].ToString())) || (ds.Tables[0].Rows[rowCount]["HumidityLowerLimit"].ToString() != string.Empty && Convert.ToDouble(rowsEhumidity[0]["ParameterLastValue"].ToString()) < Convert.ToDouble(ds.Tables[0].Rows[rowCount]["HumidityLowerLimit"].ToString())))
                                             stringHTMLDesign += "<div class=\"col-lg-3 col-xs-3 \"><p  style=\"background-color:#e63333;color:white;text-align:center\">" + HttpUtility.HtmlEncode(rowsEhumidity[0]["ParameterLastValue"].ToString()) + "</p></div>";
                                         else
                                             stringHTMLDesign += "<div class=\"col-lg-3 col-xs-3 \" ><p style=\"text-align:center\">" + HttpUtility.HtmlEncode(rowsEhumidity[0]["ParameterLastValue"].ToString()) + "</p></div>";
@@ -343,10 +339,10 @@ namespace TalveNor.ICDAS_3_0.Real_Time
                     }
                     catch (Exception ex)
                     {
-
+                        stringHTMLDesign = string.Empty;
                     }
-                    // When a card throws, its half-built markup is still appended, because
-                    // stringHTMLDesign is only reset at the start of the next card.
+                    // When a card throws, its half-built markup is discarded and the card is
+                    // left out.
                     stringInnerHtml += stringHTMLDesign;
                 }
 
