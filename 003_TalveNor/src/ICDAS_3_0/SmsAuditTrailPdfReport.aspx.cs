@@ -172,8 +172,8 @@ namespace TalveNor.ICDAS_3_0
                 // Close runs OnCloseDocument, which writes the page total, and then ends the
                 // stream.
                 pdfDoc.Close();
-                Response.Write(pdfDoc);
                 myDataset.Dispose();
+                Response.End();
             }
         }
 
@@ -593,6 +593,8 @@ namespace TalveNor.ICDAS_3_0
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
 
+                headerPdfCB.EndText();
+
                 // The logo file is read from disk again for each page, from the
                 // application-relative path in logoURL.
                 imghead = Image.GetInstance(HttpContext.Current.Server.MapPath(logoURL));
@@ -603,7 +605,6 @@ namespace TalveNor.ICDAS_3_0
 
 
 
-                headerPdfCB.EndText();
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize + 2);
 
 
@@ -652,7 +653,6 @@ namespace TalveNor.ICDAS_3_0
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 
 
                 headerPdfCB.EndText();
@@ -664,7 +664,6 @@ namespace TalveNor.ICDAS_3_0
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
 
                 headerPdfCB.EndText();
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
@@ -675,7 +674,6 @@ namespace TalveNor.ICDAS_3_0
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
 
                 headerPdfCB.EndText();
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
@@ -686,7 +684,6 @@ namespace TalveNor.ICDAS_3_0
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
 
                 headerPdfCB.EndText();
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
@@ -700,7 +697,6 @@ namespace TalveNor.ICDAS_3_0
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize);
                 headerPdfCB.SetTextMatrix(document.LeftMargin, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
 
                 headerPdfCB.EndText();
                 currentLine_X_Size = document.LeftMargin + bfFonts.GetWidthPoint(text, intFontSize);
@@ -712,7 +708,6 @@ namespace TalveNor.ICDAS_3_0
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
 
                 headerPdfCB.EndText();
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
@@ -724,7 +719,6 @@ namespace TalveNor.ICDAS_3_0
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
 
                 headerPdfCB.EndText();
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
@@ -735,7 +729,6 @@ namespace TalveNor.ICDAS_3_0
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
 
                 headerPdfCB.EndText();
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
