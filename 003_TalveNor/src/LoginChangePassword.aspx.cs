@@ -103,7 +103,7 @@ namespace TalveNor
                 }
                 catch (Exception ex)
                 {
-                    
+                    objGeneralFunction.BootBoxAlert("UNABLE TO CHANGE PASSWORD. PLEASE TRY AGAIN", this.Page);
                 }
                 
             }
