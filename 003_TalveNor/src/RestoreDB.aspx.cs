@@ -129,7 +129,7 @@ namespace TalveNor
                     // and offers a retry.
                     if (Convert.ToInt16(this.ViewState["TimerCount"]) > 50)
                     {                       
-                        lblResponseMessage.Text = rSatus[rSatus.Length - 1]["StatusDescription"].ToString();
+                        lblResponseMessage.Text = rSatus.Length != 0 ? rSatus[rSatus.Length - 1]["StatusDescription"].ToString() : string.Empty;
                         imgDBRestore.Visible = true;
                         btnTryAgain.Visible = true;
                         Timer1.Enabled = false;
