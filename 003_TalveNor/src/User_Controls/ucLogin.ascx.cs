@@ -349,7 +349,11 @@ namespace TalveNor.User_Controls
             }
             catch (Exception Ex)
             {
-
+                System.Diagnostics.Trace.TraceError(Ex.ToString());
+                divImage.Visible = false;
+                dvMessage.Visible = true;
+                txtPassword.Attributes.Remove("value");
+                lblMessage.Text = "UNABLE TO PROCESS LOGIN, PLEASE TRY AGAIN";
             }
         }
     }
