@@ -176,6 +176,8 @@ namespace TalveNor.User_Controls
             ds.Tables[0].AcceptChanges();
 
             hdnRecordIds.Value = string.Empty;
+            hdnDeleteRecordIds.Value = string.Empty;
+            hdnGridCheckCount.Value = "0";
             grdSearch.DataSource = ds.Tables[0];
             grdSearch.DataBind();
             objDSIT_Data = null;
@@ -240,11 +242,11 @@ namespace TalveNor.User_Controls
                 CheckBox chk = (CheckBox)gv.FindControl("chkRecordId");
                 if (chk != null)
                 {
-                    if (!chk.Checked && chkAll.Checked == true)
-                        chk.Checked = true;
-                    else
-                        chk.Checked = false;
-                    CheckBoxClicked(chk, gv.Cells[Convert.ToInt16(hdnDeleteRecordCol.Value)].Text);
+                    if (chk.Checked != chkAll.Checked)
+                    {
+                        chk.Checked = chkAll.Checked;
+                        CheckBoxClicked(chk, gv.Cells[Convert.ToInt16(hdnDeleteRecordCol.Value)].Text);
+                    }
                 }
             }
         }
