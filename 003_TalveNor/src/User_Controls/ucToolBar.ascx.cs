@@ -404,8 +404,8 @@ namespace TalveNor.User_Controls
             }
             else
             {
-                btnNext.Enabled = false;
-                btnLast.Enabled = false;
+                btnNext.Enabled = true;
+                btnLast.Enabled = true;
             }
         }
 
@@ -721,12 +721,17 @@ namespace TalveNor.User_Controls
                 }
                 else
                 {
-                    if (this.Page.RouteData.Values["Access"].ToString().Substring(action, 1) == "0")
+                    if (strAccess != null && strAccess.Length > action && strAccess.Substring(action, 1) == "0")
                     {
                         objGeneralFunction.BootBoxAlert("ACCESS DENINED", this.Page);
                         return false;
                     }
                 }
+            }
+            else if (strAccess != null && strAccess.Length > action && strAccess.Substring(action, 1) == "0")
+            {
+                objGeneralFunction.BootBoxAlert("ACCESS DENINED", this.Page);
+                return false;
             }
 
             return true;
