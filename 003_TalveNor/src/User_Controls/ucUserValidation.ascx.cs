@@ -114,6 +114,7 @@ namespace TalveNor.User_Controls
                   if (ds.Tables[0].Rows[0]["LoginPassword"].ToString() != clsCryptography.Encrypt(txtPassword.Text))
                   {
                       dvMessage.Visible = true;
+                      UpdateLoginStatus(DAL, ds.Tables[0].Rows[0]["UserName"].ToString(), txtUsername.Text.Trim() != "admin" && Convert.ToInt16(ds.Tables[0].Rows[0]["LoginAttempt"]) == Convert.ToInt16(ds.Tables[0].Rows[0]["UserLockCount"]) + 1 ? "LA" : "IVL", ds.Tables[0].Rows[0]["AuditTrail"].ToString());
                       if (txtUsername.Text.Trim() == "admin")
                       {
                           lblMessage.Text = "INVALID LOGIN PASSWORD";
@@ -143,6 +144,7 @@ namespace TalveNor.User_Controls
         {
             List<SqlParameter> Parm = new List<SqlParameter>();
             Parm.Add(objGeneralFunction.GetSqlParameter("@txtLoginName", clsCryptography.Encrypt(txtUsername.Text), SqlDbType.NVarChar, 100, ParameterDirection.Input));
+            Parm.Add(objGeneralFunction.GetSqlParameter("@strLoginName", txtUsername.Text, SqlDbType.NVarChar, 100, ParameterDirection.Input));
             Parm.Add(objGeneralFunction.GetSqlParameter("@txtUserName", strUserName, SqlDbType.NVarChar, 100, ParameterDirection.Input));
             Parm.Add(objGeneralFunction.GetSqlParameter("@LoginType", strLoginType, SqlDbType.NVarChar, 5, ParameterDirection.Input));
             Parm.Add(objGeneralFunction.GetSqlParameter("@AuditTrail", strAuditTrail, SqlDbType.TinyInt, 0, ParameterDirection.Input));
