@@ -264,6 +264,7 @@ namespace TalveNor.WELRANO_3_0.Configuration
 
             }
             ViewState["TempBiometric"] = dtBio;
+            hdnOldSelectedUsers.Value = dtBio.Rows.Count.ToString();
             grdBioMetric.DataSource = dtBio;
             grdBioMetric.DataBind();
             dtBio.Dispose();
@@ -417,9 +418,9 @@ namespace TalveNor.WELRANO_3_0.Configuration
                 hdnOldAccessUserCode.Value = hdnNewAccessUserCode.Value;
                 txtComments.InnerText = string.Empty;
             }
-            catch
+            catch (Exception ex)
             {
-
+                objGeneralFunction.GenerateError(this.Page, "UpdateAccessUsers", ex.Message);
             }
         }
         private bool CheckUserPassword()
