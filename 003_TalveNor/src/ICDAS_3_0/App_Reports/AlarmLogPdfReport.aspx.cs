@@ -488,6 +488,8 @@ namespace TalveNor.ICDAS_3_0.App_Reports
 
         protected void btnDisplayReport_Click(object sender, EventArgs e)
         {
+            if (Session["BranchId"] == null)
+                return;
             GeneratePDF();
         }
 
