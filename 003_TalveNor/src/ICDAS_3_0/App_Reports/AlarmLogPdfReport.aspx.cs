@@ -574,7 +574,9 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 // Closing the document finishes the PDF and fires OnCloseDocument, which writes
                 // the final page count into the shared template.
                 pdfDoc.Close();
-                Response.Write(pdfDoc);
+                Response.Flush();
+                Response.SuppressContent = true;
+                HttpContext.Current.ApplicationInstance.CompleteRequest();
 
                 ds.Dispose();
                 #endregion

@@ -102,8 +102,9 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 // Closing runs OnCloseDocument, which writes the page total into the footer
                 // template. Only after that is the output flushed to the client.
                 pdfDoc.Close();
-                Response.Write(pdfDoc);
                 Response.Flush();
+                Response.SuppressContent = true;
+                HttpContext.Current.ApplicationInstance.CompleteRequest();
                 objDs.Dispose();
             }
             catch (Exception)

@@ -114,7 +114,9 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
 
                     // The document is closed before it is written to the response.
                     document.Close();
-                    Response.Write(document);
+                    Response.Flush();
+                    Response.SuppressContent = true;
+                    HttpContext.Current.ApplicationInstance.CompleteRequest();
                     ds.Dispose();
                 }
                 else
