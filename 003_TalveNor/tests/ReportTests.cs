@@ -76,6 +76,7 @@ namespace TalveNor.Tests
         {
             Assert.Equal("application/pdf", ContentType);
             Assert.Equal("%PDF", Encoding.ASCII.GetString(Bytes, 0, 4));
+            Assert.EndsWith("%%EOF", Encoding.ASCII.GetString(Bytes).TrimEnd()); // nothing of the page after the PDF
             PdfReader reader = new PdfReader(Bytes);
             return Enumerable.Range(1, reader.NumberOfPages).Select(i => Encoding.GetEncoding(1252).GetString(reader.GetPageContent(i))).ToArray();
         }
