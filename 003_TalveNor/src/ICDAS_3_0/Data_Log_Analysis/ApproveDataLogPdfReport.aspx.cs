@@ -127,6 +127,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
             }
             catch (Exception)
             {
+                Response.ClearHeaders();
+                Response.ClearContent();
                 imgProcess.Visible = false;
                 imgDataSet.Visible = true;
             }
