@@ -109,6 +109,8 @@ namespace TalveNor.ICDAS_3_0.App_Reports
             }
             catch (Exception)
             {
+                Response.ClearHeaders();
+                Response.ClearContent();
                 imgProcess.Visible = false;
                 imgDataSet.Visible = true;
             }
