@@ -291,19 +291,19 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             cell.Border = 0;
                             table.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + ii + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + ii + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + ii + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
                             cell.FixedHeight = 22;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = 0;
                             table.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + ii + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + ii + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + ii + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
                             cell.FixedHeight = 22;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = 0;
                             table.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + ii + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + ii + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + ii + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
                             cell.FixedHeight = 22;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = 0;
@@ -318,19 +318,19 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             cell.Border = 0;
                             table1.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + ii + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + ii + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + ii + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
                             cell.FixedHeight = 22;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = 0;
                             table1.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + ii + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + ii + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + ii + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
                             cell.FixedHeight = 22;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = 0;
                             table1.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + ii + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + ii + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + ii + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
                             cell.FixedHeight = 22;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = 0;
@@ -352,19 +352,19 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         cell.Border = 0;
                         table.AddCell(cell);
 
-                        cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + count1 + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
+                        cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + count1 + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + count1 + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
                         cell.FixedHeight = 22;
                         cell.HorizontalAlignment = Element.ALIGN_CENTER;
                         cell.Border = 0;
                         table.AddCell(cell);
 
-                        cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + count1 + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
+                        cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + count1 + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + count1 + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
                         cell.FixedHeight = 22;
                         cell.HorizontalAlignment = Element.ALIGN_CENTER;
                         cell.Border = 0;
                         table.AddCell(cell);
 
-                        cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + ii + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
+                        cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + ii + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + ii + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
                         cell.FixedHeight = 22;
                         cell.HorizontalAlignment = Element.ALIGN_CENTER;
                         cell.Border = 0;
@@ -419,19 +419,19 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             cell.Border = 0;
                             table.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + ii + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + ii + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + ii + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
                             cell.FixedHeight = 22;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = 0;
                             table.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + ii + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + ii + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + ii + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
                             cell.FixedHeight = 22;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = 0;
                             table.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + ii + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + ii + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + ii + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
                             cell.FixedHeight = 22;
                             cell.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell.Border = 0;
@@ -511,19 +511,19 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             cell1.Border = 0;
                             table1.AddCell(cell1);
 
-                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + ii + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
+                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + ii + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + ii + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
                             cell1.FixedHeight = 22;
                             cell1.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell1.Border = 0;
                             table1.AddCell(cell1);
 
-                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + ii + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
+                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + ii + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + ii + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
                             cell1.FixedHeight = 22;
                             cell1.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell1.Border = 0;
                             table1.AddCell(cell1);
 
-                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + ii + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
+                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + ii + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + ii + "])", string.Empty)), 1).ToString("0.0"), FontNormal));
                             cell1.FixedHeight = 22;
                             cell1.HorizontalAlignment = Element.ALIGN_CENTER;
                             cell1.Border = 0;
