@@ -148,8 +148,8 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 // Right-aligns the logo against the right margin, with its bottom 69 below the top
                 // of the page.
                 imghead.SetAbsolutePosition(document.PageSize.Width - imghead.Width - document.RightMargin, document.PageSize.GetTop(69));
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
+                headerPdfCB.AddImage(imghead);
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize + 2);
                 #endregion
 
@@ -205,7 +205,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
                 #endregion
@@ -220,7 +219,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -239,7 +237,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
                 #endregion
@@ -252,7 +249,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -271,7 +267,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize);
                 headerPdfCB.SetTextMatrix(document.LeftMargin, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = document.LeftMargin + bfFonts.GetWidthPoint(text, intFontSize);
                 #endregion
@@ -282,7 +277,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -297,7 +291,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
                 #endregion
@@ -309,7 +302,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize);
                 #endregion

@@ -337,8 +337,8 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 // The logo's right edge lines up with the right margin. Its bottom edge sits 69
                 // points below the top of the page, just above the rule drawn at 70.
                 imghead.SetAbsolutePosition(document.PageSize.Width - imghead.Width - document.RightMargin, document.PageSize.GetTop(69));
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
+                headerPdfCB.AddImage(imghead);
                 currentLine_X_Size += bfFonts.GetWidthPoint(text, intFontSize + 2);
 
                 //Header Address

@@ -46,8 +46,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 // The logo is right-aligned against the right margin, with its top band 69 points
                 // below the page top.
                 imghead.SetAbsolutePosition(document.PageSize.Width - imghead.Width - document.RightMargin, document.PageSize.GetTop(69));
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
+                headerPdfCB.AddImage(imghead);
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
 
                 // The header note is centred with bfFonts at intFontSize + 1, which matches the
@@ -92,7 +92,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -102,7 +101,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -112,7 +110,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -122,7 +119,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
                 currentLine_X_Size = document.LeftMargin;
@@ -146,7 +142,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(document.LeftMargin, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = document.LeftMargin + bfFonts.GetWidthPoint(text, intFontSize + 2);
 
@@ -156,7 +151,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
 
@@ -166,7 +160,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
 
@@ -176,7 +169,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
 
@@ -190,7 +182,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(document.LeftMargin, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = document.LeftMargin + bfFonts.GetWidthPoint(text, intFontSize + 2);
 
@@ -200,7 +191,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
 
@@ -221,7 +211,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(document.LeftMargin, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
                     currentLine_X_Size = document.LeftMargin + bfFonts.GetWidthPoint(text, intFontSize + 2);
 
@@ -231,7 +220,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts1,intFontSize + 2);
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
                     currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text,  intFontSize + 2);
 
@@ -241,7 +229,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
                     currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
                     
@@ -258,7 +245,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
 
                         currentLine_X_Size = document.LeftMargin + 405;
@@ -267,7 +253,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
                     }
 
@@ -280,7 +265,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
                     currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
 
@@ -290,7 +274,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
 
                     if (Convert.ToInt32(Version) > 400)
@@ -301,7 +284,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
                         currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
 
@@ -311,7 +293,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
                     }
                 }
@@ -333,7 +314,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(document.LeftMargin, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
                     currentLine_X_Size = document.LeftMargin + bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -343,7 +323,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts1 , intFontSize + 2);
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
                     currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -353,7 +332,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
                     currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -365,7 +343,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
 
                         currentLine_X_Size = document.LeftMargin+405;
@@ -374,7 +351,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
                     }
 
@@ -384,7 +360,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
                     currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
 
@@ -404,7 +379,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
                         currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
 
@@ -414,7 +388,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
                     }
                 }

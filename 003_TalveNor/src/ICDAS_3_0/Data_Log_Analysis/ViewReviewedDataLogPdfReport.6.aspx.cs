@@ -48,8 +48,8 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 // below the page top. Example: a 595-point page, 80-point-wide image and 36-point
                 // margin give X = 479. The rule drawn at top-70 lies just under the logo.
                 imghead.SetAbsolutePosition(document.PageSize.Width - imghead.Width - document.RightMargin, document.PageSize.GetTop(69));
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
+                headerPdfCB.AddImage(imghead);
 
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
 
@@ -100,7 +100,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
 
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
@@ -114,7 +113,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
 
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
@@ -125,7 +123,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
 
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
@@ -136,7 +133,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
 
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
@@ -164,7 +160,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(document.LeftMargin, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
 
                 currentLine_X_Size = document.LeftMargin + bfFonts.GetWidthPoint(text, intFontSize + 2);
@@ -175,7 +170,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize+2);
 
@@ -186,7 +180,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize+2);
 
@@ -197,7 +190,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
 
@@ -213,7 +205,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(document.LeftMargin, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
 
                 currentLine_X_Size = document.LeftMargin + bfFonts.GetWidthPoint(text, intFontSize + 2);
@@ -224,7 +215,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                 headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                 headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                 headerPdfCB.ShowText(text);
-                headerPdfCB.AddImage(imghead);
                 headerPdfCB.EndText();
                 currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
 
@@ -249,7 +239,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(document.LeftMargin, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
 
                     currentLine_X_Size = document.LeftMargin + bfFonts.GetWidthPoint(text, intFontSize + 2);
@@ -261,7 +250,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
 
                     currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
@@ -272,7 +260,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
 
                     currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
@@ -291,7 +278,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
 
                         currentLine_X_Size = document.LeftMargin + 405;
@@ -302,7 +288,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
                     }
 
@@ -316,7 +301,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
 
                     currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
@@ -327,7 +311,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
 
                     if (Convert.ToInt32(Version) > 400)
@@ -341,7 +324,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
 
                         currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
@@ -352,7 +334,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
                     }                   
 
@@ -380,7 +361,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(document.LeftMargin, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
 
                     currentLine_X_Size = document.LeftMargin + bfFonts.GetWidthPoint(text, intFontSize);
@@ -392,7 +372,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
 
                     currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
@@ -404,7 +383,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
 
                     currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
@@ -420,7 +398,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
 
                         currentLine_X_Size = document.LeftMargin + 405;
@@ -431,7 +408,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
                     }
 
@@ -444,7 +420,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                     headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                     headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                     headerPdfCB.ShowText(text);
-                    headerPdfCB.AddImage(imghead);
                     headerPdfCB.EndText();
 
                     currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize);
@@ -471,7 +446,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts1, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
 
                         currentLine_X_Size = currentLine_X_Size + bfFonts.GetWidthPoint(text, intFontSize + 2);
@@ -482,7 +456,6 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         headerPdfCB.SetFontAndSize(bfFonts, intFontSize + 2);
                         headerPdfCB.SetTextMatrix(currentLine_X_Size, currentLine_Y_Size);
                         headerPdfCB.ShowText(text);
-                        headerPdfCB.AddImage(imghead);
                         headerPdfCB.EndText();
                     }                   
                 }
