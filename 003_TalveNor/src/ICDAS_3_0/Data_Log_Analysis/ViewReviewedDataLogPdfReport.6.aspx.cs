@@ -1325,7 +1325,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         currentLine_X_Size = currentLine_X_Size + 25;
 
                         int i2 = 0;
-                        for (int i = 1; i <= ct; i++)
+                        for (int i = 1; i <= ch; i++)
                         {
                             text = "Ch-" + i.ToString();
 
@@ -1345,7 +1345,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         if (i2 < asd)
                         {
 
-                            for (int i = ddlen + 1; i < asd; i++)
+                            for (int i = i2 + 1; i < asd; i++)
                             {
                                 text = string.Empty;
 
