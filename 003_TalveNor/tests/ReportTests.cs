@@ -136,6 +136,11 @@ namespace TalveNor.Tests
                 Assert.Contains(Directory.GetFiles(SiteFixture.SitePath("Image"), "imgAlarm*.png"), f => File.GetLastWriteTime(f) > DateTime.Now.AddMinutes(-1));
             else
                 Assert.True(text.Contains(expected) && !absent.Any(text.Contains), text);
+            if (bookType == "RAAT") // opened again, it is still the reviewed trail
+            {
+                browser.OpenReport(report);
+                Assert.Contains(expected, browser.PdfText());
+            }
         }
 
         [Fact]
