@@ -43,6 +43,7 @@ namespace TalveNor.Tests
                 Sql("INSERT INTO App_UserMaster (CompanyId, UserGroupId, UserName, LoginName, LoginPassword, AccessibleCompanyId, LastPasswordChange) " +
                     "VALUES (1, @p3, @p0, @p1, @p2, '1', NOW())", "Admin " + strLoginName, clsCryptography.Encrypt(strLoginName), clsCryptography.Encrypt(strPassword), strUserGroupId);
             }
+            LoginName = strLoginName;
             Open("Login");
             Post("Login", "", "ucLogin$txtLoginName", strLoginName, "ucLogin$txtPassword", strPassword, "ucLogin$btnLogin", "Log in");
             SignedIn = Post("Login", "ucLogin$tmrLogin", "ucLogin$txtLoginName", strLoginName, "ucLogin$txtPassword", strPassword) == "/Main";
@@ -50,6 +51,7 @@ namespace TalveNor.Tests
         }
 
         public bool SignedIn;
+        public readonly string LoginName;
 
         /// <summary>GET or POST; the body lands in Body, the redirect's target comes back.</summary>
         public string Send(string path, IDictionary<string, string> form = null, string fileField = null, byte[] file = null)

@@ -102,6 +102,15 @@ namespace TalveNor.Tests
         }
 
         [Fact]
+        public void AWrongPasswordAtTheSignature_CountsTowardsTheLock()
+        {
+            AdminBrowser b = new AdminBrowser();
+            b.Open("EquipmentAction");
+            b.Post("EquipmentAction", "", C + "ucUserValidation$txtPassword", "wrong", C + "ucUserValidation$txtComments", "status", C + "ucUserValidation$btnContinue", "Save");
+            Assert.Equal("1", AdminBrowser.Sql("SELECT UserLockCount FROM App_UserMaster WHERE LoginName = @p0", clsCryptography.Encrypt(b.LoginName)).ToString());
+        }
+
+        [Fact]
         public void EquipmentAction_DeactivatesAndActivates_AndRefusesTheSeventeenth()
         {
             XmlDocument doc = new XmlDocument();
