@@ -5,7 +5,7 @@
 # is one line sent in one send, "<fields>,<checksum>,\r\n" with the same checksum.
 #     $1lj,0,NNN,   read up to NNN access records  -> $1lj,<n>#rec#rec...#<checksum>,
 #                   rec = <record no>,<terminal>,<event>,<card no, 10 digits>,<HHMMSS>,<DDMMYY>
-#                   (clsPollEquipment.3.vb splits on '#', takes records between the first and
+#                   (clsPollEquipment.Logs.vb splits on '#', takes records between the first and
 #                   last '#', fields 3, 4 and 5 of each)
 #     $1lB,1,NNN,   delete the records the last $1lj returned (with no read since the last
 #                   delete: the NNN oldest)  -> $1lB,<n deleted>,<checksum>,

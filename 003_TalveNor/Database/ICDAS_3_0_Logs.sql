@@ -4,7 +4,7 @@
 -- MariaDB's dialect (SQL Server stand-in); safe to load more than once.
 USE ICDAS_3_0;
 
--- One row per logged reading (001 clsPollEquipment.9.vb UpdateDataLog): 20 sensors, each with its
+-- One row per logged reading (001 clsPollEquipment.UpdateDataLog.vb UpdateDataLog): 20 sensors, each with its
 -- value, its four limits, its set value and its type (T temperature, H humidity).
 CREATE TABLE IF NOT EXISTS EquipmentMasterLog (
   EquipmentMasterLogId BIGINT AUTO_INCREMENT PRIMARY KEY,
@@ -72,8 +72,8 @@ CREATE TABLE IF NOT EXISTS EquipmentMasterLog (
   KEY IX_EquipmentMasterLog_Equipment (EquipmentMasterId, LogDateTime)
 );
 
--- One row per alarm or event (001 clsPollEquipment.10.vb UpdateAlarmLog, the communication
--- failure alarm in clsPollEquipment.2.vb, door access in clsPollEquipment.3.vb). EmailStatus and
+-- One row per alarm or event (001 clsPollEquipment.UpdateAlarmLog.vb UpdateAlarmLog, the communication
+-- failure alarm in clsPollEquipment.PollEquipment.vb, door access in clsPollEquipment.Logs.vb). EmailStatus and
 -- SMSStatus stay 0 until EmailLog_Manage / SMSLog_Manage have handled the row.
 CREATE TABLE IF NOT EXISTS EquipmentMasterAlarmAuditTrail (
   EquipmentMasterAlarmAuditTrailId BIGINT AUTO_INCREMENT PRIMARY KEY,

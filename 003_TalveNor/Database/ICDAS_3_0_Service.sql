@@ -32,7 +32,7 @@ CREATE TABLE IF NOT EXISTS EquipmentMasterParameter (
   KEY IX_EquipmentMasterParameter_Equipment (EquipmentMasterId, ParameterOrder)
 );
 
--- The IO points of a type group (001 clsPollEquipment.5.vb: IOStatusId 1 to 39) and the value
+-- The IO points of a type group (001 clsPollEquipment.IoStatus.vb: IOStatusId 1 to 39) and the value
 -- each shows until the controller is read.
 CREATE TABLE IF NOT EXISTS IOStatus (
   EquipmentTypeGroup VARCHAR(10) NOT NULL,
@@ -170,7 +170,7 @@ BEGIN NOT ATOMIC
          (2, 1, 2, 'HUMIDITY', 'H', '%RH', 1, '#0000FF', 1);
 
   -- IO points 1 to 18 of the groups other than DC, with the values 001 shows for an unreachable
-  -- controller (clsPollEquipment.2.vb).
+  -- controller (clsPollEquipment.PollEquipment.vb).
   INSERT IGNORE INTO IOStatus (EquipmentTypeGroup, IOStatusId, IOName, IODefaultValue)
   VALUES ('HC', 1, 'IO STATUS 1', 'OFF'), ('HC', 2, 'IO STATUS 2', 'OFF'), ('HC', 3, 'IO STATUS 3', 'OFF'),
          ('HC', 4, 'IO STATUS 4', 'OFF'), ('HC', 5, 'IO STATUS 5', 'OFF'), ('HC', 6, 'IO STATUS 6', 'OFF'),

@@ -191,7 +191,7 @@ namespace TalveNor.Tests
                     W + "rdbDoorAccess", "1", W + "txtPassword", "Passw0rd1", W + "txtComments", "door users");
                 Assert.Equal("RECORD UPDATED SUCCESSFULLY", b.Alerts);
                 Assert.Equal("ALICE,BOB,|101,102,|WELCOME|1", Convert.ToString(e.Column("CONCAT_WS('|', EquipmentAccessUserName, EquipmentAccessUserCode, BiometricBannerText, DoorAccessUserNameDisplay)")));
-                // clsPollEquipment.7.vb: BIOBNR IP and banner, BIOUSR IP, name and card, BIOUND IP and option.
+                // clsPollEquipment.EquipmentWrite.vb: BIOBNR IP and banner, BIOUSR IP, name and card, BIOUND IP and option.
                 DataTable rows = file.Rows();
                 Func<string, string[]> values = type => rows.Select("SettingParameterType = '" + type + "' AND Status = 'PENDING'").Select(r => r["SettingParameterValue"].ToString()).ToArray();
                 Assert.Equal(new[] { "127.0.0.1,WELCOME" }, values("BIOBNR"));
