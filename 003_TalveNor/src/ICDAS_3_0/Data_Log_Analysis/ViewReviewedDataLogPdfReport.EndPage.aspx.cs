@@ -1241,15 +1241,15 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         }
 
                     }
-                    int ddlen = 0;
-                    int asd=0;
+                    int intFirstGroupCount = 0;
+                    int intChannelSlots=0;
                     // This is the slot count for the channel area: 5 slots of 41 points for
                     // PS/CO/SH types, 11 slots of 28 points otherwise. The blank padding below
                     // pushes later columns to a fixed X, whatever the number of channels.
                     if (EquipmentType.Contains("PS") || EquipmentType.Contains("CO")||EquipmentType.Contains("SH"))
-                        asd = 5;
+                        intChannelSlots = 5;
                     else
-                        asd = 11;
+                        intChannelSlots = 11;
 
                     // One "Ch-n" heading is drawn for each temperature sensor. ch is counted but
                     // this heading row uses ct only.
@@ -1266,19 +1266,20 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             currentLine_X_Size = currentLine_X_Size + 41;
                         else
                             currentLine_X_Size = currentLine_X_Size + 28;
-                        ddlen++;
+                        intFirstGroupCount++;
 
                     }
-                    // Padding runs only while fewer than asd headings were drawn. With ct ≥ asd no
-                    // blank slots are added and X simply continues past the last heading.
-                    if (ddlen<asd )
+                    // Padding runs only while fewer than intChannelSlots headings were drawn. With
+                    // ct ≥ intChannelSlots no blank slots are added and X simply continues past the
+                    // last heading.
+                    if (intFirstGroupCount<intChannelSlots )
                     {
 
                         // Blank headings draw nothing and only advance X. Example, narrow layout
                         // with ct = 3: three "Ch-n" headings plus padding for i = 4..10 (7 blanks)
                         // gives 10 slots × 28 = 280 points. Wide layout with ct = 2: 2 + 2 blanks
                         // = 4 slots × 41 = 164 points.
-                        for (int i = ddlen + 1; i < asd; i++)
+                        for (int i = intFirstGroupCount + 1; i < intChannelSlots; i++)
                         {
                             text = string.Empty;
 
@@ -1324,7 +1325,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         else
                         currentLine_X_Size = currentLine_X_Size + 25;
 
-                        int i2 = 0;
+                        int intSecondGroupCount = 0;
                         for (int i = 1; i <= ch; i++)
                         {
                             text = "Ch-" + i.ToString();
@@ -1338,14 +1339,14 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                                 currentLine_X_Size = currentLine_X_Size + 41;
                             else
                             currentLine_X_Size = currentLine_X_Size + 28;
-                            i2++;
+                            intSecondGroupCount++;
 
                         }
 
-                        if (i2 < asd)
+                        if (intSecondGroupCount < intChannelSlots)
                         {
 
-                            for (int i = i2 + 1; i < asd; i++)
+                            for (int i = intSecondGroupCount + 1; i < intChannelSlots; i++)
                             {
                                 text = string.Empty;
 
