@@ -377,19 +377,19 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             cell1.Border = Rectangle.NO_BORDER;
                             table1.AddCell(cell1);
 
-                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + f.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
+                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble((Convert.ToString(myDataset.Tables[0].Compute("MIN([SensorValue" + f.ToString() + "])", string.Empty))) == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
                             cell1.FixedHeight = 22;
                             cell1.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             cell1.Border = Rectangle.NO_BORDER;
                             table1.AddCell(cell1);
 
-                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + f.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
+                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble((Convert.ToString(myDataset.Tables[0].Compute("MAX([SensorValue" + f.ToString() + "])", string.Empty))) == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
                             cell1.FixedHeight = 22;
                             cell1.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             cell1.Border = Rectangle.NO_BORDER;
                             table1.AddCell(cell1);
 
-                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
+                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble((Convert.ToString(myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty))) == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
                             cell1.FixedHeight = 22;
                             cell1.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             cell1.Border = Rectangle.NO_BORDER;
@@ -410,19 +410,19 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                         cell.Border = Rectangle.NO_BORDER;
                         table.AddCell(cell);
 
-                        cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + ch.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + ch.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
+                        cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble((Convert.ToString(myDataset.Tables[0].Compute("MIN([SensorValue" + ch.ToString() + "])", string.Empty))) == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + ch.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
                         cell.FixedHeight = 22;
                         cell.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                         cell.Border = Rectangle.NO_BORDER;
                         table.AddCell(cell);
 
-                        cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + ch.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + ch.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
+                        cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble((Convert.ToString(myDataset.Tables[0].Compute("MAX([SensorValue" + ch.ToString() + "])", string.Empty))) == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + ch.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
                         cell.FixedHeight = 22;
                         cell.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                         cell.Border = Rectangle.NO_BORDER;
                         table.AddCell(cell);
 
-                        cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
+                        cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble((Convert.ToString(myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty))) == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
                         cell.FixedHeight = 22;
                         cell.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                         cell.Border = Rectangle.NO_BORDER;
@@ -473,19 +473,19 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             cell.Border = Rectangle.NO_BORDER;
                             table.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + f.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble((Convert.ToString(myDataset.Tables[0].Compute("MIN([SensorValue" + f.ToString() + "])", string.Empty))) == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
                             cell.FixedHeight = 22;
                             cell.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
                             table.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + f.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble((Convert.ToString(myDataset.Tables[0].Compute("MAX([SensorValue" + f.ToString() + "])", string.Empty))) == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
                             cell.FixedHeight = 22;
                             cell.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
                             table.AddCell(cell);
 
-                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
+                            cell = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble((Convert.ToString(myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty))) == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
                             cell.FixedHeight = 22;
                             cell.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             cell.Border = Rectangle.NO_BORDER;
@@ -557,17 +557,17 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             cell1.FixedHeight = 22;
                             cell1.Border = Rectangle.NO_BORDER;
                             table1.AddCell(cell1);
-                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + f.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
+                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble((Convert.ToString(myDataset.Tables[0].Compute("MIN([SensorValue" + f.ToString() + "])", string.Empty))) == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
                             cell1.FixedHeight = 22;
                             cell1.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             cell1.Border = Rectangle.NO_BORDER;
                             table1.AddCell(cell1);
-                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + f.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
+                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble((Convert.ToString(myDataset.Tables[0].Compute("MAX([SensorValue" + f.ToString() + "])", string.Empty))) == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
                             cell1.FixedHeight = 22;
                             cell1.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             cell1.Border = Rectangle.NO_BORDER;
                             table1.AddCell(cell1);
-                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble(myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
+                            cell1 = new PdfPCell(new Phrase(Math.Round(Convert.ToDouble((Convert.ToString(myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty))) == "" ? "0" : myDataset.Tables[0].Compute("AVG([SensorValue" + f.ToString() + "])", string.Empty)), 1).ToString("0.0"), arialNormal));
                             cell1.FixedHeight = 22;
                             cell1.HorizontalAlignment = PdfPCell.ALIGN_CENTER;
                             cell1.Border = Rectangle.NO_BORDER;
