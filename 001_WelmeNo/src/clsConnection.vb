@@ -8,6 +8,7 @@ Public Class clsConnection
             Dim dbconnection As OleDbConnection
             dbconnection = New OleDbConnection(strConnectionString)
             dbconnection.Open()
+            dbconnection.Close()
             OpenDBConnection = True
         Catch ex As Exception
             OpenDBConnection = False
