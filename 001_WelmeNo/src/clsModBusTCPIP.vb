@@ -58,7 +58,13 @@ Public Class clsModBusTCPIP
                 blnReadResponse = False
                 Dim Rx_Data((write_data.Length - 2 + ((intLength - 1) * 2)) + 1 - 1) As Byte
                 Dim RX_Length As Int32
-                RX_Length = socServer.Receive(Rx_Data)
+                Dim RX_Count As Int32
+                Do While RX_Length < Rx_Data.Length
+                    RX_Count = socServer.Receive(Rx_Data, RX_Length, Rx_Data.Length - RX_Length, SocketFlags.None)
+                    If RX_Count = 0 Then Throw New SocketException(CInt(SocketError.ConnectionReset))
+                    RX_Length += RX_Count
+                    If RX_Length >= 9 AndAlso (Rx_Data(7) And &H80) <> 0 Then Throw New SocketException(CInt(SocketError.ProtocolNotSupported))
+                Loop
                 If Rx_Data.Length > 0 Then
                     If (Rx_Data(6) = intDeviceId) Then blnReadResponse = True
                 End If
@@ -96,7 +102,7 @@ Public Class clsModBusTCPIP
         data(5) = 6
 
         'Unit identifier
-        data(6) = 1
+        data(6) = CByte(id)
 
         'The function code (1 byte)
         data(7) = [function]
@@ -125,7 +131,7 @@ Public Class clsModBusTCPIP
             System.Threading.Thread.Sleep(500)
             Dim Rx_Data(write_data.Length - 1) As Byte 'Receiving Write Register Response
             receivedDatabytes = socServer.Receive(Rx_Data)
-            If ((Rx_Data.Length = write_data.Length) AndAlso (Rx_Data(6) = write_data(6))) Then
+            If ((receivedDatabytes >= 12) AndAlso (Rx_Data(6) = write_data(6)) AndAlso (Rx_Data(7) = write_data(7))) Then
                 WriteRegister = True
             Else
                 WriteRegister = False
@@ -151,7 +157,7 @@ Public Class clsModBusTCPIP
         data(5) = array(1)
 
         'Unit identifier
-        data(6) = 1
+        data(6) = CByte(id)
 
         'the function code (15 = write Multiple coils, 16 = write Multiple Registers)
         data(7) = [function]
@@ -182,14 +188,17 @@ Public Class clsModBusTCPIP
 
     Public Function InitializeConnection(ByVal strIPAddress As String) As Boolean
         Try
+            If socServer IsNot Nothing Then socServer.Close()
             socServer = New System.Net.Sockets.Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
             remoteIPAddress = System.Net.IPAddress.Parse(strIPAddress)
             remoteEndPoint = New IPEndPoint(remoteIPAddress, 502)
             Dim myResult As IAsyncResult = socServer.BeginConnect(remoteEndPoint.Address, remoteEndPoint.Port, Nothing, Nothing)
             IsConnectionSuccessful = myResult.AsyncWaitHandle.WaitOne(2000, True)
             If socServer.Connected = True Then
+                socServer.EndConnect(myResult)
                 InitializeConnection = True
             Else
+                socServer.Close()
                 InitializeConnection = False
             End If
         Catch ex As Exception
@@ -208,7 +217,7 @@ Public Class clsModBusTCPIP
 
     Public Function GetRegisterValue(ByVal intFirstValue As Int32, ByVal intSecondValue As Int32) As Int64
         GetRegisterValue = Convert.ToInt64(MakeString(Hex(intFirstValue), 2) & MakeString(Hex(intSecondValue), 2), 16).ToString
-        If GetRegisterValue > 32768 Then GetRegisterValue -= 65536
+        If GetRegisterValue >= 32768 Then GetRegisterValue -= 65536
     End Function
 
 End Class
