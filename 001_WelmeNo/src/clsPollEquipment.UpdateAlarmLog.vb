@@ -48,8 +48,9 @@ Partial Public Class clsPollEquipment
 
             Catch ex As Exception
                 ' These values are class fields, so when parsing fails they keep whatever the
-                ' previous call set.
+                ' previous call set, and nothing is written.
                 WriteErrorLogFile(ex.ToString, "UpdateAlarmLog-Log DateTime")
+                Return
             End Try
             Try
                 'Get Door Access User
@@ -79,10 +80,10 @@ Partial Public Class clsPollEquipment
                                     Try
                                         If AlarmLoopUpCode.Tables(0).Select("AlarmCode='" + strAlarmCode + "'").Length > 0 Then
                                             ' An entry with the same date-time and the same
-                                            ' description already exists. The method returns
+                                            ' alarm code already exists. The method returns
                                             ' before pruning or writing anything.
                                             If FilteredDataSet.Tables(0).Rows(i)("AlarmLogDateTime") = strLogDateTime And _
-                                               FilteredDataSet.Tables(0).Rows(i)("AlarmEvent") = AlarmLoopUpCode.Tables(0).Select("AlarmCode='" + strAlarmCode + "'").CopyToDataTable.Rows(0).Item("AlarmDescription").ToString Then
+                                               FilteredDataSet.Tables(0).Rows(i)("AlarmCode").ToString = strAlarmCode Then
                                                 'here I am discarding the outofsync data, if data already exists.
                                                 Return
                                             End If
@@ -95,9 +96,9 @@ Partial Public Class clsPollEquipment
                                         WriteErrorLogFile(ex.ToString, "UpdateAlarmLog-CheckDateTime")
                                     End Try
                                 Next
-                                ' Rows kept are those whose stored date-time string sorts after
-                                ' this formatted cutoff.
-                                RowData = FilteredDataSet.Tables(0).Select("AlarmLogDateTime > '" + Now.AddDays(-15).ToString("yyyy/MM/dd HH:mm") + "'")
+                                ' Rows kept are those whose stored date-time falls after
+                                ' this cutoff.
+                                RowData = FilteredDataSet.Tables(0).Select().Where(Function(r) IsDate(r("AlarmLogDateTime").ToString) AndAlso CDate(r("AlarmLogDateTime").ToString) > Now.AddDays(-15)).ToArray()
                                 ' If no row passes the filter, the file is not rewritten, so old
                                 ' entries are not pruned on this call.
                                 If RowData.Length > 0 Then
@@ -219,6 +220,7 @@ Partial Public Class clsPollEquipment
                                             If strSetValue = "" Then
                                                 strSetValue = CInt(strSetValue)
                                             End If
+                                            strSetValue = AlarmLoopUpCode.Tables(0).Select("AlarmCode='" + strAlarmCode + "'").CopyToDataTable.Rows(0).Item("ParameterNo").ToString
                                             strSetValue = (CInt(strSetValue) * 2).ToString
                                             Dim LDs As DataTable = mydataset.Tables(0).Select("rowNum = " + strSetValue).CopyToDataTable
                                             strParaValue = AlarmRowData.Tables(0).Select("EquipmentMasterParameterId =" + LDs.Rows(0).Item("EquipmentMasterParameterId").ToString).CopyToDataTable.Rows(0).Item("ParameterLastValue").ToString
