@@ -83,11 +83,11 @@ Partial Public Class clsPollEquipment
                                 WriteErrorLogFile(ex.ToString, "Create Data Files " & strCompanyId)
                             End Try
 
-                            objClsModbus = New WelmeNo.ModbusTCP.Master
-
                             If Not objClsModbus Is Nothing Then
                                 objClsModbus.disconnect()
                             End If
+
+                            objClsModbus = New WelmeNo.ModbusTCP.Master
 
                             If Not objClsModbus.connected Then
                                 Try
@@ -195,8 +195,8 @@ Partial Public Class clsPollEquipment
                                                                     newdocumet.Add(New XElement("AlarmLogDateTime", Now.ToString("yyyy-MM-dd HH:mm")))
                                                                     ' This needs a row with AlarmCode '0' in the lookup
                                                                     ' table. CopyToDataTable throws when the selection
-                                                                    ' is empty, and the row-level Catch below then drops
-                                                                    ' the alarm without logging it.
+                                                                    ' is empty, and the row-level Catch below then logs
+                                                                    ' the error and the alarm is not written.
                                                                     newdocumet.Add(New XElement("AlarmEvent", AlarmLoopUpCode.Tables(0).Select("AlarmCode='0'").CopyToDataTable.Rows(0).Item("AlarmDescription").ToString()))
                                                                     newdocumet.Add(New XElement("AlarmCode", "0"))
                                                                     newdocumet.Add(New XElement("ParameterNo", AlarmLoopUpCode.Tables(0).Select("AlarmCode='0'").CopyToDataTable.Rows(0).Item("ParameterNo").ToString()))
@@ -227,6 +227,7 @@ Partial Public Class clsPollEquipment
 
                                                     End If
                                                 Catch exRow As Exception
+                                                    WriteErrorLogFile(exRow.ToString, "Communication Failure Alarm " & myLocalDataRow("EquipmentMasterId").ToString)
                                                 End Try
 
                                             Next
