@@ -24,7 +24,7 @@ Partial Public Class clsPollEquipment
                         ' OldValue has to be copied before LastValue is overwritten, or the
                         ' previous reading is lost.
                         xmlDataset.Tables(0).Rows(Counter)("ParameterOldValue") = xmlDataset.Tables(0).Rows(Counter)("ParameterLastValue")
-                        xmlDataset.Tables(0).Rows(Counter)("ParameterLastValue") = clsCryptography.Encrypt(DisplayChannelValue(data(i), mydataset.Tables(0).Rows(0)("ParameterResolution")))
+                        xmlDataset.Tables(0).Rows(Counter)("ParameterLastValue") = clsCryptography.Encrypt(DisplayChannelValue(data(i), mydataset.Tables(0).Rows(Counter)("ParameterResolution")))
                     Else
                         ' When the reading is unchanged, OldValue catches up, so both values match
                         ' until the next change.
@@ -32,10 +32,10 @@ Partial Public Class clsPollEquipment
                             xmlDataset.Tables(0).Rows(Counter)("ParameterOldValue") = xmlDataset.Tables(0).Rows(Counter)("ParameterLastValue")
                         End If
                     End If
-                    Counter = Counter + 2
                 Catch ex As Exception
                     WriteErrorLogFile(ex.ToString(), "RealTimeTempHumid-Loop(Temp)")
                 End Try
+                Counter = Counter + 2
             Next
             ' One file per equipment, named from row 0's EquipmentMasterId and overwritten on
             ' every poll.
