@@ -39,6 +39,7 @@ Partial Public Class clsPollEquipment
                                     ' A matched parameter is applied and then removed, so each
                                     ' pending change takes effect once. The first matching name in
                                     ' the chain wins.
+                                    Dim rowCountBefore As Integer = myDataSet1.Tables(0).Rows.Count
                                     If myDataSet1.Tables(0).Rows(i)("EquipmentMasterId") = myDataRow("EquipmentMasterId") Then
                                         If myDataSet1.Tables(0).Rows(i)("ParameterName").ToString().Contains("Temperature Low Alert") Then
                                             myDataRow("TempratureLowerLowerLimit") = myDataSet1.Tables(0).Rows(i)("Value")
@@ -80,6 +81,9 @@ Partial Public Class clsPollEquipment
 
                                         End If
                                     End If
+                                    If myDataSet1.Tables(0).Rows.Count < rowCountBefore Then
+                                        i -= 1
+                                    End If
 
                                 Catch ex As Exception
 
@@ -87,14 +91,14 @@ Partial Public Class clsPollEquipment
 
                             Next
                             ' The file is rewritten holding only the parameters not consumed for
-                            ' this equipment. Any failure here is swallowed, so logging continues
-                            ' with the current limits.
+                            ' this equipment. Any failure here is written to the error log, and
+                            ' logging continues with the current limits.
                             myDataSet1.WriteXml(strStartupPath + "\ParameterValue\ParameterValue.xml")
                         End If
                     End If
                 End If
             Catch ex As Exception
-
+                WriteErrorLogFile(ex.ToString, "UpdateDataLog-ParameterValue")
             End Try
 
             Dim datastr As String
@@ -116,8 +120,8 @@ Partial Public Class clsPollEquipment
 
                 ' data(0) carries month and day, with the last two digits being the day. A string
                 ' "1225" gives month "12" and day "25"; data(2) splits the same way into hours and
-                ' minutes. These are fields, so a parse failure leaves the values from the
-                ' previous call in place.
+                ' minutes. These are fields, so a parse failure clears strLogDateTime so the
+                ' values from the previous call are not used.
                 strMonth = MakeString(data(0))
                 strDate = strMonth.Substring(Len(strMonth) - 2, 2)
                 strMonth = strMonth.Substring(0, Len(strMonth) - 2)
@@ -133,6 +137,7 @@ Partial Public Class clsPollEquipment
                 strLogDateTime1 = stryear & "" & strMonth & "" & strDate
             Catch ex As Exception
                 WriteErrorLogFile(ex.ToString, "UpdateDataLog-Log DateTime")
+                strLogDateTime = String.Empty
             End Try
             If IsDate(strLogDateTime) Then
                 myDataLogSet = New DataSet
