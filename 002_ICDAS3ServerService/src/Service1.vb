@@ -92,10 +92,9 @@ Public Class Service1
 
             'SMS system start
 
-            If intSMSSystem = 0 Then
-                ' Loads the serial port and SMS delay settings before the SMS worker thread
-                ' starts.
-                CheckSMS()
+            ' Loads the serial port and SMS delay settings before the SMS worker thread
+            ' starts; the worker starts only when they load.
+            If intSMSSystem = 0 AndAlso CheckSMS() Then
                 Dim PollSMSThread As System.Threading.Thread
                 Dim clsPS As New clsPollSMS
                 PollSMSThread = New System.Threading.Thread(AddressOf clsPS.PollSMS)
@@ -169,6 +168,8 @@ Public Class Service1
             crtReader.Close()
 
         Catch exProject As Exception
+            intEmailSystem = 1
+            WriteErrorLogFile(exProject.Message, "Error")
         Finally
             If Not crtConnection Is Nothing Then
                 crtConnection.Close()
@@ -207,6 +208,8 @@ Public Class Service1
             crtReader.Close()
 
         Catch exProject As Exception
+            Sms = False
+            WriteErrorLogFile(exProject.Message, "Error")
         Finally
             If Not crtConnection Is Nothing Then
                 crtConnection.Close()
