@@ -19,6 +19,8 @@ Public Class clsBackup_RTC
 
     Dim myCommand As SqlCommand
     Dim blnBackupStatus As Boolean
+    Dim blnSyncRTCStatus As Boolean
+    Dim blnBioSyncRTCStatus As Boolean
     Dim conn As SqlConnection
     Dim myLocalDataTable As DataTable
 
@@ -93,6 +95,7 @@ Public Class clsBackup_RTC
                         strLastBackupDateTime = TranslateDateTime(DateTime.Now.ToString.Split(" ")(0) & " " & strLastBackupDateTime.Split(" ")(1))
                         UpdateTableQuery("Execute ApplicationSetup_BackupTime_Update", strStepParameter3)
                     Catch ex As Exception
+                        WriteErrorLogFile(ex.Message, "BACKUPRTC")
                     End Try
                 End If
 
@@ -105,7 +108,7 @@ Public Class clsBackup_RTC
                         Try
                             UpdateTableQuery("Exec App_Users_Login_Temp_List '" & myLocalDataTable.Rows(i)("LoginName").ToString.Replace("'", "''") & "','" & clsCryptography.Decrypt_Web(CStr(myLocalDataTable.Rows(i)("LoginName"))).Replace("'", "''") & "','LogIn',0", "")
                         Catch ex As Exception
-
+                            WriteErrorLogFile(ex.Message, "LOGINTEMP")
                         End Try
                     Next
                 End If
@@ -121,11 +124,14 @@ Public Class clsBackup_RTC
 
                 If DateDiff(DateInterval.Day, Convert.ToDateTime(TranslateDateTime(strLastSyncDateTime)), Convert.ToDateTime(TranslateDateTime(Now))) >= 1 Then
                     UpdateSystemDiagnosisXml(strStepParameter5, "SYNC RTC POLLED STARTED ")
+                    blnSyncRTCStatus = False
                     SyncRTC()
 
-                    strLastSyncDateTime = TranslateDateTime(DateTime.Now.ToString("yyyy-MM-dd") & " " & strLastSyncDateTime.Split(" ")(1))
-                    UpdateTableQuery("Execute ApplicationSetup_SYNCTime_Update", strStepParameter5)
-                    UpdateSystemDiagnosisXml(strStepParameter5, "SYNC RTC POLLED SUCCESSFULLY ")
+                    If blnSyncRTCStatus Then
+                        strLastSyncDateTime = TranslateDateTime(DateTime.Now.ToString("yyyy-MM-dd") & " " & strLastSyncDateTime.Split(" ")(1))
+                        UpdateTableQuery("Execute ApplicationSetup_SYNCTime_Update", strStepParameter5)
+                        UpdateSystemDiagnosisXml(strStepParameter5, "SYNC RTC POLLED SUCCESSFULLY ")
+                    End If
                 End If
 
                 lastpolleddisplayback = 10
@@ -134,12 +140,15 @@ Public Class clsBackup_RTC
 
                 If DateDiff(DateInterval.Day, Convert.ToDateTime(TranslateDateTime(strLastBioSyncDateTime)), Convert.ToDateTime(TranslateDateTime(Now))) >= 1 Then
                     UpdateSystemDiagnosisXml(strStepParameter40, "BIO SYNC RTC POLLED STARTED ")
+                    blnBioSyncRTCStatus = False
                     BIOSyncRTC()
 
-                    strLastBioSyncDateTime = TranslateDateTime(DateTime.Now.ToString("yyyy-MM-dd") & " " & strLastBioSyncDateTime.Split(" ")(1))
-                    WriteErrorLogFile("BIOSyncRTC-" & strLastBioSyncDateTime.ToString(), "BIOSyncRTC")
-                    UpdateTableQuery("Execute ApplicationSetup_BIOSYNCTime_Update", strStepParameter40)
-                    UpdateSystemDiagnosisXml(strStepParameter40, "BIO SYNC RTC POLLED SUCCESSFULLY ")
+                    If blnBioSyncRTCStatus Then
+                        strLastBioSyncDateTime = TranslateDateTime(DateTime.Now.ToString("yyyy-MM-dd") & " " & strLastBioSyncDateTime.Split(" ")(1))
+                        WriteErrorLogFile("BIOSyncRTC-" & strLastBioSyncDateTime.ToString(), "BIOSyncRTC")
+                        UpdateTableQuery("Execute ApplicationSetup_BIOSYNCTime_Update", strStepParameter40)
+                        UpdateSystemDiagnosisXml(strStepParameter40, "BIO SYNC RTC POLLED SUCCESSFULLY ")
+                    End If
                 End If
 
                 lastpolleddisplayback = 11
@@ -240,8 +249,11 @@ Public Class clsBackup_RTC
                 UpdateSystemDiagnosisXml(strStepParameter5, "SYNC RTC POLLED INSIDE FOR LOOP COMPLETED ")
                 If WriteEquipmentWriteFile(dsUpdate) = "SUCCESS" Then
                     UpdateSystemDiagnosisXml(strStepParameter5, "SYNC RTC UPDATED SUCCESSFULLY")
+                Else
+                    Exit Try
                 End If
             End If
+            blnSyncRTCStatus = True
         Catch ex As Exception
             UpdateSystemDiagnosisXml(strStepParameter5, "SYNC RTC NOT UPDATED SUCCESSFULLY")
             WriteErrorLogFile(ex.Message, "RTC")
@@ -336,9 +348,12 @@ Public Class clsBackup_RTC
                 Next
                 UpdateSystemDiagnosisXml(strStepParameter40, "BIO SYNC RTC POLLED INSIDE FOR LOOP COMPLETED ")
                 If WriteEquipmentWriteFile(dsUpdate) = "SUCCESS" Then
-                    UpdateSystemDiagnosisXml(strStepParameter5, "SYNC RTC UPDATED SUCCESSFULLY")
+                    UpdateSystemDiagnosisXml(strStepParameter40, "BIO SYNC RTC UPDATED SUCCESSFULLY")
+                Else
+                    Exit Try
                 End If
             End If
+            blnBioSyncRTCStatus = True
         Catch ex As Exception
             UpdateSystemDiagnosisXml(strStepParameter40, "BIOSYNC RTC NOT UPDATED SUCCESSFULLY")
             WriteErrorLogFile(ex.Message, "BIOSYNC")
