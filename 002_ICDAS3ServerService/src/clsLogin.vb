@@ -41,6 +41,10 @@ Public Class clsLogin
                                     WriteErrorLogFile(ex.Message, "Login2")
                                     UpdateSystemDiagnosisXml(strStepParameter2, "LDAP STATUS:" & ex.Message)
                                     Continue For
+                                Finally
+                                    If Not lcon Is Nothing Then
+                                        lcon.Dispose()
+                                    End If
                                 End Try
                                 If Not lcon Is Nothing Then
                                     lcon.Dispose()
@@ -53,7 +57,7 @@ Public Class clsLogin
 
 
                         Catch ex As Exception
-
+                            WriteErrorLogFile(ex.Message, "Login")
                         End Try
                     Next
                 End If
@@ -91,9 +95,10 @@ Public Class clsLogin
 
 
                     If MyDataSet.Tables(0).Rows(intCount)("LoginStatus") = "PENDING" Then
+                        Dim lcon As LdapConnection = Nothing
                         Try
 
-                            Dim lcon = New LdapConnection(New LdapDirectoryIdentifier(CStr(Nothing), False, False))
+                            lcon = New LdapConnection(New LdapDirectoryIdentifier(CStr(Nothing), False, False))
                             Dim nc = New NetworkCredential(MyDataSet.Tables(0).Rows(intCount)("LoginName").ToString(), MyDataSet.Tables(0).Rows(intCount)("LoginPassword").ToString(), strDomainName)
                             lcon.Credential = nc
                             lcon.AuthType = AuthType.Negotiate
@@ -114,6 +119,10 @@ Public Class clsLogin
                             WriteErrorLogFile(ex.Message, "Login2")
                             UpdateSystemDiagnosisXml(strStepParameter2, "LDAP STATUS:" & ex.Message)
 
+                        Finally
+                            If Not (lcon Is Nothing) Then
+                                lcon.Dispose()
+                            End If
                         End Try
 
                     End If
