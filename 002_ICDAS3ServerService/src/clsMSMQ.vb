@@ -47,7 +47,7 @@ Public Class clsMSMQ
             RMQ.Path = ".\private$\" + strMsgQueue
             If Not System.Messaging.MessageQueue.Exists(RMQ.Path) Then
                 System.Messaging.MessageQueue.Create(RMQ.Path)
-                RMQ.SetPermissions("Everyone", MessageQueueAccessRights.FullControl, AccessControlEntryType.Allow)
+                RMQ.SetPermissions("Everyone", MessageQueueAccessRights.WriteMessage, AccessControlEntryType.Allow)
             End If
 
         Catch ex As Exception
@@ -125,6 +125,7 @@ Public Class clsMSMQ
 
         RMQ = New MessageQueue
         Dim k As Integer = 0
+        MSMQMessages = Nothing
         Try
 
             Try
@@ -208,6 +209,7 @@ Public Class clsMSMQ
                                     myDataSet.AcceptChanges()
                                 Catch ex As Exception
                                     WriteErrorLogFile(strStep + " " + ex.ToString(), "RUNNINGHOURS-DECRYPTING VALUES LOOP")
+                                    Throw
                                 End Try
                             Next
                             strStep = "7"
@@ -235,7 +237,13 @@ Public Class clsMSMQ
                             oDoc = Nothing
                         End If
                     Catch ex As Exception
-                        UpdateSystemDiagnosisXml(strStepParameter21, " MSMQ REALTIME READ UNSUCCESSFUL  ERROR : " & ex.Message.ToString())
+                        If strQueueName.Contains("REALTIME") Then
+                            UpdateSystemDiagnosisXml(strStepParameter21, " MSMQ REALTIME READ UNSUCCESSFUL  ERROR : " & ex.Message.ToString())
+                        ElseIf strQueueName.Contains("IOSTATUS") Then
+                            UpdateSystemDiagnosisXml(strStepParameter25, " MSMQ IOSTATUS READ UNSUCCESSFUL  ERROR : " & ex.Message.ToString())
+                        ElseIf strQueueName.Contains("RUNNINGHOURS") Then
+                            UpdateSystemDiagnosisXml(strStepParameter29, " MSMQ RUNNINGHOURS READ UNSUCCESSFUL  ERROR : " & ex.Message.ToString())
+                        End If
                         WriteLogFile(" READING UNSUCCESSFULL :" & MSMQMessage.Label.ToString() & " ERROR : " & ex.Message.ToString(), 1, strQueueName)
                         WriteErrorLogFile(strStep + " " + MSMQMessage.Label + "   " + ex.Message, strQueueName + "MESSAGE")
                         If Not oDoc Is Nothing Then
@@ -273,10 +281,6 @@ Public Class clsMSMQ
             strStep = "12"
         Catch ex As Exception
             WriteErrorLogFile(strStep + " " + ex.Message, strQueueName)
-            Try
-                RMQ.Purge()
-            Catch exx As Exception
-            End Try
         Finally
             If RMQ IsNot Nothing Then
                 RMQ.Dispose()
@@ -290,6 +294,7 @@ Public Class clsMSMQ
     Private Sub ReadDataAlarmLog(ByVal strQueueName As String)
         RMQ = New MessageQueue
         Dim intI As Integer = 0
+        MSMQMessages = Nothing
         Try
 
             Try

@@ -13,7 +13,7 @@ using System.Xml.Linq;
 
 namespace System.Messaging
 {
-    public enum MessageQueueAccessRights { FullControl = 983103 }
+    public enum MessageQueueAccessRights { WriteMessage = 4 }
 
     public enum AccessControlEntryType { Allow = 1, Set = 2, Deny = 3, Revoke = 4 }
 
