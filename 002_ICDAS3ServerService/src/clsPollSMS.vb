@@ -90,7 +90,8 @@ Public Class clsPollSMS
                 MyChildReader.Close()
             End If
         Catch ex As Exception
-
+            WriteErrorLogFile(ex.Message, "AutoGenerateTestsms")
+            Throw
         Finally
             If Not SqlConnection1 Is Nothing Then
                 SqlConnection1.Close()
