@@ -196,6 +196,7 @@ Module modDeclaration
             sqlDS.Dispose()
             Return objRSMain
         Catch ex As Exception
+            WriteErrorLogFile(strQuery & "    " & ex.Message, "GetDATATable")
         Finally
             If objRSMain IsNot Nothing Then objRSMain.Dispose()
             If Not sqlConnection Is Nothing Then
@@ -234,6 +235,7 @@ Module modDeclaration
             sqlDS.Dispose()
             Return objRSMain
         Catch ex As Exception
+            WriteErrorLogFile(strQuery & "    " & ex.Message, "GetDATATableMaster")
             Return Nothing
         Finally
             If Not sqlConnection Is Nothing Then
@@ -255,16 +257,16 @@ Module modDeclaration
         ' The default is returned when the query yields no rows or when anything throws; only the
         ' first row is read.
         GetDATATableField = Defaultval
-        Dim sqlConnection As OleDbConnection = Nothing
+        Dim sqlConnection As SqlClient.SqlConnection = Nothing
         Dim objRSMain As DataTable = Nothing
-        Dim sqlAdaptor As OleDb.OleDbDataAdapter = Nothing
+        Dim sqlAdaptor As SqlClient.SqlDataAdapter = Nothing
         Dim sqlDS As DataSet = Nothing
 
         Try
-            ' This goes through the OleDb provider, unlike the other helpers, which use SqlClient.
-            sqlConnection = New OleDbConnection(strConnectionString)
+            ' This goes through SqlClient, like the other helpers.
+            sqlConnection = New SqlClient.SqlConnection(strConnectionString)
             sqlConnection.Open()
-            sqlAdaptor = New OleDb.OleDbDataAdapter(strQuery, sqlConnection)
+            sqlAdaptor = New SqlClient.SqlDataAdapter(strQuery, sqlConnection)
             sqlAdaptor.SelectCommand.CommandType = CommandType.Text
 
             sqlDS = New DataSet
@@ -281,7 +283,7 @@ Module modDeclaration
         Catch ex As Exception
             GetDATATableField = Defaultval
         Finally
-            sqlConnection.Close()
+            If sqlConnection IsNot Nothing Then sqlConnection.Close()
         End Try
 
         Return GetDATATableField
