@@ -354,7 +354,7 @@ Partial Public Class clsPollEquipment
                         ' The previous last value is moved to old value before the overwrite;
                         ' swapping these two steps loses it.
                         xmlDataset.Tables(0).Rows(amc_index)("ParameterOldValue") = xmlDataset.Tables(0).Rows(amc_index)("ParameterLastValue")
-                        xmlDataset.Tables(0).Rows(amc_index)("ParameterLastValue") = clsCryptography.Encrypt(DisplayChannelValue(data(i), mydataset.Tables(0).Rows(0)("ParameterResolution")))
+                        xmlDataset.Tables(0).Rows(amc_index)("ParameterLastValue") = clsCryptography.Encrypt(DisplayChannelValue(data(i), mydataset.Tables(0).Rows(amc_index)("ParameterResolution")))
                     Else
                         ' When nothing changed, old value catches up with last value, so the next
                         ' poll no longer shows a change.
@@ -362,14 +362,14 @@ Partial Public Class clsPollEquipment
                             xmlDataset.Tables(0).Rows(amc_index)("ParameterOldValue") = xmlDataset.Tables(0).Rows(amc_index)("ParameterLastValue")
                         End If
                     End If
-                    If myLocalDataRow("EquipmentTypeGroup") = "DC" Or myLocalDataRow("EquipmentTypeGroup") = "HC" Or myLocalDataRow("EquipmentTypeGroup") = "PSH" Or myLocalDataRow("EquipmentTypeGroup") = "CO2" Then
-                        amc_index = amc_index + 2
-                    Else
-                        amc_index = amc_index + 1
-                    End If
                 Catch ex As Exception
                     WriteErrorLogFile(ex.ToString, "RealTimeTemp-Loop")
                 End Try
+                If myLocalDataRow("EquipmentTypeGroup") = "DC" Or myLocalDataRow("EquipmentTypeGroup") = "HC" Or myLocalDataRow("EquipmentTypeGroup") = "PSH" Or myLocalDataRow("EquipmentTypeGroup") = "CO2" Then
+                    amc_index = amc_index + 2
+                Else
+                    amc_index = amc_index + 1
+                End If
             Next
             ' Overwrites <EquipmentMasterId>_RealTime.xml in the REALTIME folder on every call,
             ' even if some channels failed. The folder must exist.
