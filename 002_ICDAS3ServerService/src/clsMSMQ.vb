@@ -433,7 +433,6 @@ Public Class clsMSMQ
         Catch ex As Exception
             WriteErrorLogFile(strStep + " " + ex.Message, strQueueName)
             Try
-                RMQ.Purge()
                 RMQ.Close()
             Catch exx As Exception
 
@@ -449,6 +448,7 @@ Public Class clsMSMQ
         Dim strBody As String = String.Empty
         Dim strLabel As String = String.Empty
         Dim k As Integer = 0
+        MSMQMessages = Nothing
         Try
             Try
                 strStep = "1"
@@ -533,11 +533,6 @@ Public Class clsMSMQ
 
         Catch ex As Exception
             WriteErrorLogFile(strStep + " " + ex.Message, strQueueName)
-            Try
-                RMQ.Purge()
-            Catch exp As Exception
-                WriteErrorLogFile(strStep + " " + ex.Message, "ReadSystemDiagnosis")
-            End Try
         Finally
             If RMQ IsNot Nothing Then
                 RMQ.Dispose()

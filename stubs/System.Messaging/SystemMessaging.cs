@@ -128,11 +128,6 @@ namespace System.Messaging
             return GetMessageEnumerator();
         }
 
-        public void Purge()
-        {
-            foreach (string file in Files()) File.Delete(file);
-        }
-
         public void Close()
         {
         }
