@@ -83,4 +83,25 @@ Public Class LogDownloadTests
             [Stop](terminal)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub DoorAccessAlarm_ReadAgain_IsLoggedOnce()
+        File.Delete(Path.Combine(strStartupPath, "ALARMLOG", "1_AlarmLog.xml"))
+        Dim objPoll As clsPollEquipment = Poller(Nothing)
+        DirectCast(GetType(clsPollEquipment).GetField("myLocalDataRow", Flags).GetValue(objPoll), DataRow)("EquipmentAccessUserName") = "OPERATOR ONE"
+        ' The door-access code of the equipment's first user, as the alarm code lookup lists it.
+        Dim lookup As DataTable = DirectCast(GetType(clsPollEquipment).GetField("AlarmLoopUpCode", Flags).GetValue(objPoll), DataSet).Tables(0)
+        Dim row As DataRow = lookup.NewRow()
+        row("AlarmCode") = "84"
+        row("AlarmDescription") = "DOOR ACCESS"
+        row("ParameterNo") = "0"
+        row("AlarmType") = "E"
+        lookup.Rows.Add(row)
+        Dim alarm As Long() = {Now.Month * 100 + Now.Day, Now.Year, 1030, 84}
+        Invoke(objPoll, "UpdateAlarmLog", alarm, GetEquipmentParameters(1))
+        Invoke(objPoll, "UpdateAlarmLog", alarm, GetEquipmentParameters(1))
+        Dim log As New DataSet
+        log.ReadXml(Path.Combine(strStartupPath, "ALARMLOG", "1_AlarmLog.xml"))
+        Assert.Single(log.Tables(0).Select("AlarmCode = '84'"))
+    End Sub
 End Class
