@@ -1,4 +1,4 @@
--- ICDAS_3_0: the administration masters (issue 9): the search definitions of the search grid, the
+-- ICDAS_3_0: the administration masters: the search definitions of the search grid, the
 -- toolbar's reports, company levels, units, user groups and their rights, users, currency.
 -- MariaDB's dialect (SQL Server stand-in); safe to load more than once. Loaded before
 -- ICDAS_3_0_Site.sql (its tables App_UserGroup, App_UserMaster, App_ProjectMenu are used here only

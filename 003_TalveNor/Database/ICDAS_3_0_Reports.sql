@@ -1,4 +1,4 @@
--- ICDAS_3_0: the audit reports (issue 13): the report builder's lists and the procedures of the PDF
+-- ICDAS_3_0: the audit reports: the report builder's lists and the procedures of the PDF
 -- reports it opens. MariaDB's dialect (SQL Server stand-in); safe to load more than once; loaded
 -- after ICDAS_3_0.sql, ICDAS_3_0_Logs.sql and ICDAS_3_0_Site.sql.
 -- Lists of ids and names arrive comma separated; an empty or NULL filter means all. OrderBy 1 is

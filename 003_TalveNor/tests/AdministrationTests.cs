@@ -150,7 +150,7 @@ namespace TalveNor.Tests
         }
     }
 
-    /// <summary>Administration masters (issue 9): each page adds, finds, edits and deletes its records.</summary>
+    /// <summary>Administration masters: each page adds, finds, edits and deletes its records.</summary>
     public class AdministrationTests : IClassFixture<SiteFixture>
     {
         private const string W = AdminBrowser.W, T = AdminBrowser.T;

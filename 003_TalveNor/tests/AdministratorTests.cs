@@ -5,7 +5,7 @@ using Xunit;
 
 namespace TalveNor.Tests
 {
-    /// <summary>Administrator pages (issue 10).</summary>
+    /// <summary>Administrator pages.</summary>
     public class AdministratorTests : IClassFixture<SiteFixture>
     {
         private const string C = AdminBrowser.C;

@@ -9,7 +9,7 @@ using Xunit;
 namespace TalveNor.Tests
 {
     /// <summary>
-    /// Configuration pages (issue: component hours, e-mail / SMS alerts, equipment activation,
+    /// Configuration pages (component hours, e-mail / SMS alerts, equipment activation,
     /// documents, door-access users, the equipment-list PDFs): each test makes its own equipment in
     /// branch 1 and removes it with what the pages wrote for it.
     /// </summary>

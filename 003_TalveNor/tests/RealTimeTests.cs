@@ -7,7 +7,7 @@ using Xunit;
 namespace TalveNor.Tests
 {
     /// <summary>
-    /// Real-time pages (issue 12): each test makes its own chamber in branch 1 and writes its files
+    /// Real-time pages: each test makes its own chamber in branch 1 and writes its files
     /// through the web service as the services do.
     /// </summary>
     public class RealTimeTests : IClassFixture<SiteFixture>
