@@ -43,8 +43,10 @@ start)
     background smtp /usr/bin/python3 -m aiosmtpd -n -l 127.0.0.1:2525 -c aiosmtpd.handlers.Mailbox "$RUN/mail"
     make -s -C stubs/ptymodem
     background modem /usr/bin/python3 stubs/gsm_modem.py --link "$SERVER/COM1" --store "$RUN/sms.jsonl"
-    ln -sfn "$ROOT/003_TalveNor/src/XMLData" "$SERVER/XMLDATA"      # the code names it both ways
-    ln -sfn "$ROOT/003_TalveNor/src/XMLData" "$SERVER/XMLData"
+    for link in XMLDATA XMLData; do   # the code names it both ways; a folder that 002 made when
+        [ -L "$SERVER/$link" ] || rm -rf "${SERVER:?}/$link"   # started without the link (tests) goes
+        ln -sfn "$ROOT/003_TalveNor/src/XMLData" "$SERVER/$link"
+    done
     start_server
     start_local
     echo "started; logs and process ids in $RUN"
