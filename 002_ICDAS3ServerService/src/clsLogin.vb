@@ -46,9 +46,6 @@ Public Class clsLogin
                                         lcon.Dispose()
                                     End If
                                 End Try
-                                If Not lcon Is Nothing Then
-                                    lcon.Dispose()
-                                End If
                                 If Not nc Is Nothing Then
                                     nc = Nothing
                                 End If
