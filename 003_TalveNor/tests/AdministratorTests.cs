@@ -161,7 +161,7 @@ namespace TalveNor.Tests
             }
         }
 
-        /// <summary>A backup is made into the local backup path and downloaded.</summary>
+        /// <summary>A backup is made into the local backup path and downloaded, by a signed-in user only.</summary>
         [Fact]
         public void Backup_MakesAndDownloadsBackup()
         {
@@ -186,6 +186,10 @@ namespace TalveNor.Tests
                 Assert.StartsWith("application/octet-stream", b.ContentType);
                 // Contains, not StartsWith: the xsp4 stand-in chunks the flushed handler's output twice (chunk sizes show in the body).
                 Assert.Contains(System.IO.File.ReadAllText(strFile).Substring(0, 20), b.Body);
+                // Signed out, the handler sends no file.
+                b.Open("LogOut");
+                b.Open("ICDAS_3_0/Administrator/DownloadFile.ashx?FilePath=" + Uri.EscapeDataString(strFile));
+                Assert.DoesNotContain(System.IO.File.ReadAllText(strFile).Substring(0, 20), b.Body);
             }
             finally
             {

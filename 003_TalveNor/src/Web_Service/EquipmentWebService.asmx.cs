@@ -26,7 +26,7 @@ namespace TalveNor.Web_Service
     {
         GeneralFunction objGeneralFunction = new GeneralFunction();
 
-        private static bool IsWithinFolder(string strPath, string strBaseDir)
+        internal static bool IsWithinFolder(string strPath, string strBaseDir)
         {
             char chSeparator = System.IO.Path.DirectorySeparatorChar;
             string strFull = System.IO.Path.GetFullPath(strPath).TrimEnd(chSeparator) + chSeparator;
@@ -364,6 +364,8 @@ namespace TalveNor.Web_Service
             {
                 if (System.IO.Directory.Exists(Server.MapPath(@"..\XMLData\REALTIME")) == true)
                 {
+                    if (!IsWithinFolder(Server.MapPath(@"..\XMLData\REALTIME\" + EquipmentMasterId + "_REALTIME.xml"), Server.MapPath(@"..\XMLData\REALTIME")))
+                        return null;
                     if (System.IO.File.Exists(Server.MapPath(@"..\XMLData\REALTIME\" + EquipmentMasterId + "_REALTIME.xml")) == true)
                     {
                         dsServer.ReadXml(Server.MapPath(@"..\XMLData\REALTIME\" + EquipmentMasterId + "_REALTIME.xml"));
@@ -1038,6 +1040,8 @@ namespace TalveNor.Web_Service
         public string GetUpdatedXYPlot(string Id)
         {
             string path = System.Web.Hosting.HostingEnvironment.MapPath("~/XMLData/REALTIME/" + Id + "_REALTIME.xml");
+            if (!IsWithinFolder(path, System.Web.Hosting.HostingEnvironment.MapPath("~/XMLData/REALTIME")))
+                return null;
             DataSet ds = new DataSet();
             ds.ReadXml(path);
             string[] json = ds.Tables[0].Rows.Cast<DataRow>()

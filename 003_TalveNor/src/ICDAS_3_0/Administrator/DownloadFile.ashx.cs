@@ -4,7 +4,7 @@ using System.Web;
 
 namespace TalveNor.ICDAS_3_0.Administrator
 {
-    public class DownloadFile : System.Web.IHttpHandler
+    public class DownloadFile : System.Web.IHttpHandler, System.Web.SessionState.IRequiresSessionState
     {
         public void ProcessRequest(System.Web.HttpContext context)
         {
@@ -14,6 +14,13 @@ namespace TalveNor.ICDAS_3_0.Administrator
             try
             {                
                 string path = context.Request.QueryString["FilePath"];
+                // Only a signed-in user, and only a file in the backup folder the Backup page writes to.
+                string strBackupPath = objCALVIVIO_DataLayer.GetDataSetSql("Execute ApplicationSetup_ListData").Tables[0].Rows[0]["BackupLocalPath"].ToString();
+                if (context.Session["UserId"] == null || !TalveNor.Web_Service.EquipmentWebService.IsWithinFolder(path, strBackupPath))
+                {
+                    context.Response.StatusCode = 403;
+                    return;
+                }
 
                 string strFileName = clsCryptography.Decrypt(ConfigurationManager.AppSettings["DBDatabaseName"].ToString()) + ".bak";
                 System.Web.HttpResponse response = System.Web.HttpContext.Current.Response;
