@@ -36,12 +36,10 @@ VERBOSE = False
 
 
 def checksum(text):
-    """001's GetCRCCheksum: XOR of the ASCII codes from the second character on, starting again
-    from the first character's code whenever the running value is 0; upper-case hex."""
-    data = text.encode('ascii', 'replace')
+    """001's GetCRCCheksum: XOR of the ASCII codes of all characters; upper-case hex."""
     value = 0
-    for b in data[1:]:
-        value = (data[0] ^ b) if value == 0 else (value ^ b)
+    for b in text.encode('ascii', 'replace'):
+        value ^= b
     return '%X' % value
 
 

@@ -296,7 +296,7 @@ Module modProjectRelatedFunction
                 HexValue(i) = String.Format("{0:X}", strHexValue(i))
 
                 If i >= 1 Then
-                    If spcode = 0 Then
+                    If i = 1 Then
                         spcode = Convert.ToInt32(HexValue(0).ToString, 16) Xor Convert.ToInt32(HexValue(i).ToString, 16)
                     Else
                         spcode = spcode Xor Convert.ToInt32(HexValue(i).ToString, 16)

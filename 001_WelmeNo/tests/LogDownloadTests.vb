@@ -85,6 +85,22 @@ Public Class LogDownloadTests
     End Sub
 
     <Fact>
+    Public Sub TerminalUser_WhoseCommandsChecksumPassesZero_IsAdded()
+        Dim terminal As Process = StartStandIn("biometric_terminal.py", "--port 15032", 15032)
+        Try
+            szPort = "15032"
+            ' "$1LG,11,1001," XORs to "2", so the running checksum is 0 after the name's first character.
+            Poller(Nothing).BiometricUpdateUser("127.0.0.1", "2ND SHIFT", "1001")
+            Using client As New Net.Sockets.TcpClient("127.0.0.1", 15032), reader As New StreamReader(client.GetStream())
+                client.GetStream().Write(Text.Encoding.ASCII.GetBytes("STATE" & vbCrLf), 0, 7)
+                Assert.Contains("2ND SHIFT", reader.ReadLine())
+            End Using
+        Finally
+            [Stop](terminal)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub DoorAccessAlarm_ReadAgain_IsLoggedOnce()
         File.Delete(Path.Combine(strStartupPath, "ALARMLOG", "1_AlarmLog.xml"))
         Dim objPoll As clsPollEquipment = Poller(Nothing)
