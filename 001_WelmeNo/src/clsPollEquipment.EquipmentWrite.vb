@@ -117,8 +117,9 @@ Partial Public Class clsPollEquipment
                                 ' here, or earlier rows' failures would count against it.
                                 intCount = 0
                                 WriteErrorLogFile(myWriteDataTable.Rows(x).Item("SettingParameterType") & myWriteDataTable.Rows(x).Item("EquipmentMasterId"), "3232323")
-                                ' Clear the read-back buffer so an earlier row's reply cannot pass
-                                ' this row's check.
+Retry:
+                                ' Clear the read-back buffer so an earlier row's or attempt's reply
+                                ' cannot pass this check.
                                 Destination_Buffer = Nothing
                                 ' Scaled write, e.g. 23.5 becomes 235. HostToNetworkOrder puts the
                                 ' high byte first, so GetBytes gives 00 EB. A value of 3276.8 or
@@ -173,13 +174,10 @@ Partial Public Class clsPollEquipment
                             'RS
                             If myWriteDataTable.Rows(x).Item("Status") = "PENDING" Then
 
-                                ' The counter is reset for this row. The jump from the scaled
-                                ' branch lands below this line, so there the count carries on and
-                                ' is not reset.
+                                ' The counter is reset for this row.
                                 intCount = 0
                                 WriteErrorLogFile(myWriteDataTable.Rows(x).Item("SettingParameterType") & myWriteDataTable.Rows(x).Item("EquipmentMasterId") & "-" & Convert.ToString(buffer), "11111")
                                 Destination_Buffer = Nothing
-Retry:
 
 RetryRS:
                                 ' Unscaled write, e.g. 5 goes out as 5. CShort rounds halves to
