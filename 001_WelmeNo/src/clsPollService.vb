@@ -144,6 +144,7 @@ Public Class clsPollService
                                         RestartService()
                                         UpdateEquipmentXML(myWriteDataSet.Tables(0).Rows(intLoopCounter)("EquipmentMasterId"), "EI", "DONE", "")
                                     End If
+                                    objModbusClient.disconnect()
                                 ElseIf (myWriteDataSet.Tables(0).Rows(intLoopCounter)("SettingParameterType") = "EIR") Then
                                     ' Four block reads starting at registers 0, 100, 200 and 363,
                                     ' asking for 99, 99, 15 and 20 registers. The offsets
@@ -157,17 +158,20 @@ Public Class clsPollService
                                     ' earlier blocks stay in myEquipmentDataSet1.
                                     If ReceivedValue Is Nothing Then
                                         UpdateEquipmentXML(myWriteDataSet.Tables(0).Rows(intLoopCounter)("EquipmentMasterId"), myWriteDataSet.Tables(0).Rows(intLoopCounter)("SettingParameterType"), "FAILED", "Value Fetching Error")
+                                        objModbusClient.disconnect()
                                         Continue For
                                     End If
                                     EquipmentDetails(myWriteDataSet.Tables(0).Rows(intLoopCounter)("EquipmentMasterId"), GetDataValue(ReceivedValue), 1, intLoopCounter)
                                     objModbusClient.ReadHoldingRegister(CType(myWriteDataSet.Tables(0).Rows(intLoopCounter)("EquipmentMasterId"), UInt16), CType(2, Byte), CType(100, UInt16), CType(99, UInt16), ReceivedValue)
                                     If ReceivedValue Is Nothing Then
+                                        objModbusClient.disconnect()
                                         Continue For
                                     End If
                                     EquipmentDetails(myWriteDataSet.Tables(0).Rows(intLoopCounter)("EquipmentMasterId"), GetDataValue(ReceivedValue), 2, intLoopCounter)
 
                                     objModbusClient.ReadHoldingRegister(CType(myWriteDataSet.Tables(0).Rows(intLoopCounter)("EquipmentMasterId"), UInt16), CType(3, Byte), CType(200, UInt16), CType(15, UInt16), ReceivedValue)
                                     If ReceivedValue Is Nothing Then
+                                        objModbusClient.disconnect()
                                         Continue For
                                     End If
 
@@ -175,6 +179,7 @@ Public Class clsPollService
 
                                     objModbusClient.ReadHoldingRegister(CType(myWriteDataSet.Tables(0).Rows(intLoopCounter)("EquipmentMasterId"), UInt16), CType(4, Byte), CType(363, UInt16), CType(20, UInt16), ReceivedValue)
                                     If ReceivedValue Is Nothing Then
+                                        objModbusClient.disconnect()
                                         Continue For
                                     End If
 
@@ -190,6 +195,7 @@ Public Class clsPollService
                                     If ReceivedValue Is Nothing Then
                                         WriteErrorLogFile("Nothing", "PollService-myWriteDataSet")
                                         EquipmentDetailsXML(myWriteDataSet.Tables(0).Rows(intLoopCounter)("EquipmentMasterId"), GetDataValue(ReceivedValue), "FAILED")
+                                        objModbusClient.disconnect()
                                         Continue For
                                     End If
                                     EquipmentDetailsXML(myWriteDataSet.Tables(0).Rows(intLoopCounter)("EquipmentMasterId"), GetDataValue(ReceivedValue), "DONE")
