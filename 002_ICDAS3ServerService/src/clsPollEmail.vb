@@ -454,8 +454,12 @@ Public Class clsPollEmail
         Catch ex As Exception
             WriteErrorLogFile(ex.Message, "AutoArchiveEmailGenerate")
         Finally
-            cn.Close()
-            dr.Close()
+            If Not cn Is Nothing Then
+                cn.Close()
+            End If
+            If Not dr Is Nothing Then
+                dr.Close()
+            End If
         End Try
     End Sub
 
