@@ -10,6 +10,8 @@ namespace TalveNor
     public partial class Global : System.Web.HttpApplication
     {
         private const string ApplicationErrorFilePath = "~/CALVIVIO/Application_Error.xml";
+        // Requests failing together take turns at the error file.
+        private static readonly object ApplicationErrorLock = new object();
 
         CALVIVIO_DataLayer objDAL = new CALVIVIO_DataLayer();
         GeneralFunction objGeneralFunction = new GeneralFunction();
@@ -74,35 +76,38 @@ namespace TalveNor
 
         private void ApplicationErrorUpdate(string strError)
         {
-            if (!System.IO.File.Exists(Server.MapPath(ApplicationErrorFilePath)))
+            lock (ApplicationErrorLock)
             {
-                XmlTextWriter dsoWriter = new XmlTextWriter(Server.MapPath(ApplicationErrorFilePath), System.Text.Encoding.UTF8);
-                dsoWriter.WriteStartDocument(true);
-                dsoWriter.Formatting = Formatting.Indented;
-                dsoWriter.Indentation = 2;
-                dsoWriter.WriteStartElement("ApplicationError");
-                dsoWriter.WriteEndElement();
-                dsoWriter.WriteEndDocument();
-                dsoWriter.Close();
+                if (!System.IO.File.Exists(Server.MapPath(ApplicationErrorFilePath)))
+                {
+                    XmlTextWriter dsoWriter = new XmlTextWriter(Server.MapPath(ApplicationErrorFilePath), System.Text.Encoding.UTF8);
+                    dsoWriter.WriteStartDocument(true);
+                    dsoWriter.Formatting = Formatting.Indented;
+                    dsoWriter.Indentation = 2;
+                    dsoWriter.WriteStartElement("ApplicationError");
+                    dsoWriter.WriteEndElement();
+                    dsoWriter.WriteEndDocument();
+                    dsoWriter.Close();
+                }
+
+                XDocument xDoc = XDocument.Load(Server.MapPath(ApplicationErrorFilePath));
+                XElement root = xDoc.Element("ApplicationError");
+
+                string SessionId = string.Empty;
+                try
+                {
+                    SessionId = Session.SessionID.ToString();
+                }
+                catch (Exception ex)
+                { }
+
+                root.Add(new XElement("ApplicationLog",
+                        new XElement("LogDateTime", DateTime.Now.ToString("yyyy/MM/dd HH:mm:ss")),
+                        new XElement("SessionId", SessionId),
+                        new XElement("ErrorLog", strError)));
+
+                xDoc.Save(Server.MapPath(ApplicationErrorFilePath)); 
             }
-
-            XDocument xDoc = XDocument.Load(Server.MapPath(ApplicationErrorFilePath));
-            XElement root = xDoc.Element("ApplicationError");
-
-            string SessionId = string.Empty;
-            try
-            {
-                SessionId = Session.SessionID.ToString();
-            }
-            catch (Exception ex)
-            { }
-
-            root.Add(new XElement("ApplicationLog",
-                    new XElement("LogDateTime", DateTime.Now.ToString("yyyy/MM/dd HH:mm:ss")),
-                    new XElement("SessionId", SessionId),
-                    new XElement("ErrorLog", strError)));
-
-            xDoc.Save(Server.MapPath(ApplicationErrorFilePath)); 
         }
 
         protected void Session_End(object sender, EventArgs e)
