@@ -537,9 +537,6 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                 lstSqlParameters.Add(objGeneralFunction.GetSqlParameter("@AlarrmType", Session["AATAlarmType"].ToString(), SqlDbType.NVarChar, 10, ParameterDirection.Input));
 
                 ds = objDLayer.GetDataSet("AlarmAuditTrail_rpt", lstSqlParameters.ToArray(), "");
-                // Indexing the first table happens before the null check below, so an empty result
-                // reaches that check only when ds is not null.
-                DataTable myDataTable = ds.Tables[0];
 
                 if (ds == null)
                 {
@@ -547,6 +544,7 @@ namespace TalveNor.ICDAS_3_0.App_Reports
                     imgDataSet.Visible = true;
                     return;
                 }
+                DataTable myDataTable = ds.Tables[0];
 
                 #region PageFormationCreateHeaderFooter 
 
