@@ -204,21 +204,20 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
             {
                 if (myDataset.Tables[0].Rows[0]["Equipment Type"].ToString().Contains("DC"))
                 {
-                    // For DC equipment each value k is drawn twice, as Chamber1 and Chamber2. For
-                    // example, ParameterNo 6 gives k = 1..3 and six series, and both chambers of
-                    // pair k read the same SensorValuek column.
+                    // For DC equipment the channels are paired, odd columns the upper chamber and
+                    // even ones the lower, as the summary page splits them: chamber l of pair k is
+                    // SensorValue(2k-2+l). ParameterNo 6 gives six series over SensorValue1 to 6.
                     maxSensor = maxSensor / 2;
-                    sensorValue = new double[maxSensor];
-                    sensorValue2 = new double[maxSensor];
+                    sensorValue = new double[maxSensor * 2];
+                    sensorValue2 = new double[maxSensor * 2];
                     for (int k = 1; k <= maxSensor; k++)
                     {
                         for (int l = 1; l <= 2; l++)
                         {
+                            int intColumn = 2 * k - 2 + l;
 
-                            // The min and max are recomputed for each chamber with the same k, so
-                            // the second pass overwrites them with the same values.
-                            sensorValue[k - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + k.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + k.ToString() + "])", string.Empty));
-                            sensorValue2[k - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + k.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + k.ToString() + "])", string.Empty));
+                            sensorValue[intColumn - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MIN([SensorValue" + intColumn.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MIN([SensorValue" + intColumn.ToString() + "])", string.Empty));
+                            sensorValue2[intColumn - 1] = Convert.ToDouble(myDataset.Tables[0].Compute("MAX([SensorValue" + intColumn.ToString() + "])", string.Empty).ToString() == "" ? "0" : myDataset.Tables[0].Compute("MAX([SensorValue" + intColumn.ToString() + "])", string.Empty));
 
                             myChart.Series.Add("Chamber" + l.ToString() + "Temperature" + i.ToString());
                             myChart.Series["Chamber" + l.ToString() + "Temperature" + i.ToString()].BorderWidth = 1;
@@ -228,7 +227,7 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
                             myChart.Series["Chamber" + l.ToString() + "Temperature" + i.ToString()].XAxisType = AxisType.Primary;
                             myChart.Series["Chamber" + l.ToString() + "Temperature" + i.ToString()].XValueType = ChartValueType.DateTime;
                             myChart.Series["Chamber" + l.ToString() + "Temperature" + i.ToString()].XValueMember = myDataset.Tables[0].Columns["LogDateTime"].ToString();
-                            myChart.Series["Chamber" + l.ToString() + "Temperature" + i.ToString()].YValueMembers = myDataset.Tables[0].Columns["SensorValue" + k.ToString()].ToString();
+                            myChart.Series["Chamber" + l.ToString() + "Temperature" + i.ToString()].YValueMembers = myDataset.Tables[0].Columns["SensorValue" + intColumn.ToString()].ToString();
                             myChart.Series["Chamber" + l.ToString() + "Temperature" + i.ToString()].ChartType = SeriesChartType.Line;
 
                             myChart.Legends.Add(new Legend("Chamber" + l.ToString() + "Temperature-" + i.ToString()));
