@@ -127,8 +127,8 @@ namespace TalveNor.ICDAS_3_0.Configuration
                     objGeneralFunction.BootBoxAlert("PLEASE SELECT AT LEAST ONE EQUIPMENT", Page);
                     return;
                 }
-                // The stored active count is only checked when deactivating is not the goal, that
-                // is on tab "1". The count of checked rows below is a separate check.
+                // The stored active count is checked when activating, that is on tab "1" (the items
+                // not active). The count of checked rows below is a separate check.
                 if (rdBtn.SelectedValue == "1")
                 {
                     if (IsSixActiveEquipments())
@@ -141,8 +141,8 @@ namespace TalveNor.ICDAS_3_0.Configuration
 
                 Button btnNext = (Button)ucUserValidation.FindControl("btnContinue");
                 HtmlTextArea txtComments = (HtmlTextArea)ucUserValidation.FindControl("txtComments");
-                // Tab "0" lists inactive items, so the checked ones are set to 1; tab "1" sets
-                // them to 0. ParameterOldValue stores the status being replaced.
+                // Tab "0" lists active items (status 0), so the checked ones are set to 1, not
+                // active; tab "1" sets them to 0. ParameterOldValue stores the status being replaced.
                 if (rdBtn.SelectedValue == "0")
                 {
                     EquipmentStatus = 1;

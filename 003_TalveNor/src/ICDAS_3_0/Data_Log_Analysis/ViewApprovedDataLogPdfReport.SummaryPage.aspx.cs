@@ -29,8 +29,9 @@ namespace TalveNor.ICDAS_3_0.Data_Log_Analysis
             Font arialNormal1 = new Font(bfFonts1, 12, Font.NORMAL, Color.BLACK);
             Font arialNormal21 = new Font(bfFonts1, 12, Font.UNDERLINE, Color.BLACK);
 
-            // parameterNo is the number of sensor columns. If it is missing, non-numeric or table
-            // 0 has no rows, it falls back to 0, and then no channel rows are written.
+            // parameterNo is the number of sensor columns. If it is missing or non-numeric, it
+            // falls back to 0, and then no channel rows are written. The page stops before this
+            // when table 0 has no rows.
             int parameterNo = 0;
             try
             {
