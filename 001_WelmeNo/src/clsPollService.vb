@@ -155,7 +155,8 @@ Public Class clsPollService
                                     objModbusClient.ReadHoldingRegister(CType(myWriteDataSet.Tables(0).Rows(intLoopCounter)("EquipmentMasterId"), UInt16), CType(1, Byte), CType(0, UInt16), CType(99, UInt16), ReceivedValue)
                                     ' Only a failed first read marks the row FAILED. A failure of
                                     ' a later block just moves on, and rows already added for
-                                    ' earlier blocks stay in myEquipmentDataSet1.
+                                    ' earlier blocks stay in myEquipmentDataSet1 until the next
+                                    ' chamber's block 1.
                                     If ReceivedValue Is Nothing Then
                                         UpdateEquipmentXML(myWriteDataSet.Tables(0).Rows(intLoopCounter)("EquipmentMasterId"), myWriteDataSet.Tables(0).Rows(intLoopCounter)("SettingParameterType"), "FAILED", "Value Fetching Error")
                                         objModbusClient.disconnect()
@@ -270,7 +271,9 @@ Public Class clsPollService
             ' Block 1 adds 28 rows, block 2 adds 24, block 3 adds 9 and block 4 adds 7, so one
             ' full read gives 68.
             If (intCode = 1) Then
-
+                ' Block 1 starts a chamber's rows, so rows left by a chamber whose read or update
+                ' failed are not sent with this one's.
+                myEquipmentDataSet1.Clear()
                 orgDR = myEquipmentDataSet1.Tables(0).NewRow
                 orgDR("Name") = "hdnRecordKeyId"
                 orgDR("Values") = ID
@@ -682,8 +685,8 @@ Public Class clsPollService
             Else
                 myThreadEquipment = EquipmentMasterUpdate(myEquipmentDataSet1)
 
-                ' The collected rows are cleared only when the update returns rows. Otherwise they
-                ' stay and the next calls add to them.
+                ' The collected rows are cleared when the update returns rows. Otherwise they stay
+                ' until the next chamber's block 1 clears them.
                 If myThreadEquipment.Tables(0).Rows.Count > 0 Then
 
                     myEquipmentDataSet1.Clear()

@@ -92,15 +92,15 @@ Public Class LocalServiceTests
 
     Private Shared ReadOnly strWriteFile As String = Path.Combine(RepositoryRoot, "003_TalveNor", "src", "XMLData", "EquipmentWrite.xml")
 
-    ''' <summary>A request for equipment 1 as the site writes it into XMLData/EquipmentWrite.xml.</summary>
-    Private Shared Sub WriteRequest(ByVal strType As String, ByVal strValue As String, ByVal strAddress As String)
+    ''' <summary>A request for equipment 1 (or another) as the site writes it into XMLData/EquipmentWrite.xml.</summary>
+    Private Shared Sub WriteRequest(ByVal strType As String, ByVal strValue As String, ByVal strAddress As String, Optional ByVal strEquipmentMasterId As String = "1")
         Directory.CreateDirectory(Path.GetDirectoryName(strWriteFile))
         Dim table As New DataTable("EquipmetWrite")
         For Each strColumn As String In {"EquipmentMasterWriteId", "EquipmentMasterId", "EquipmentName", "EquipmentId", "EquipmentType", "LogDatetime",
                                          "SettingParameterLabel", "SettingParameterValue", "SettingParameterType", "Status", "StatusDescription", "CompanyId", "CompanyCode", "ModbusAddress"}
             table.Columns.Add(strColumn)
         Next
-        table.Rows.Add("0", "1", "HUMIDITY CHAMBER 1", "127.0.0.1", "HC", Now.ToString("dd-MM-yyyy HH:mm:ss"), strType, strValue, strType, "PENDING", "", "1", "1", strAddress)
+        table.Rows.Add("0", strEquipmentMasterId, "HUMIDITY CHAMBER 1", "127.0.0.1", "HC", Now.ToString("dd-MM-yyyy HH:mm:ss"), strType, strValue, strType, "PENDING", "", "1", "1", strAddress)
         Dim ds As New DataSet("NewDataSet")
         ds.Tables.Add(table)
         ds.WriteXml(strWriteFile)
@@ -127,9 +127,13 @@ Public Class LocalServiceTests
     Public Sub EquipmentInformationRequest_UpdatesTheEquipmentMasterFromTheController()
         Using conn As New SqlConnection("Data Source=127.0.0.1,14330;Initial Catalog=ICDAS_3_0;User ID=icdas;Password=Icdas#3")
             conn.Open()
-            Call New SqlCommand("UPDATE EquipmentMaster SET TempratureLowerLimit = 0 WHERE EquipmentMasterId = 1", conn).ExecuteNonQuery()
-            WriteRequest("EIR", "", "")
             Try
+                ' First a request for equipment 2, which the list doesn't hold: its settings update
+                ' no row, and they must not be sent with equipment 1's.
+                WriteRequest("EIR", "", "", "2")
+                Assert.True(WaitFor(AddressOf RequestDone, 60))
+                Call New SqlCommand("UPDATE EquipmentMaster SET TempratureLowerLimit = 0 WHERE EquipmentMasterId = 1", conn).ExecuteNonQuery()
+                WriteRequest("EIR", "", "")
                 ' Register 5 of the controller stand-in: the temperature lower limit, 230 in tenths.
                 Assert.True(WaitFor(Function() CDbl(New SqlCommand("SELECT TempratureLowerLimit FROM EquipmentMaster WHERE EquipmentMasterId = 1", conn).ExecuteScalar()) = 23, 90))
                 Assert.True(WaitFor(AddressOf RequestDone, 30))
