@@ -388,6 +388,8 @@ namespace TalveNor.Tests
 
                 Assert.Equal("DONE", file.Rows().Rows.Cast<DataRow>().Single()["LoginStatus"]);
             }
+            // A result for a request no longer in the file (or with no file) changes nothing.
+            Assert.Null(Call("UpdateUserValidationStatus", "DomainName", "ICDAS", "LoginName", login, "LoginPassword", "secret", "Value", "DONE"));
         }
 
         [Fact]

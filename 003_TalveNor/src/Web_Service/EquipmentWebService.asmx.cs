@@ -320,11 +320,12 @@ namespace TalveNor.Web_Service
         {
             CALVIVIO_DataLayer objDAL = new CALVIVIO_DataLayer();
             DataSet dsServer = new DataSet();
+            int intLoop = 0;
             try
             {
                 if (System.IO.File.Exists(Server.MapPath(@"..\XMLData\UserValidation.xml")) == true)                                     //Write to XML function
                     dsServer.ReadXml(Server.MapPath(@"..\XMLData\UserValidation.xml"));                                                  //Read XML file
-                for (int intLoop = 0; intLoop < dsServer.Tables[0].Rows.Count; intLoop++)                                                   //Loop through 
+                for (intLoop = 0; intLoop < dsServer.Tables[0].Rows.Count; intLoop++)                                                   //Loop through 
                 {
                     if (dsServer.Tables[0].Rows.Count > 0)                                                                                  //Check if datas exist
                     {
@@ -340,9 +341,9 @@ namespace TalveNor.Web_Service
             }
             catch (Exception Ex)
             {
-                if (dsServer.Tables[0].Rows.Count > 0)                                                                                      //Check if data exist
+                if (dsServer.Tables.Count > 0 && dsServer.Tables[0].Rows.Count > intLoop)                                                   //Check if the row being updated exists
                 {
-                    dsServer.Tables[0].Rows[0]["LoginStatus"] = "FAILED";                                                                     //Update Status Flag to Failed
+                    dsServer.Tables[0].Rows[intLoop]["LoginStatus"] = "FAILED";                                                               //Update its Status Flag to Failed
                     dsServer.Tables[0].AcceptChanges();                                                                                     //Update dataset
                     dsServer.WriteXml(Server.MapPath(@"..\XMLData\UserValidation.xml"));                                                 //Write to XML
                 }
@@ -973,7 +974,7 @@ namespace TalveNor.Web_Service
             }
             catch (Exception Ex)
             {
-                if (dsServer.Tables[0].Rows.Count > 0)                                                                                      //Check if data exist
+                if (dsServer.Tables.Count > 0 && dsServer.Tables[0].Rows.Count > 0)                                                                                  //Check if data exist
                 {
                     dsServer.Tables[0].Rows[0]["Status"] = "FAILED";                                                                        //Update Status Flag to Failed
                     dsServer.Tables[0].AcceptChanges();                                                                                     //Update dataset
