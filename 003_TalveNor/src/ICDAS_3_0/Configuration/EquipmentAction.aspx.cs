@@ -116,7 +116,7 @@ namespace TalveNor.ICDAS_3_0.Configuration
             {
                 // The fourth character of the route's Access value is the flag checked here, and
                 // "0" blocks the change. If the value is shorter than four characters, Substring
-                // throws and the empty catch below ends the save with no message.
+                // throws and the catch below ends the save with the error's message.
                 if (Page.RouteData.Values["Access"].ToString().Substring(3, 1) == "0")
                 {
                     objGeneralFunction.BootBoxAlert("ACCESS DENINED", Page);
@@ -232,8 +232,9 @@ namespace TalveNor.ICDAS_3_0.Configuration
                     return;
                 }
             }
-            catch
+            catch (Exception ex)
             {
+                objGeneralFunction.GenerateError(this.Page, "btnAction_Click", ex.Message);
             }
 
 
@@ -343,7 +344,7 @@ namespace TalveNor.ICDAS_3_0.Configuration
             }
             catch (Exception ex)
             {
-                // This rethrows to the caller, whose empty catch ends the save with no message.
+                // This rethrows to the caller, whose catch ends the save with the error's message.
                 throw ex;
             }
 
