@@ -17,6 +17,8 @@ Imports System.Windows.Forms
 Module modProjectRelatedFunction
     Private client As System.Net.WebClient
     Dim assemblyReferences As String()
+    ' CallToWebService's compiled proxy for each address.
+    Private proxyAssemblies As New System.Collections.Concurrent.ConcurrentDictionary(Of String, System.Reflection.Assembly)
     Dim json_result As Object
     Dim SiteService As WelmeNo.EquipmentWebService.EquipmentWebService
 
@@ -170,8 +172,9 @@ Module modProjectRelatedFunction
     End Function
 
     ''' <summary>
-    ''' Calls a web method without a compiled-in proxy. It downloads the WSDL, generates a SOAP 1.2
-    ''' client class, compiles it in memory and invokes methodName by reflection. A DataSet comes
+    ''' Calls a web method without a compiled-in proxy. The first call for an address downloads the
+    ''' WSDL, generates a SOAP 1.2 client class and compiles it in memory; later calls use that
+    ''' class again. methodName is invoked by reflection. A DataSet comes
     ''' back only for action "R" with a non-empty XML reply; every other path returns Nothing.
     ''' </summary>
     Public Function CallToWebService(ByVal webServiceAsmxUrl As String, _
@@ -182,6 +185,8 @@ Module modProjectRelatedFunction
         Dim myDataSet As New DataSet
         CallToWebService = Nothing
         Try
+            Dim proxyAssembly As System.Reflection.Assembly = Nothing
+            If proxyAssemblies.TryGetValue(webServiceAsmxUrl, proxyAssembly) Then GoTo CreateProxy
             client = New System.Net.WebClient
             ' spcode records the last stage reached, so the error log shows where the call
             ' stopped.
@@ -214,8 +219,8 @@ Module modProjectRelatedFunction
             Dim provider1 As CodeDomProvider = CodeDomProvider.CreateProvider("VB")
             assemblyReferences = New String() {"System.dll", "System.Web.Services.dll", "System.Web.dll", "System.Xml.dll", "System.Data.dll"}
             Dim parameters As CompilerParameters = New CompilerParameters(assemblyReferences)
-            ' Every call compiles and loads a new assembly, and assemblies loaded this way stay in
-            ' the process until it exits.
+            ' An assembly loaded this way stays in the process until it exits, so it is compiled
+            ' once per address and kept in proxyAssemblies.
             parameters.GenerateInMemory = True
             Dim results1 As CompilerResults = provider1.CompileAssemblyFromDom(parameters, unit1)
             spcode = 8
@@ -235,9 +240,12 @@ Module modProjectRelatedFunction
                 WriteErrorLogFile(results, "results.Errors.Count-CallToWebService")
                 Exit Function
             End If
+            proxyAssembly = results1.CompiledAssembly
+            proxyAssemblies(webServiceAsmxUrl) = proxyAssembly
+CreateProxy:
             ' A serviceName or methodName that does not match the generated class surfaces as an
-            ' exception in the Catch, logged with spcode 8.
-            Dim obj As Object = results1.CompiledAssembly.CreateInstance(serviceName)
+            ' exception in the Catch, logged with spcode 8 (0 with a kept proxy).
+            Dim obj As Object = proxyAssembly.CreateInstance(serviceName)
             Dim method As System.Reflection.MethodInfo = obj.GetType.GetMethod(methodName)
 
             If strActionType = "R" Then
@@ -260,7 +268,7 @@ Module modProjectRelatedFunction
             Else
                 method.Invoke(obj, args)
             End If
-            provider1.Dispose()
+            If Not provider1 Is Nothing Then provider1.Dispose()
         Catch ex As Exception
             CallToWebService = Nothing
             WriteErrorLogFile(spcode.ToString + vbNewLine + methodName + vbNewLine + ex.ToString, "CallToWebService")
