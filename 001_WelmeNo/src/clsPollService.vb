@@ -268,8 +268,8 @@ Public Class clsPollService
         Try
             Dim orgDR As DataRow 'Declares the DataRow object.
 
-            ' Block 1 adds 28 rows, block 2 adds 24, block 3 adds 9 and block 4 adds 7, so one
-            ' full read gives 68.
+            ' Block 1 adds 29 rows, block 2 adds 24, block 3 adds 9 and block 4 adds 7, so one
+            ' full read gives 69.
             If (intCode = 1) Then
                 ' Block 1 starts a chamber's rows, so rows left by a chamber whose read or update
                 ' failed are not sent with this one's.
@@ -677,8 +677,8 @@ Public Class clsPollService
             ' Rows are marked Unchanged before the table is handed on.
             myEquipmentDataSet1.Tables(0).AcceptChanges()
 
-            ' The flush waits for at least 65 rows. A full chamber read reaches 61 after block 3
-            ' and 68 after block 4, so it happens once block 4 is in. Adding or removing rows in
+            ' The flush waits for at least 65 rows. A full chamber read reaches 62 after block 3
+            ' and 69 after block 4, so it happens once block 4 is in. Adding or removing rows in
             ' any block changes this, and the threshold has to stay above the block 1–3 total and
             ' at or below the four-block total.
             If (myEquipmentDataSet1.Tables(0).Rows.Count < 65) Then
